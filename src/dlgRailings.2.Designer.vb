@@ -1,0 +1,4 @@
+Partial Class dlgRailings
+    Inherits System.Windows.Forms.Form
+
+End Class
