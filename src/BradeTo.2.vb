@@ -1,6 +1,6 @@
 Imports GARSAVIKMain.Base
 
-Partial Public Class BradeTo
+Partial Public Class IPROSteels
 
 #Region "Declarations"
 

@@ -1,14 +1,6 @@
 Imports System.Math
 
-Partial Public Class BradeTo
-
-    Private m_dStartTaperAngle As Double
-    Private m_iStartTaperOrientation As Integer
-    Private m_dEndTaperAngle As Double
-    Private m_iEndTaperOrientation As Integer
-    Private m_bCreateConnectors As Boolean
-    Private m_objShapePart As Object
-    Private m_cIZElement As interop.ICApiIronCAD.IZElement
+Partial Public Class IPROSteels
 
 #Region "Private Methods"
 
@@ -142,7 +134,7 @@ Partial Public Class BradeTo
     End Function
 
     ''' <summary>
-    ''' Create the reference connectors for BradeTo
+    ''' Create the reference connectors for IPROSteels
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub CreateAttachPoints()
@@ -166,20 +158,20 @@ Partial Public Class BradeTo
             If objIZConnectorMgr.GetConnectorsCount < 2 Then
 
                 connIZMathMatrix = objIZMathUtility.CreateMathMatrix(dMatrix)
-                objIZConnectorMgr.CreateConnector(interop.ICApiIronCAD.eZConnectorType.Z_CONNECTOR_AXES, "BradeTo_N", connIZMathMatrix)
+                objIZConnectorMgr.CreateConnector(interop.ICApiIronCAD.eZConnectorType.Z_CONNECTOR_AXES, "IPROSteels_N", connIZMathMatrix)
 
                 connIZMathMatrix = objIZMathUtility.CreateMathMatrix(dMatrix)
-                objIZConnectorMgr.CreateConnector(interop.ICApiIronCAD.eZConnectorType.Z_CONNECTOR_AXES, "BradeTo_N", connIZMathMatrix)
+                objIZConnectorMgr.CreateConnector(interop.ICApiIronCAD.eZConnectorType.Z_CONNECTOR_AXES, "IPROSteels_N", connIZMathMatrix)
 
             End If
             ' Side connectors B1 to B4 exist only while the start face has no taper. Each one is
-            ' created only if no connector name begins with "BradeTo_N (B" plus that number.
+            ' created only if no connector name begins with "IPROSteels_N (B" plus that number.
             If m_dStartTaperAngle = 0 Then
                 For i = 1 To 4
 
                     If Not ConnectorExist(objIZConnectorMgr, "B" & CStr(i)) Then
                         connIZMathMatrix = objIZMathUtility.CreateMathMatrix(dMatrix)
-                        objIZConnectorMgr.CreateConnector(interop.ICApiIronCAD.eZConnectorType.Z_CONNECTOR_AXES, "BradeTo_N (B" & i & ")", connIZMathMatrix)
+                        objIZConnectorMgr.CreateConnector(interop.ICApiIronCAD.eZConnectorType.Z_CONNECTOR_AXES, "IPROSteels_N (B" & i & ")", connIZMathMatrix)
                     End If
                 Next
             End If
@@ -190,7 +182,7 @@ Partial Public Class BradeTo
 
                     If Not ConnectorExist(objIZConnectorMgr, "T" & CStr(i)) Then
                         connIZMathMatrix = objIZMathUtility.CreateMathMatrix(dMatrix)
-                        objIZConnectorMgr.CreateConnector(interop.ICApiIronCAD.eZConnectorType.Z_CONNECTOR_AXES, "BradeTo_N (T" & i & ")", connIZMathMatrix)
+                        objIZConnectorMgr.CreateConnector(interop.ICApiIronCAD.eZConnectorType.Z_CONNECTOR_AXES, "IPROSteels_N (T" & i & ")", connIZMathMatrix)
                     End If
                 Next
             End If
@@ -205,7 +197,7 @@ Partial Public Class BradeTo
             ldwNumConnector = objIZConnectorMgr.GetConnectorsCount
             If ldwNumConnector > 0 Then
 
-                Dim objAttachMgr As New GARSAVIKAttachmentsMgr
+                Dim objAttachMgr As New IPROAttachmentsMgr
 
                 ' Attachment expressions are removed before the connectors themselves. A failure
                 ' here is ignored so that the removal still goes ahead.
@@ -256,7 +248,7 @@ Partial Public Class BradeTo
             ' position n, whatever number its name carries.
             For i = 0 To objIZConnectorMgr.GetConnectorsCount - 1
                 Dim sConnectorName As String = objIZConnectorMgr.GetConnectorNameByIndex(i)
-                If sConnectorName.StartsWith("BradeTo_N (B") Then
+                If sConnectorName.StartsWith("IPROSteels_N (B") Then
                     ldwConnectorID = objIZConnectorMgr.GetConnectorIdByIndex(i)
                     connIZMathMatrix = getBottomLatMatrix(iCountBottom)
                     objIZConnectorMgr.SetConnectorTransform(ldwConnectorID, connIZMathMatrix)
@@ -268,7 +260,7 @@ Partial Public Class BradeTo
             ' still to be visited.
             For i = objIZConnectorMgr.GetConnectorsCount - 1 To 0 Step -1
                 Dim sConnectorName As String = objIZConnectorMgr.GetConnectorNameByIndex(i)
-                If sConnectorName.StartsWith("BradeTo_N (B") Then
+                If sConnectorName.StartsWith("IPROSteels_N (B") Then
                     objIZConnectorMgr.RemoveConnectorByIndex(i)
                 End If
             Next
@@ -279,7 +271,7 @@ Partial Public Class BradeTo
             ' Positions are given in the order found, the same way as for the B connectors.
             For i = 0 To objIZConnectorMgr.GetConnectorsCount - 1
                 Dim sConnectorName As String = objIZConnectorMgr.GetConnectorNameByIndex(i)
-                If sConnectorName.StartsWith("BradeTo_N (T") Then
+                If sConnectorName.StartsWith("IPROSteels_N (T") Then
                     ldwConnectorID = objIZConnectorMgr.GetConnectorIdByIndex(i)
                     connIZMathMatrix = getTopLatMatrix(iCountTop)
                     objIZConnectorMgr.SetConnectorTransform(ldwConnectorID, connIZMathMatrix)
@@ -290,14 +282,14 @@ Partial Public Class BradeTo
             ' Walks backwards for the same reason as the B removal loop.
             For i = objIZConnectorMgr.GetConnectorsCount - 1 To 0 Step -1
                 Dim sConnectorName As String = objIZConnectorMgr.GetConnectorNameByIndex(i)
-                If sConnectorName.StartsWith("BradeTo_N (T") Then
+                If sConnectorName.StartsWith("IPROSteels_N (T") Then
                     objIZConnectorMgr.RemoveConnectorByIndex(i)
                 End If
             Next
         End If
     End Sub
     ''' <summary>
-    ''' The match is a prefix test on "BradeTo_N (" followed by strNameToSearch. An empty manager
+    ''' The match is a prefix test on "IPROSteels_N (" followed by strNameToSearch. An empty manager
     ''' returns False.
     ''' </summary>
     Private Function ConnectorExist(ByVal cIZConnMgr As interop.ICApiIronCAD.IZConnectorMgr, ByVal strNameToSearch As String) As Boolean
@@ -305,7 +297,7 @@ Partial Public Class BradeTo
         Dim Found As Boolean = False
         For i = 0 To cIZConnMgr.GetConnectorsCount - 1
             Dim sConnectorName As String = cIZConnMgr.GetConnectorNameByIndex(i)
-            If sConnectorName.StartsWith("BradeTo_N (" & strNameToSearch) Then
+            If sConnectorName.StartsWith("IPROSteels_N (" & strNameToSearch) Then
                 Found = True
                 Exit For
             End If

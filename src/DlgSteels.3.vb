@@ -331,7 +331,7 @@ Partial Public Class dlgSteels
     End Sub
 
     'when the mouse enters in the dialog, it verifies the selected steels
-    Private Sub dlgSteels_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
+    Private Sub dlgSteels_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.MouseEnter, btnApply.MouseEnter, btnOk.MouseEnter
         verifySelection()
     End Sub
 
@@ -618,6 +618,36 @@ Partial Public Class dlgSteels
     Private Sub ComboThickness_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboThickness.SelectedIndexChanged
         lblThicknessNotFound.Visible = False
         ErrorProvider.SetError(ComboThickness, "")
+    End Sub
+
+    ''' <summary>
+    ''' The length box rounded to the chosen number of decimals (the item index), as getSettings
+    ''' rounds it.
+    ''' </summary>
+    Private Sub ComboRound_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboRound.SelectedIndexChanged
+        If m_bOnInit Or ComboRound.SelectedIndex < 0 Then Exit Sub
+        txtLength.Text = Math.Round(CDec(Val(txtLength.Text.Replace(",", "."))), ComboRound.SelectedIndex).ToString.Replace(",", ".")
+    End Sub
+
+    ''' <summary>
+    ''' Puts the length of the wire edge into the length box while a steel dropped on a wire is
+    ''' placed, else the steel's real length (its extrude's height, which the size box handles may
+    ''' have changed).
+    ''' </summary>
+    Private Sub btnCalcLen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCalcLen.Click
+        Try
+            Dim dLength As Double = 0
+            If Not m_bOnEdit AndAlso m_cPlacement IsNot Nothing AndAlso m_cPlacement.PlacedOnWire Then
+                dLength = m_cPlacement.WireLength
+            ElseIf Not m_objShapePart Is Nothing Then
+                dLength = New IPROSteels(m_objShapePart).Length
+            End If
+            If dLength <= 0 Then Exit Sub
+            If ComboRound.SelectedIndex >= 0 Then dLength = Math.Round(dLength, ComboRound.SelectedIndex)
+            txtLength.Text = dLength.ToString.Replace(",", ".")
+        Catch ex As Exception
+
+        End Try
     End Sub
 
 #End Region

@@ -466,7 +466,7 @@ Public Class IPROAttachmentsMgr
     ''' most once.
     ''' </summary>
     Private Function GetElementsConnected(ByVal cIZElmMain As ICApiIronCAD.IZElement, ByVal cPtInt As ICApiIronCAD.IZMathPoint, ByVal dSearchRadius As Double, ByVal dLen As Double, ByVal iDir As Integer) As ICApiIronCAD.IZElement()
-        GetElementsConnected = Nothing
+        Dim aConnected() As ICApiIronCAD.IZElement = Nothing
         Dim m_cIZSceneElm As ICApiIronCAD.IZSceneElement = cIZElmMain
         Dim cPltEnd(2) As Double
         Dim dx As Double
@@ -582,16 +582,16 @@ Public Class IPROAttachmentsMgr
 
 
                         If (bStatusToAdd = True) Then
-                            If (GetElementsConnected Is Nothing) Then
-                                Array.Resize(GetElementsConnected, 1)
-                                GetElementsConnected(0) = cRayResult.HitElement
+                            If (aConnected Is Nothing) Then
+                                Array.Resize(aConnected, 1)
+                                aConnected(0) = cRayResult.HitElement
                             Else
 
                                 ' bToAdd turns True when the element is already in the list, and
                                 ' only then is it skipped.
                                 Dim bToAdd As Boolean = False
-                                For iRef As Integer = 0 To GetElementsConnected.Length - 1
-                                    Dim cEL As ICApiIronCAD.IZElement = GetElementsConnected(iRef)
+                                For iRef As Integer = 0 To aConnected.Length - 1
+                                    Dim cEL As ICApiIronCAD.IZElement = aConnected(iRef)
                                     If (cEL.Id = cRayResult.HitElement.Id) Then
                                         bToAdd = True
                                         Exit For
@@ -599,8 +599,8 @@ Public Class IPROAttachmentsMgr
                                 Next
 
                                 If (bToAdd = False) Then
-                                    Array.Resize(GetElementsConnected, GetElementsConnected.Length + 1)
-                                    GetElementsConnected(GetElementsConnected.Length - 1) = cRayResult.HitElement
+                                    Array.Resize(aConnected, aConnected.Length + 1)
+                                    aConnected(aConnected.Length - 1) = cRayResult.HitElement
                                 End If
 
                             End If
@@ -614,6 +614,7 @@ Public Class IPROAttachmentsMgr
         End If
 
 
+        Return aConnected
     End Function
 
     ''' <summary>

@@ -163,7 +163,7 @@ Partial Public Class IPROSteels
             m_bAddToBOM = cIPart.IncludedInBOM
 
             Dim cIPropMgr As IZCustomPropMgr
-            cIPropMgr = m_cIZElement(True)
+            cIPropMgr = m_cIZElement.CustomPropMgr_
 
             ' At least 26 slots are allocated. Above 25 properties the array grows to Count+6
             ' slots, so every index up to Count-1 fits, and any unused slots keep default values.
@@ -203,6 +203,96 @@ Partial Public Class IPROSteels
         End If
 
         objTempVar.Variable(EyeVariableComponentVariables.triNumber, 7).Value = m_iNumOfDecimals
+    End Sub
+    '----------------------------------------------------------------------------
+    ' Name:		GetData
+    ' Purpose:  Reads the steel data stored in the first variable component, the
+    '           length of the profile extrude and its taper
+    ' Input:    objShape
+    ' Output:   none
+    ' Returns:	boolean, False when the shape is not a steel
+    '----------------------------------------------------------------------------
+    Private Function GetData(ByVal objShape As Object) As Boolean
+        If objShape.Components(EyeShapeComponentTypes.triVariable).Count = 0 Then Return False
+        Dim objVar As Object = objShape.Components(EyeShapeComponentTypes.triVariable).Item(1)
+        ' The test of the caps' GetSteelData: a legacy "Profil..." part also needs number 0 at 0.
+        If Not (objVar.Variable(EyeVariableComponentVariables.triName, 1).Value = "Steel" Or _
+                (objVar.Variable(EyeVariableComponentVariables.triName, 1).Value.ToString.StartsWith("Profil") And _
+                 objVar.Variable(EyeVariableComponentVariables.triNumber, 0).Value = 0)) Then Return False
+
+        m_iSteelType = objVar.Variable(EyeVariableComponentVariables.triNumber, 1).Value
+        m_dblS = objVar.Variable(EyeVariableComponentVariables.triNumber, 2).Value
+        m_iPartNameMode = objVar.Variable(EyeVariableComponentVariables.triNumber, 3).Value
+        m_iAutoPartNumber = objVar.Variable(EyeVariableComponentVariables.triNumber, 4).Value
+        m_iIDNorma = objVar.Variable(EyeVariableComponentVariables.triNumber, 5).Value
+        m_iNumOfDecimals = objVar.Variable(EyeVariableComponentVariables.triNumber, 7).Value
+        m_strNorma = objVar.Variable(EyeVariableComponentVariables.triName, 13).Value
+        m_strCodice = objVar.Variable(EyeVariableComponentVariables.triName, 14).Value
+        m_strDataFile = objVar.Variable(EyeVariableComponentVariables.triName, 15).Value
+        m_strMatCode = objVar.Variable(EyeVariableComponentVariables.triName, 16).Value
+        m_strFileMaterial = objVar.Variable(EyeVariableComponentVariables.triName, 17).Value
+        m_strNormDescr = objVar.Variable(EyeVariableComponentVariables.triName, 18).Value
+        m_strUserNormative = objVar.Variable(EyeVariableComponentVariables.triName, 19).Value
+        m_bUsePNPrefix = CBool(objVar.Variable(EyeVariableComponentVariables.triNumber, 47).Value)
+        m_strPNPrefix = objVar.Variable(EyeVariableComponentVariables.triName, 47).Value
+        m_bAddUserNamePrefix = CBool(objVar.Variable(EyeVariableComponentVariables.triNumber, 48).Value)
+        m_strUserNamePrefix = objVar.Variable(EyeVariableComponentVariables.triName, 48).Value
+        m_iUnit = objVar.Variable(EyeVariableComponentVariables.triNumber, 50).Value
+        ' A stored unit of 0 is treated as millimetres.
+        If m_iUnit = ICUnit.UNDEFINED Then m_iUnit = ICUnit.MILLIMETERS
+
+        ' The length is the height of the profile extrude, in page units, so a size box stretched
+        ' in the scene is what PreUpdate compares with the stored length.
+        Dim objISteel As Object = GetIShapeSteel(objShape)
+        If Not objISteel Is Nothing Then
+            m_dblL = objISteel.Components(EyeShapeComponentTypes.triSizeBox).Item(1).Variable(EyeSizeboxComponentVariables.triHeight).Value
+        End If
+        ' The tapers live on the extrude, and every caller writes them back to the part.
+        getTaperReshapeInfo(objShape)
+        Return True
+    End Function
+    '----------------------------------------------------------------------------
+    ' Name:		SetData
+    ' Purpose:  Stores the steel data in the first variable component, in the slots
+    '           GetData and the caps' and ribs' GetSteelData read
+    ' Input:    objShape
+    ' Output:   none
+    ' Returns:	none
+    '----------------------------------------------------------------------------
+    Private Sub SetData(ByVal objShape As Object)
+        Dim objVar As Object
+        If objShape.Components(EyeShapeComponentTypes.triVariable).Count = 0 Then
+            objVar = objShape.Components(EyeShapeComponentTypes.triVariable).Add
+        Else
+            objVar = objShape.Components(EyeShapeComponentTypes.triVariable).Item(1)
+        End If
+        objVar.Variable(EyeVariableComponentVariables.triName, 0).Value = "IronPRO"
+        objVar.Variable(EyeVariableComponentVariables.triName, 1).Value = "Steel"
+        objVar.Variable(EyeVariableComponentVariables.triName, 22).Value = "Profilati.IPROSteels"
+
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 0).Value = 0
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 1).Value = CInt(m_iSteelType)
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 2).Value = m_dblS
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 3).Value = m_iPartNameMode
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 4).Value = m_iAutoPartNumber
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 5).Value = m_iIDNorma
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 7).Value = m_iNumOfDecimals
+
+        objVar.Variable(EyeVariableComponentVariables.triName, 13).Value = m_strNorma
+        objVar.Variable(EyeVariableComponentVariables.triName, 14).Value = m_strCodice
+        objVar.Variable(EyeVariableComponentVariables.triName, 15).Value = m_strDataFile
+        objVar.Variable(EyeVariableComponentVariables.triName, 16).Value = m_strMatCode
+        objVar.Variable(EyeVariableComponentVariables.triName, 17).Value = m_strFileMaterial
+        objVar.Variable(EyeVariableComponentVariables.triName, 18).Value = m_strNormDescr
+        objVar.Variable(EyeVariableComponentVariables.triName, 19).Value = m_strUserNormative
+
+        ' CInt(True) stores -1; GetData's CBool reads any non-zero back as True.
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 47).Value = CInt(m_bUsePNPrefix)
+        objVar.Variable(EyeVariableComponentVariables.triName, 47).Value = m_strPNPrefix
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 48).Value = CInt(m_bAddUserNamePrefix)
+        objVar.Variable(EyeVariableComponentVariables.triName, 48).Value = m_strUserNamePrefix
+
+        objVar.Variable(EyeVariableComponentVariables.triNumber, 50).Value = CInt(m_iUnit)
     End Sub
     '----------------------------------------------------------------------------
     ' Name:		setAttributes

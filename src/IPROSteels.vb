@@ -728,6 +728,162 @@ Partial Public Class IPROSteels
 
     End Sub
 
+    ''' <summary>
+    ''' Handles the drop of the steel catalogue item. The licence is computed as in DblClick and the
+    ''' dialog opens in insert mode either way, told the result as LicenseExpired.
+    ''' </summary>
+    Public Sub DropHook(ByVal objShape As Object, ByVal pDragDropHook As Object)
+        Dim lic As New IPROLic
+        Dim lValue As Long
+        Dim sx As Long
+        Dim _IsValidLicense As Boolean
+        Dim objApp As Object
+        Dim ipro_IronCADApp As IZBaseApp = Nothing
+
+        lValue = 0
+        sx = 0
+        _IsValidLicense = False
+
+        objApp = pDragDropHook.application
+        Try
+            ipro_IronCADApp = objApp.ZIronCADApp
+        Catch ex As Exception
+
+        End Try
+        Try
+            If ipro_IronCADApp Is Nothing Then
+                ipro_IronCADApp = objApp.ZInovateApp
+            End If
+        Catch ex As Exception
+
+        End Try
+        ' While another dialog of the add-in is open the drop is refused and the dropped shape goes.
+        Dim checkCOM As New IPROGetICOpenDialogs.GetICOpenWindows
+        If checkCOM.AreAllDialogsClosed(ipro_IronCADApp.GetProcessID) = False Then
+            Dim cSceneTool As New ICAOCommon.SceneUtils
+            cSceneTool.DeleteShape(objShape)
+            Exit Sub
+        End If
+
+        If lic.IsIronCADAddinVersion Then
+            lic.SilentMode = False
+            Select Case lic.VerifyIronCADAddInLicense(ipro_IronCADApp)
+                Case IPROLic.LicenseAddinType.IRONCADADDIN
+                    _IsValidLicense = True
+                Case IPROLic.LicenseAddinType.ICADDINVALID
+                    _IsValidLicense = True
+            End Select
+        Else
+            lic.SilentMode = False
+            lValue = lic.verifyLicense(GetAppFolder() & "\IronPROXT.lic", "", sx)
+            If lValue - sx = 15061985 Then
+                _IsValidLicense = True
+            Else
+                _IsValidLicense = False
+            End If
+        End If
+
+        PlaceDroppedSteel(objShape, pDragDropHook, Not _IsValidLicense)
+    End Sub
+
+    ''' <summary>
+    ''' The rest of the drop: the dropped shape gives the parent and the place of the new steel and
+    ''' is removed; the steel under the pick point, when it is one, is what the new one attaches to
+    ''' (its start or end when the pick is within a third of the length from it); a wire gives the
+    ''' edge the steel lies on. Then dlgSteels opens in insert mode, and its first update creates the
+    ''' part with Create.
+    ''' </summary>
+    Public Sub PlaceDroppedSteel(ByVal objShape As Object, ByVal pDragDropHook As Object, ByVal bLicenseExpired As Boolean)
+        Dim cPlacement As New Placement
+        Dim cSceneTool As New ICAOCommon.SceneUtils
+        Dim dX As Double, dY As Double, dZ As Double, dAngle As Double
+        Dim objPage As Object = pDragDropHook.page
+
+        cPlacement.Parent = cSceneTool.GetShapeParent(objShape)
+        If cPlacement.Parent Is Nothing Then cPlacement.Parent = objPage.shape
+        GetShapePosition(objShape, dX, dY, dZ)
+        cPlacement.VecPosition.SetPosition(dX, dY, dZ)
+        GetShapeRotation(objShape, dX, dY, dZ, dAngle)
+        cPlacement.VecRotation.SetPosition(dX, dY, dZ)
+        cPlacement.AngleRotation = dAngle
+        cSceneTool.DeleteShape(objShape)
+
+        If Not pDragDropHook.HitElement Is Nothing Then
+            Dim objTShape As Object = pDragDropHook.HitElement.Part(True)
+            Dim cIZHit As IZElement = XformShapeToIZElement(objTShape.instanceshape)
+            If isIPROSteel(objTShape.instanceshape) Then
+                cPlacement.TShapeOverDrop = objTShape
+                cPlacement.IZElementOverDrop = cIZHit
+                ' As the caps find the nearer end: the pick Z against the steel's own box.
+                Dim cBox As New IPROElementBoundingBox(cIZHit)
+                If cBox.CalculateBoundingBox(False) Then
+                    Dim dPickZ As Double = pDragDropHook.HitElement.PickPointZ
+                    If Abs(dPickZ - cBox.BoundPoint1.Z) < cBox.DistZ / 3 Then
+                        cPlacement.AttachedToStart = True
+                        cPlacement.LandingAttachPointIndex = 1
+                        cPlacement.OverDropAttachPointIndex = 0
+                    ElseIf Abs(dPickZ - cBox.BoundPoint2.Z) < cBox.DistZ / 3 Then
+                        cPlacement.AttachedToEnd = True
+                        cPlacement.LandingAttachPointIndex = 0
+                        cPlacement.OverDropAttachPointIndex = 1
+                    End If
+                End If
+            ElseIf cIZHit.Type = eZElementType.Z_ELEMENT_WIRE Or cIZHit.Type = eZElementType.Z_ELEMENT_WIRE_PART Then
+                Dim cIZWire As IZWire = cIZHit
+                cPlacement.WireElement = cIZHit
+                ' The edge hit, by its id among the wire's curves; the first edge otherwise.
+                Dim objIds As Object = cIZWire.GetCurveIds()
+                If pDragDropHook.HitElementType = IronCADCOMInterop.EyeHitElementTypes.triElementHitTypeEdge Then
+                    For i As Integer = 0 To objIds.Length - 1
+                        If objIds(i) = pDragDropHook.HitElement.PersID Then cPlacement.WireIndex = i
+                    Next
+                End If
+                ' The steel starts at the start of that edge and runs along it (wire parent space).
+                Dim cEdges As IZArray = cIZWire.GetBody(True).GetEdges
+                Dim cCurve As IZEdgeCurve = Nothing
+                Dim dStart As Double, dEnd As Double, dLen As Double
+                Dim cIZPnt As IZMathPoint = Nothing, cIZDir As IZMathVector = Nothing, cIZY As IZMathVector = Nothing
+                cEdges.Get(cPlacement.WireIndex, cCurve)
+                cCurve.GetParameterRange(dStart, dEnd)
+                cCurve.GetLength(dStart, dEnd, dLen)
+                cCurve.Evaluate(dStart, cIZPnt, cIZDir, cIZY)
+                Dim cIZWireToParent As IZMathMatrix = CType(cIZHit, IZSceneElement).GetTransformToParent
+                cIZPnt.TransformBy(cIZWireToParent)
+                cIZDir.TransformBy(cIZWireToParent)
+                cIZDir.NormalizeSelf()
+                Dim cUnits As New UnitUtils
+                cPlacement.WireLength = cUnits.ConvertUnits(objPage, dLen, ICUnit.UNIT_SYSTEM_LENGTH_UNITS, ICUnit.UNIT_PAGEUNITS)
+                cPlacement.VecPosition.SetPosition(cUnits.ConvertUnits(objPage, cIZPnt.X, ICUnit.UNIT_SYSTEM_LENGTH_UNITS, ICUnit.UNIT_PAGEUNITS), _
+                                                   cUnits.ConvertUnits(objPage, cIZPnt.Y, ICUnit.UNIT_SYSTEM_LENGTH_UNITS, ICUnit.UNIT_PAGEUNITS), _
+                                                   cUnits.ConvertUnits(objPage, cIZPnt.Z, ICUnit.UNIT_SYSTEM_LENGTH_UNITS, ICUnit.UNIT_PAGEUNITS))
+                ' The rotation takes the profile axis Z onto the edge: about Z x dir, by the angle between them.
+                If Abs(cIZDir.X) + Abs(cIZDir.Y) < 0.000001 Then
+                    cPlacement.VecRotation.SetPosition(1, 0, 0)
+                    cPlacement.AngleRotation = If(cIZDir.Z < 0, 180, 0)
+                Else
+                    cPlacement.VecRotation.SetPosition(-cIZDir.Y, cIZDir.X, 0)
+                    cPlacement.AngleRotation = Acos(Max(-1, Min(1, cIZDir.Z))) * 180 / PI
+                End If
+            End If
+        End If
+
+        Dim win As New Win32HWNDWrapper(CType(CInt(pDragDropHook.application.hwnd), IntPtr))
+        Dim dlg As New dlgSteels
+        dlg.LicenseExpired = bLicenseExpired
+        dlg.OnEdit = False
+        dlg.Placement = cPlacement
+        dlg.ICPage = objPage
+        dlg.Show(win)
+    End Sub
+
+    ''' <summary>
+    ''' Attaches the steel objSlaveShape to objMasterShape at the placement's attach points; the
+    ''' SetConnector module does the work.
+    ''' </summary>
+    Public Function setConnectorPosition(ByVal objMasterShape As Object, ByVal objSlaveShape As Object, ByVal cPlacement As Placement) As Boolean
+        Return SetConnector.setConnectorPosition(objMasterShape, objSlaveShape, cPlacement)
+    End Function
+
     Public Function Create(ByVal cPlacement As Placement) As Object
         ' 0 means no ID is assigned yet. An existing ID is kept when the same object creates
         ' again.

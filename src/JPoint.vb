@@ -215,7 +215,7 @@ Public Class JPoint
                 End If
             End If
         Else
-            dZTrans = dVZ
+            dZTrans = 0
             vB.SetPosition(0, 1, 0)
             dAngleB = 0.0001
         End If

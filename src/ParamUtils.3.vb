@@ -43,7 +43,7 @@ Partial Module ParamUtils
 
                 ' The creation order fixes the positions the update branch writes by index. The
                 ' type marker must stay first and the rest must keep this order.
-                objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_T)
+                objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_T)
 
                 objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "A", dblA)
                 objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "B", dblB)
@@ -107,7 +107,7 @@ Partial Module ParamUtils
 
                 ' The marker must stay at position 1, because the type check reads it there on the
                 ' next call.
-                objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_TARR)
+                objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_TARR)
 
                 objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "A", dblA)
                 objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "B", dblB)
@@ -176,7 +176,7 @@ Partial Module ParamUtils
         Try
             If bNewComp = True Then
 
-                objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_TUBO)
+                objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_TUBO)
 
                 objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "D", dblD)
                 objModelComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "S", dblS)

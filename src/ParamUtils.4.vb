@@ -9,7 +9,7 @@ Partial Friend Module ParamUtils
     ''' Writes the hollow rectangular dimensions L, L1, RInt, RExt and S to the first parameters
     ''' component of the part. Pass both radii negative to get the defaults derived from S.
     ''' </summary>
-    Public Sub CreateRettCavo(ByVal objPart As Object, ByVal dblL As Double, ByVal dblL1 As Double, ByVal dRInt As Double, ByVal dRExt As Double, ByVal dblS As Double)
+    Public Sub CreateParamRettCavo(ByVal objPart As Object, ByVal dblL As Double, ByVal dblL1 As Double, ByVal dRInt As Double, ByVal dRExt As Double, ByVal dblS As Double)
 
         'When no radii are given, derive them from the thickness S.
         If (dRInt < 0 And dRExt < 0) Then
@@ -59,7 +59,7 @@ Partial Friend Module ParamUtils
             ' partway through can leave only some of the parameters written.
             If bNeedToCreate Then
                 'Create the type and the 5 dimension parameters
-                objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_CAVRETT)
+                objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_CAVRETT)
                 objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "L", dblL)
                 objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "L1", dblL1)
                 objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "RInt", dRInt)
@@ -126,7 +126,7 @@ Partial Friend Module ParamUtils
         Try
             If bNeedToCreate Then
                 'Create the 3 parameters 
-                objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_PIATTO)
+                objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_PIATTO)
                 objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "L", dblL)
                 objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "S", dblS)
 
@@ -184,7 +184,7 @@ Partial Friend Module ParamUtils
         Try
             If bNeedToCreate Then
                 'Create the 2 parameters 
-                objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_TONDO)
+                objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_TONDO)
                 objRect.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "D", dblD)
 
             Else

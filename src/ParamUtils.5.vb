@@ -52,7 +52,7 @@ Partial Module ParamUtils
         Try
             If bCreate Then
                 '#### 29.12.16 SALVGUARDO TIPO PER DIFFERENZIARE PROFILO CHIUSO POLIGONALE
-                triParameters.CreateNewParameter(EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_OMEGA)
+                triParameters.CreateNewParameter(EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_OMEGA)
                 '####
 
                 triParameters.CreateNewParameter(EyeParameterTypes.triParameterTypeLength, "A", dblA)
@@ -129,7 +129,7 @@ Partial Module ParamUtils
         Try
             If bCreate Then
                 '#### 29.12.16 SALVGUARDO TIPO PER DIFFERENZIARE PROFILO CHIUSO POLIGONALE
-                triParameters.CreateNewParameter(EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_C)
+                triParameters.CreateNewParameter(EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_C)
                 '####
 
                 triParameters.CreateNewParameter(EyeParameterTypes.triParameterTypeLength, "A", dblA)

@@ -65,7 +65,7 @@ Partial Module ParamUtils
 				' call reads position 1.
 				objParam.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, _
 															   "GARSAVIKSteelType", _
-															   BradeTo.SteelTypes.PROF_TYPE_LF)
+															   IPROSteels.SteelTypes.PROF_TYPE_LF)
 
 
 				objParam.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "A", dblA)
@@ -155,7 +155,7 @@ Partial Module ParamUtils
 			If bCreaParam = True Then
 				objParam.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, _
 															   "GARSAVIKSteelType", _
-															   BradeTo.SteelTypes.PROF_TYPE_Z)
+															   IPROSteels.SteelTypes.PROF_TYPE_Z)
 
 				' C comes between B and S here, which is why the Z update path uses one more
 				' position.
@@ -247,7 +247,7 @@ Partial Module ParamUtils
 
 				objParam.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, _
 															   "GARSAVIKSteelType", _
-															   BradeTo.SteelTypes.PROF_TYPE_U)
+															   IPROSteels.SteelTypes.PROF_TYPE_U)
 
 
 				objParam.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "A", dblA)

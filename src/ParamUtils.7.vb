@@ -49,7 +49,7 @@ Partial Module ParamUtils
 				' Position 1 is the section type tag. A part tagged with any other section has its
 				' parameters removed and rebuilt.
 				iVerifyCurrentTypeShape = triPar.ParameterValue(varTriParNum)
-				If Not (iVerifyCurrentTypeShape = Profilati.BradeTo.SteelTypes.PROF_TYPE_TUBOPEN) Then
+				If Not (iVerifyCurrentTypeShape = Profilati.IPROSteels.SteelTypes.PROF_TYPE_TUBOPEN) Then
 					'Riposizionement
 					ParamUtils.RemoveParams(objPart)
 					bCreateAuto = True
@@ -67,7 +67,7 @@ Partial Module ParamUtils
 
 				'Scrivo i parametri
 				' Tipo Sagoma
-				triPar.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", Profilati.BradeTo.SteelTypes.PROF_TYPE_TUBOPEN)
+				triPar.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", Profilati.IPROSteels.SteelTypes.PROF_TYPE_TUBOPEN)
 
 				' Creation order sets the positions the update branch relies on: A=2, B=3, S=4,
 				' RExt=5, RInt=6. Reorder both branches together.
@@ -140,7 +140,7 @@ Partial Module ParamUtils
 
 				varTriParNum = triPar.GetParameterAt(1)
 				iVerifyCurrentTypeShape = triPar.ParameterValue(varTriParNum)
-				If Not (iVerifyCurrentTypeShape = Profilati.BradeTo.SteelTypes.PROF_TYPE_UPE) Then
+				If Not (iVerifyCurrentTypeShape = Profilati.IPROSteels.SteelTypes.PROF_TYPE_UPE) Then
 					'Riposizionement
 					ParamUtils.RemoveParams(objPart)
 					bCreateAuto = True
@@ -154,7 +154,7 @@ Partial Module ParamUtils
 
 			If bCreateAuto = True Then
 
-				triPar.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", Profilati.BradeTo.SteelTypes.PROF_TYPE_UPE)
+				triPar.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", Profilati.IPROSteels.SteelTypes.PROF_TYPE_UPE)
 
 				' Positions are H=2, B=3, LRib=4, A=5, E=6, R=7, R1=8. The update branch below
 				' must follow the same order.
@@ -204,81 +204,5 @@ Partial Module ParamUtils
 
 	End Sub
 
-	''' <summary>
-	''' Writes H beam dimensions with the same tag-then-positions layout.
-	''' </summary>
-	Public Sub CreateParamH(ByVal objPart As Object, ByVal dblB As Double, ByVal dblH As Double, ByVal dblT As Double)
-
-		Dim triPar As Object
-		Dim varTriParNum As Object
-		Dim iVerifyCurrentTypeShape As Integer
-		Dim bCreateAuto As Boolean
-		Dim objValue As Object
-		bCreateAuto = False
-
-		'Se non esistono i parametri, li creo e li assegno
-		If objPart.Components(IronCADCOMInterop.EyeShapeComponentTypes.triParameters).Count = 0 Then
-			triPar = objPart.Components(IronCADCOMInterop.EyeShapeComponentTypes.triParameters).Add
-			bCreateAuto = True
-
-			'Se esiste la shape, riassegno i parametri
-		Else
-
-
-			' Only the first parameters component is ever read or written.
-			triPar = objPart.Components(IronCADCOMInterop.EyeShapeComponentTypes.triParameters).Item(1)
-
-			'Se non esistono i parametri, li creo e li assegno
-			If triPar.NumberOfParameters = 0 Then
-				bCreateAuto = True
-			Else
-
-				varTriParNum = triPar.GetParameterAt(1)
-				iVerifyCurrentTypeShape = triPar.ParameterValue(varTriParNum)
-				If Not (iVerifyCurrentTypeShape = Profilati.BradeTo.SteelTypes.PROF_TYPE_H) Then
-					'Riposizionement
-					ParamUtils.RemoveParams(objPart)
-					bCreateAuto = True
-				End If
-
-			End If
-		End If
-
-
-		Try
-
-			If bCreateAuto = True Then
-
-				'Scrivo i parametri
-				' Tipo Sagoma
-				triPar.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", Profilati.BradeTo.SteelTypes.PROF_TYPE_H)
-
-				' Stored as H, B, T at positions 2, 3 and 4, which differs from the argument order
-				' B, H, T.
-				triPar.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "H", dblH)
-
-				triPar.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "B", dblB)
-
-				triPar.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "T", dblT)
-
-				'aggiorno i parametri
-			Else
-
-				objValue = triPar.GetParameterAt(2)
-				triPar.ParameterValue(objValue) = dblH
-
-				objValue = triPar.GetParameterAt(3)
-				triPar.ParameterValue(objValue) = dblB
-
-				objValue = triPar.GetParameterAt(4)
-				triPar.ParameterValue(objValue) = dblT
-
-			End If
-
-		Catch ex As Exception
-
-		End Try
-
-	End Sub
 
 End Module

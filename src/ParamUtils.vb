@@ -85,7 +85,7 @@ Partial Friend Module ParamUtils
             If bGoodParam = True Then
                 ' The creation order fixes the slot positions (1 type, 2 H, 3 B, 4 LRib, 5 A, 6 E,
                 ' 7 R) that the update branch below relies on.
-                objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_HE)
+                objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_HE)
                 objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "H", dblH)
                 objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "B", dblB)
                 ' LRib is half the width, e.g. B = 200 gives LRib = 100.
@@ -146,7 +146,7 @@ Partial Friend Module ParamUtils
             If bGoodParam = True Then
                 ' This is the same layout as HE plus R1 in slot 8, which the update branch below
                 ' writes by position.
-                objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", BradeTo.SteelTypes.PROF_TYPE_IPN)
+                objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeScalar, "GARSAVIKSteelType", IPROSteels.SteelTypes.PROF_TYPE_IPN)
                 objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "H", dblH)
                 objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "B", dblB)
                 objParamsComp.CreateNewParameter(IronCADCOMInterop.EyeParameterTypes.triParameterTypeLength, "LRib", dblB / 2)

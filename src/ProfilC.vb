@@ -6,12 +6,12 @@ Imports System.Runtime.InteropServices
 Public Class ProfilC
 
     ''' <summary>
-    ''' Attachments are removed before BradeTo is built, so it and the BOM writing see the shape
+    ''' Attachments are removed before IPROSteels is built, so it and the BOM writing see the shape
     ''' without them. The component upgrade runs last.
     ''' </summary>
     Public Sub Update(ByVal objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -22,7 +22,7 @@ Public Class ProfilC
     ''' </summary>
     Public Sub PreUpdate(ByVal objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -30,7 +30,7 @@ Public Class ProfilC
 
     Public Sub DblClick(objPart As Object, x As Long, Y As Long)
         Utils.removeJTAttach(objPart)
-        Dim classe As New BradeTo(objPart)
+        Dim classe As New IPROSteels(objPart)
         classe.setBOMInformations(objPart)
         Utils.UpdateOldestCompToNew(objPart)
         ' Editing opens only after the upgrade. x and Y are ignored.

@@ -20,7 +20,7 @@ Public Class ProfilHE
         ' remove JTAttach Path from Updated Part
         Utils.removeJTAttach(objShape)
 
-        Dim cSteel As New BradeTo(objShape)
+        Dim cSteel As New IPROSteels(objShape)
         cSteel.setBOMInformations(objShape)
         ' Move Oldest Comps to newest component
         Utils.UpdateOldestCompToNew(objShape)
@@ -33,7 +33,7 @@ Public Class ProfilHE
         ' remove JTAttach Path from Updated Part
         Utils.removeJTAttach(objShape)
 
-        Dim cSteel As New BradeTo(objShape)
+        Dim cSteel As New IPROSteels(objShape)
         cSteel.setBOMInformations(objShape)
         ' Move Oldest Comps to newest component
         Utils.UpdateOldestCompToNew(objShape)
@@ -46,7 +46,7 @@ Public Class ProfilHE
         ' remove JTAttach Path from Updated Part
         Utils.removeJTAttach(objPart)
 
-        Dim cSteel As New BradeTo(objPart)
+        Dim cSteel As New IPROSteels(objPart)
         cSteel.setBOMInformations(objPart)
         ' Move Oldest Comps to newest component
         Utils.UpdateOldestCompToNew(objPart)

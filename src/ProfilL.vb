@@ -6,12 +6,12 @@ Imports System.Runtime.InteropServices
 Public Class ProfilL
 
         ''' <summary>
-        ''' The same objShape goes to the BradeTo constructor and to setBOMInformations. This
+        ''' The same objShape goes to the IPROSteels constructor and to setBOMInformations. This
         ''' happens after its attachments are removed and before it is upgraded.
         ''' </summary>
         Public Sub Update(ByVal objShape As Object)
             Utils.removeJTAttach(objShape)
-            Dim classe As New BradeTo(objShape)
+            Dim classe As New IPROSteels(objShape)
             classe.setBOMInformations(objShape)
             Utils.UpdateOldestCompToNew(objShape)
             classe = Nothing
@@ -22,7 +22,7 @@ Public Class ProfilL
         ''' </summary>
         Public Sub PreUpdate(ByVal objShape As Object)
             Utils.removeJTAttach(objShape)
-            Dim classe As New BradeTo(objShape)
+            Dim classe As New IPROSteels(objShape)
             classe.setBOMInformations(objShape)
             Utils.UpdateOldestCompToNew(objShape)
             classe = Nothing
@@ -30,10 +30,10 @@ Public Class ProfilL
 
     Public Sub DblClick(objPart As Object, x As Long, Y As Long)
         Utils.removeJTAttach(objPart)
-        Dim classe As New BradeTo(objPart)
+        Dim classe As New IPROSteels(objPart)
         classe.setBOMInformations(objPart)
         Utils.UpdateOldestCompToNew(objPart)
-        ' x and Y never reach BradeTo, which always receives 0, 0.
+        ' x and Y never reach IPROSteels, which always receives 0, 0.
         classe.DblClick(objPart, 0, 0)
         classe = Nothing
     End Sub

@@ -11,7 +11,7 @@ Public Class ProfilOmega
         ''' </summary>
         Public Sub Update(ByVal objShape As Object)
             Utils.removeJTAttach(objShape)
-            Dim classe As New BradeTo(objShape)
+            Dim classe As New IPROSteels(objShape)
             classe.setBOMInformations(objShape)
             Utils.UpdateOldestCompToNew(objShape)
             classe = Nothing
@@ -22,7 +22,7 @@ Public Class ProfilOmega
         ''' </summary>
         Public Sub PreUpdate(ByVal objShape As Object)
             Utils.removeJTAttach(objShape)
-            Dim classe As New BradeTo(objShape)
+            Dim classe As New IPROSteels(objShape)
             classe.setBOMInformations(objShape)
             Utils.UpdateOldestCompToNew(objShape)
             classe = Nothing
@@ -30,7 +30,7 @@ Public Class ProfilOmega
 
     Public Sub DblClick(objPart As Object, x As Long, Y As Long)
         Utils.removeJTAttach(objPart)
-        Dim classe As New BradeTo(objPart)
+        Dim classe As New IPROSteels(objPart)
         classe.setBOMInformations(objPart)
         Utils.UpdateOldestCompToNew(objPart)
         ' The position arguments are dropped and 0, 0 is passed instead.

@@ -6,12 +6,12 @@ Imports System.Runtime.InteropServices
 Public Class ProfilQuadCavo
 
     ''' <summary>
-    ''' Attachments are stripped first, so BradeTo is built and the BOM is written on the shape
+    ''' Attachments are stripped first, so IPROSteels is built and the BOM is written on the shape
     ''' without them. The component upgrade follows the BOM write.
     ''' </summary>
     Public Sub Update(ByVal objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -22,7 +22,7 @@ Public Class ProfilQuadCavo
     ''' </summary>
     Public Sub PreUpdate(ByVal objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -30,7 +30,7 @@ Public Class ProfilQuadCavo
 
     Public Sub DblClick(objPart As Object, x As Long, Y As Long)
         Utils.removeJTAttach(objPart)
-        Dim classe As New BradeTo(objPart)
+        Dim classe As New IPROSteels(objPart)
         classe.setBOMInformations(objPart)
         Utils.UpdateOldestCompToNew(objPart)
         ' The click coordinates are replaced by 0, 0.

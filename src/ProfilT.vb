@@ -6,12 +6,12 @@ Imports System.Runtime.InteropServices
 Public Class ProfilT
 
     ''' <summary>
-    ''' Each call builds a fresh BradeTo from the shape after its attachments are removed. Nothing
+    ''' Each call builds a fresh IPROSteels from the shape after its attachments are removed. Nothing
     ''' is kept between calls.
     ''' </summary>
     Public Sub Update(ByVal objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -22,7 +22,7 @@ Public Class ProfilT
     ''' </summary>
     Public Sub PreUpdate(ByVal objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -30,7 +30,7 @@ Public Class ProfilT
 
     Public Sub DblClick(objPart As Object, x As Long, Y As Long)
         Utils.removeJTAttach(objPart)
-        Dim classe As New BradeTo(objPart)
+        Dim classe As New IPROSteels(objPart)
         classe.setBOMInformations(objPart)
         Utils.UpdateOldestCompToNew(objPart)
         ' This runs after the upgrade. x and Y are never read.

@@ -10,7 +10,7 @@ Public Class ProfilTArr
     ''' </summary>
     Public Sub Update(objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -21,7 +21,7 @@ Public Class ProfilTArr
     ''' </summary>
     Public Sub PreUpdate(objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -29,7 +29,7 @@ Public Class ProfilTArr
 
     Public Sub DblClick(objPart As Object, x As Long, Y As Long)
         Utils.removeJTAttach(objPart)
-        Dim classe As New BradeTo(objPart)
+        Dim classe As New IPROSteels(objPart)
         classe.setBOMInformations(objPart)
         Utils.UpdateOldestCompToNew(objPart)
         ' Editing follows the BOM write and the upgrade. The click position is replaced by 0, 0.

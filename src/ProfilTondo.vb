@@ -6,12 +6,12 @@ Imports System.Runtime.InteropServices
 Public Class ProfilTondo
 
     ''' <summary>
-    ''' Removal precedes construction, so BradeTo is built from the shape without the old
+    ''' Removal precedes construction, so IPROSteels is built from the shape without the old
     ''' attachments. BOM data is written before the component upgrade.
     ''' </summary>
     Public Sub Update(ByVal objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -22,7 +22,7 @@ Public Class ProfilTondo
     ''' </summary>
     Public Sub PreUpdate(ByVal objShape As Object)
         Utils.removeJTAttach(objShape)
-        Dim classe As New BradeTo(objShape)
+        Dim classe As New IPROSteels(objShape)
         classe.setBOMInformations(objShape)
         Utils.UpdateOldestCompToNew(objShape)
         classe = Nothing
@@ -30,10 +30,10 @@ Public Class ProfilTondo
 
     Public Sub DblClick(objPart As Object, x As Long, Y As Long)
         Utils.removeJTAttach(objPart)
-        Dim classe As New BradeTo(objPart)
+        Dim classe As New IPROSteels(objPart)
         classe.setBOMInformations(objPart)
         Utils.UpdateOldestCompToNew(objPart)
-        ' x and Y are ignored, and BradeTo.DblClick gets 0, 0 every time.
+        ' x and Y are ignored, and IPROSteels.DblClick gets 0, 0 every time.
         classe.DblClick(objPart, 0, 0)
         classe = Nothing
     End Sub

@@ -11,11 +11,11 @@ Imports System.Runtime.InteropServices
 <Guid("AE6937AA-F8E1-46AB-805B-B0C996A26F40"), ClassInterface(ClassInterfaceType.None), ProgId("Profilati.ProfilU")> Public Class ProfilU
 
        Public Sub Update(ByVal objShape As Object)
-           ' Old attachments are removed before the BradeTo wrapper is built, so the wrapper and
+           ' Old attachments are removed before the IPROSteels wrapper is built, so the wrapper and
            ' the BOM fill work on the shape without them.
            Utils.removeJTAttach(objShape)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objShape)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objShape)
            'set BOM infos
            oSteel.setBOMInformations(objShape)
            'Moving symbol aspects to latest symbol version
@@ -30,8 +30,8 @@ Imports System.Runtime.InteropServices
        ''' </summary>
        Public Sub PreUpdate(ByVal objShape As Object)
            Utils.removeJTAttach(objShape)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objShape)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objShape)
            'set BOM infos
            oSteel.setBOMInformations(objShape)
            'Moving symbol aspects to latest symbol version
@@ -42,8 +42,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub DblClick(ByVal objPart As Object, ByVal x As Long, ByVal Y As Long)
            Utils.removeJTAttach(objPart)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objPart)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objPart)
            'set BOM infos
            oSteel.setBOMInformations(objPart)
            'Moving symbol aspects to latest symbol version
@@ -63,8 +63,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub Update(ByVal objShape As Object)
            Utils.removeJTAttach(objShape)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objShape)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objShape)
            'set BOM infos
            oSteel.setBOMInformations(objShape)
            'Moving symbol aspects to latest symbol version
@@ -74,8 +74,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub PreUpdate(ByVal objShape As Object)
            Utils.removeJTAttach(objShape)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objShape)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objShape)
            'set BOM infos
            oSteel.setBOMInformations(objShape)
            'Moving symbol aspects to latest symbol version
@@ -85,8 +85,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub DblClick(ByVal objPart As Object, ByVal x As Long, ByVal Y As Long)
            Utils.removeJTAttach(objPart)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objPart)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objPart)
            'set BOM infos
            oSteel.setBOMInformations(objPart)
            'Moving symbol aspects to latest symbol version
@@ -105,8 +105,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub Update(ByVal objShape As Object)
            Utils.removeJTAttach(objShape)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objShape)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objShape)
            'set BOM infos
            oSteel.setBOMInformations(objShape)
            'Moving symbol aspects to latest symbol version
@@ -117,8 +117,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub PreUpdate(ByVal objShape As Object)
            Utils.removeJTAttach(objShape)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objShape)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objShape)
            'set BOM infos
            oSteel.setBOMInformations(objShape)
            'Moving symbol aspects to latest symbol version
@@ -130,8 +130,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub DblClick(ByVal objPart As Object, ByVal x As Long, ByVal Y As Long)
            Utils.removeJTAttach(objPart)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objPart)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objPart)
            'set BOM infos
            oSteel.setBOMInformations(objPart)
            'Moving symbol aspects to latest symbol version
@@ -151,8 +151,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub Update(ByVal objShape As Object)
            Utils.removeJTAttach(objShape)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objShape)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objShape)
            'set BOM infos
            oSteel.setBOMInformations(objShape)
            'Moving symbol aspects to latest symbol version
@@ -163,8 +163,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub PreUpdate(ByVal objShape As Object)
            Utils.removeJTAttach(objShape)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objShape)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objShape)
            'set BOM infos
            oSteel.setBOMInformations(objShape)
            'Moving symbol aspects to latest symbol version
@@ -174,8 +174,8 @@ Imports System.Runtime.InteropServices
 
        Public Sub DblClick(ByVal objPart As Object, ByVal x As Long, ByVal Y As Long)
            Utils.removeJTAttach(objPart)
-           Dim oSteel As BradeTo.BradeTo
-           oSteel = New BradeTo.BradeTo(objPart)
+           Dim oSteel As IPROSteels
+           oSteel = New IPROSteels(objPart)
            'set BOM infos
            oSteel.setBOMInformations(objPart)
            'Moving symbol aspects to latest symbol version
@@ -186,72 +186,3 @@ Imports System.Runtime.InteropServices
 
    End Class
 
-
-   'In questa classe sono contenuti i valori per popolare i combo per la selezione dei vari tipi
-   Public Class NormativeData
-       Private m_strName As String
-       Private m_strFile As String
-       Private m_strDescr As String
-
-       Private m_strMatFile As String
-
-       Public Sub New(ByVal strName As String, ByVal strFile As String, ByVal strDescr As String, _
-                       ByVal strMathfile As String)
-
-           ' Every argument is trimmed, so a Nothing argument throws a NullReferenceException
-           ' here.
-           m_strName = strName.Trim
-           m_strFile = strFile.Trim
-           m_strDescr = strDescr.Trim
-           m_strMatFile = strMathfile.Trim
-
-       End Sub
-
-       Public Property Name() As String
-           Get
-               Return m_strName
-           End Get
-           Set(ByVal value As String)
-               ' The setters store values untrimmed, unlike the constructor, so surrounding
-               ' spaces set later are kept.
-               m_strName = value
-           End Set
-       End Property
-
-       Public Property Description() As String
-           Get
-               Return m_strDescr
-           End Get
-           Set(ByVal value As String)
-               m_strDescr = value
-           End Set
-       End Property
-
-       Public Property FileDim() As String
-           Get
-               Return m_strFile
-           End Get
-           Set(ByVal value As String)
-               m_strFile = value
-           End Set
-       End Property
-
-       Public Property FileMat() As String
-           Get
-               Return m_strMatFile
-           End Get
-           Set(ByVal value As String)
-               m_strMatFile = value
-           End Set
-       End Property
-
-       ''' <summary>
-       ''' A combo with no display member shows ToString, so the list entry shows only Name, not
-       ''' the files or description.
-       ''' </summary>
-       Public Overrides Function ToString() As String
-           Return m_strName
-       End Function
-
-
-   End Class

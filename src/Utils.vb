@@ -1695,4 +1695,97 @@ Module Utils
         OrgPoint.Z = OrgPoint.Z + dblDz
 
     End Sub
+
+    ''' <summary>
+    ''' Undoes SetLockPosition: unlocks the position and rotation values of the shape.
+    ''' </summary>
+    Public Sub UnlockPosition(ByVal shape As Object)
+        ClearShapeExpressionPosition(shape)
+    End Sub
+
+    ''' <summary>
+    ''' Puts the position component's mirror back to 0, so a following mirror starts from an unmirrored shape.
+    ''' </summary>
+    Public Sub ClearMirroredState(ByVal shape As Object)
+        shape.Components(EyeShapeComponentTypes.triPosition).Item(1).Variable(EyePositionAndAnchorComponentVariables.triMirror).Value = 0
+    End Sub
+
+    ''' <summary>
+    ''' The library folder (registry value IPROLibraryDir), ending in a separator.
+    ''' </summary>
+    Public Function GetLibraryFolder() As String
+        Return GetLibrarySubFolder("", "")
+    End Function
+
+    Public Function GetStairsLateralFolder() As String
+        Return GetLibrarySubFolder("IPROSteelLateralDir", "SteelStairs\Laterals\")
+    End Function
+
+    Public Function GetStairsStepsFolder() As String
+        Return GetLibrarySubFolder("IPROSteelStepDir", "SteelStairs\Steps\")
+    End Function
+
+    Public Function GetStairsLandingFolder() As String
+        Return GetLibrarySubFolder("IPROSteelLandingDir", "SteelStairs\Landings\")
+    End Function
+
+    Public Function GetStairsAssRailingsFolder() As String
+        Return GetLibrarySubFolder("IPROSteelAssRailingDir", "SteelStairs\AssRailings\")
+    End Function
+
+    Public Function GetStairsRailingsFolder() As String
+        Return GetLibrarySubFolder("IPROSteelRailingDir", "SteelStairs\Railings\")
+    End Function
+
+    Public Function GetStairsInterRailFolder() As String
+        Return GetLibrarySubFolder("IPROSteelInterRailsDir", "SteelStairs\IntermediateRails\")
+    End Function
+
+    Public Function GetStairsHandrailFolder() As String
+        Return GetLibrarySubFolder("IPROSteelHandrailDir", "SteelStairs\Handrails\")
+    End Function
+
+    Public Function GetStairsKickStripFolder() As String
+        Return GetLibrarySubFolder("IPROSteelKickStripDir", "SteelStairs\KickStrips\")
+    End Function
+
+    Public Function GetSteelCapLibFolder() As String
+        Return GetLibrarySubFolder("", "SteelCaps\")
+    End Function
+
+    Public Function GetSteelRibLibFolder() As String
+        Return GetLibrarySubFolder("", "SteelRibs\")
+    End Function
+
+    ''' <summary>
+    ''' Reads a folder as dlgSteelStairsDir writes it: the value strValueName of the application key, else the
+    ''' library folder (IPROLibraryDir) followed by strSubFolder. The result ends in a separator.
+    ''' </summary>
+    Private Function GetLibrarySubFolder(ByVal strValueName As String, ByVal strSubFolder As String) As String
+        Dim strFolder As String = ""
+        Dim appKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\\Prirevo\\IronPROXT\\")
+        If appKey IsNot Nothing Then
+            If strValueName <> "" Then strFolder = CStr(appKey.GetValue(strValueName))
+            If strFolder = "" Then
+                strFolder = CStr(appKey.GetValue("IPROLibraryDir"))
+                If strFolder <> "" AndAlso Not strFolder.EndsWith("\") Then strFolder &= "\"
+                strFolder &= strSubFolder
+            End If
+            appKey.Close()
+        End If
+        If strFolder <> "" AndAlso Not strFolder.EndsWith("\") Then strFolder &= "\"
+        Return strFolder
+    End Function
+
+    Public Function isIPROTubeSteel(ByVal objShape As Object) As Boolean
+        Return GetSteelType(objShape) = 7
+    End Function
+
+    Public Function findTShapeInChildren(ByVal pChildShapes As Object, ByVal lID As Long) As Object
+        Return findTShapeInScene(pChildShapes, lID)
+    End Function
+
+    Public Function XFormShapeToTreeShape(ByVal pShape As Object) As Object
+        Return XFormShapeToTreeShape(pShape.application.activepage.shape.childshapes, pShape)
+    End Function
 End Module

@@ -1,24 +1,5 @@
 Imports System.Windows.Forms
 Imports interop
-''' <summary>
-''' Wraps a raw window handle so it can be passed where Windows Forms expects an IWin32Window.
-''' </summary>
-Public Class Win32HWNDWrapper
-    Implements IWin32Window
-
-    Private _hwnd As IntPtr
-
-    Public ReadOnly Property Handle() As IntPtr Implements IWin32Window.Handle
-        Get
-            Return _hwnd
-        End Get
-    End Property
-
-    Public Sub New(ByVal Handle As IntPtr)
-        _hwnd = Handle
-    End Sub
-End Class
-
 Public Class dlgCutBySteels
     Private cIPROTrimSteel As IPROTrim 'CLASSE PER IL TRIM DEL PROFILATO
     Private bSteelToCutAccepted As Boolean

@@ -60,9 +60,9 @@ Partial Public Class dlgSteels
 
     Public WriteOnly Property ComponentToEdit() As Object
         Set(ByVal value As Object)
-            ' CType throws InvalidCastException when the value is not a BradeTo; Nothing is
+            ' CType throws InvalidCastException when the value is not an IPROSteels; Nothing is
             ' accepted and clears the component to edit.
-            m_cCompToEdit = CType(value, BradeTo)
+            m_cCompToEdit = CType(value, IPROSteels)
         End Set
     End Property
 

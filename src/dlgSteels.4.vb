@@ -7,10 +7,8 @@ Imports interop.IMsoft
 Partial Public Class dlgSteels
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function apiSetFocus Lib "user32" Alias "SetFocus" (ByVal hWnd As Integer) As Integer
-    Private Declare Function apiPostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As String) As Integer
 
-    Private Sub ComboCustomValues_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboCustomValues.TextChanged
+    Private Sub ComboCustomValues_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboCustomValues.TextChanged, ComboCustomValues.SelectedIndexChanged
         ' During init, filling the combo text must not write back into a grid cell.
         If m_bOnInit Then Exit Sub
         Dim oCell As DataGridViewCell
@@ -119,9 +117,13 @@ Partial Public Class dlgSteels
 
         ' The shape part is late-bound. Its application window gets focus before the key message
         ' is posted to it.
-        lngRes = m_objShapePart.application.HWND
-        apiSetFocus(lngRes)
-        apiPostMessage(lngRes, WM_KEYDOWN, 121, vbNullString)
+        Try
+            lngRes = m_objShapePart.application.HWND
+            apiSetFocus(lngRes)
+            apiPostMessage(lngRes, WM_KEYDOWN, 121, vbNullString)
+        Catch ex As Exception
+
+        End Try
     End Sub
 
 
@@ -575,6 +577,254 @@ ErrorHandler:
         Catch ex As Exception
 
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Writes the keys getSettings reads, and the dialog position Load reads.
+    ''' </summary>
+    Private Sub saveSettings()
+        SaveSetting("IronPROXT-Steels", "Steels", "Norme", ComboNorma.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "ComponentAct", m_iIDComponent)
+        SaveSetting("IronPROXT-Steels", "Steels", "IDNormative", ComboNormative.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "IDMeasure", ComboMeasure.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "IDMaterial", ComboMaterial.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "AddPrefix", CInt(TogglePNPrefix.Checked))
+        SaveSetting("IronPROXT-Steels", "Steels", "AddToBOM", CInt(ToggleBOM.Checked))
+        SaveSetting("IronPROXT-Steels", "Steels", "PNMode", ComboPNMode.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "PNPrefix", txtBOMPrefix.Text)
+        SaveSetting("IronPROXT-Steels", "Steels", "AddUserNamePrefix", CInt(ToggleUserNamePrefix.Checked))
+        SaveSetting("IronPROXT-Steels", "Steels", "UserNamePrefix", txtUserNamePrefix.Text)
+        SaveSetting("IronPROXT-Steels", "Steels", "IDThickness", ComboThickness.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "Length", txtLength.Text.Replace(",", "."))
+        SaveSetting("IronPROXT-Steels", "Steels", "Decimals", ComboRound.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "StartTaperOn", CInt(ToggleStartSection.Checked))
+        SaveSetting("IronPROXT-Steels", "Steels", "EndTaperOn", CInt(ToggleEndSection.Checked))
+        SaveSetting("IronPROXT-Steels", "Steels", "IDStartTaperOrient", ComboOrientStart.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "IDEndTaperOrient", ComboOrientEnd.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "StartTaperAngle", txtAngleStart.Text.Replace(",", "."))
+        SaveSetting("IronPROXT-Steels", "Steels", "EndTaperAngle", txtAngleEnd.Text.Replace(",", "."))
+        SaveSetting("IronPROXT-Steels", "Steels", "CreateJTAttach", CInt(ToggleCreateJTAttach.Checked))
+        SaveSetting("IronPROXT-Steels", "Steels", "PartNameMode", ComboPartName.SelectedIndex)
+        SaveSetting("IronPROXT-Steels", "Steels", "CutTollerance", txtCutToll.Text.Replace(",", "."))
+        SaveSetting("IronPROXT-Steels", "Steels", "PlaceAlongWire", CInt(TogglePlaceAlongWire.Checked))
+        SaveSetting("IronPROXT-Steels", "Dialog", "Top", Me.Top)
+        SaveSetting("IronPROXT-Steels", "Dialog", "Left", Me.Left)
+    End Sub
+
+    ''' <summary>
+    ''' The picture of steel type iIndex + 1, the one its OptS button shows.
+    ''' </summary>
+    Private Function getSteelImage(ByVal iIndex As Integer) As Image
+        Select Case iIndex
+            Case 0 : Return My.Resources.profilati_01
+            Case 1 : Return My.Resources.profilati_02
+            Case 2 : Return My.Resources.profilati_03
+            Case 3 : Return My.Resources.profilati_04
+            Case 4 : Return My.Resources.profilati_05
+            Case 5 : Return My.Resources.profilati_06
+            Case 6 : Return My.Resources.profilati_07
+            Case 7 : Return My.Resources.profilati_008
+            Case 8 : Return My.Resources.profilati_009
+            Case 9 : Return My.Resources.profilati_010
+            Case 10 : Return My.Resources.profilati_011
+            Case 11 : Return My.Resources.profilati_012
+            Case 12 : Return My.Resources.profilati_013
+            Case 13 : Return My.Resources.profilati_014
+            Case 14 : Return My.Resources.profilati_015
+            Case 15 : Return My.Resources.profilati_016
+            Case 16 : Return My.Resources.profilati_017
+            Case 17 : Return My.Resources.profilati_018
+            Case Else : Return My.Resources.profilati_019
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The steel's end tapers into the ends popup: a section is on when its angle is not 0.
+    ''' </summary>
+    Private Sub getTaperSettings()
+        ToggleStartSection.Checked = (m_cCompToEdit.StartTaperAngle <> 0)
+        txtAngleStart.Text = m_cCompToEdit.StartTaperAngle.ToString.Replace(",", ".")
+        ComboOrientStart.SelectedIndex = m_cCompToEdit.StartTaperOrientation
+        ToggleEndSection.Checked = (m_cCompToEdit.EndTaperAngle <> 0)
+        txtAngleEnd.Text = m_cCompToEdit.EndTaperAngle.ToString.Replace(",", ".")
+        ComboOrientEnd.SelectedIndex = m_cCompToEdit.EndTaperOrientation
+    End Sub
+
+    ''' <summary>
+    ''' The steel into the controls. A measure or thickness the library no longer lists is marked
+    ''' with its "not found" label.
+    ''' </summary>
+    Private Sub updateDialog()
+        Try
+            With m_cCompToEdit
+                m_iIDComponent = .IDTypeComponent
+                dropBtnSteel.Appearance.Image = getSteelImage(m_iIDComponent - 1)
+                dropBtnSteel.Tag = CStr(m_iIDComponent)
+                ' A user standard has no library folder and is found by its name.
+                Dim iIdx As Integer = .IDNormativa
+                If Utils.GetLibraryDataFolder(.IDNormativa) = "" Then iIdx = ComboNorma.FindStringExact(.UserNormative)
+                If ComboNorma.SelectedIndex <> iIdx Then
+                    ComboNorma.SelectedIndex = iIdx
+                Else
+                    populateComboNormative()
+                End If
+                For i As Integer = 0 To ComboNormative.Items.Count - 1
+                    If CType(ComboNormative.Items(i), NormativeData).FileDim = .FileData Then ComboNormative.SelectedIndex = i
+                Next
+
+                iIdx = ComboMeasure.FindStringExact(.Code)
+                If iIdx >= 0 Then
+                    ComboMeasure.SelectedIndex = iIdx
+                Else
+                    lblCodeNotFound.Visible = True
+                    ErrorProvider.SetError(ComboMeasure, lblCodeNotFound.Text)
+                End If
+                If ComboThickness.Items.Count > 0 Then
+                    iIdx = -1
+                    For i As Integer = 0 To ComboThickness.Items.Count - 1
+                        If Val(ComboThickness.Items(i).ToString) = .Thickness Then iIdx = i
+                    Next
+                    If iIdx >= 0 Then
+                        ComboThickness.SelectedIndex = iIdx
+                    Else
+                        lblThicknessNotFound.Visible = True
+                        ErrorProvider.SetError(ComboThickness, lblThicknessNotFound.Text)
+                    End If
+                End If
+                iIdx = ComboMaterial.FindStringExact(.Material)
+                If iIdx >= 0 Then ComboMaterial.SelectedIndex = iIdx
+
+                If .NumOfDecimalInLen >= 0 And .NumOfDecimalInLen < ComboRound.Items.Count Then ComboRound.SelectedIndex = .NumOfDecimalInLen
+                If ComboRound.SelectedIndex >= 0 Then
+                    txtLength.Text = Math.Round(.Length, ComboRound.SelectedIndex).ToString.Replace(",", ".")
+                Else
+                    txtLength.Text = .Length.ToString.Replace(",", ".")
+                End If
+
+                ToggleCreateJTAttach.Checked = .CreateConnectors
+                ToggleCutStart.Checked = .CreateStartCut
+                ToggleCutEnd.Checked = .CreateEndCut
+                txtCutToll.Text = .CutTollerance.ToString.Replace(",", ".")
+
+                ToggleBOM.Checked = .AddToBOM
+                ' The restricted form keeps the part number mode Load forced.
+                If Not m_bLicenseExpired Then ComboPNMode.SelectedIndex = .PartNumberAuto
+                txtPN.Text = .PartNumber
+                txtDescr.Text = .Description
+                TogglePNPrefix.Checked = .AddPrefixTOPartNumber
+                txtBOMPrefix.Text = .PrefixPartNumber
+                ComboPartName.SelectedIndex = .PartNameMode
+                ToggleUserNamePrefix.Checked = .AddPrefixTOUserName
+                txtUserNamePrefix.Text = .PrefixUserName
+
+                ' The part's custom properties fill the grid from the top; it grows by five rows
+                ' when they do not fit.
+                GridCustom.Rows.Clear()
+                GridCustom.Rows.Add(25)
+                Dim tCustoms() As tCustomData = .CustomData
+                If Not tCustoms Is Nothing Then
+                    Dim iRow As Integer = 0
+                    For i As Integer = 0 To tCustoms.Length - 1
+                        If tCustoms(i).strTitle <> "" Then
+                            If iRow >= GridCustom.RowCount - 1 Then GridCustom.Rows.Add(5)
+                            GridCustom.Rows(iRow).Cells(0).Value = tCustoms(i).strTitle
+                            GridCustom.Rows(iRow).Cells(1).Value = tCustoms(i).strValue
+                            iRow += 1
+                        End If
+                    Next
+                End If
+            End With
+            getTaperSettings()
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The controls into the steel, then its geometry: Create makes the part on the first update of
+    ''' a new steel and attaches it to the steel it was dropped on; later updates, and an edit,
+    ''' rebuild the part in place. A length that is not above 0 is refused and marked on the box.
+    ''' </summary>
+    Private Sub updateComponent()
+        Dim dLength As Double = Val(txtLength.Text.Replace(",", "."))
+        If dLength <= 0 Then
+            ErrorProvider.SetError(txtLength, lblLen.Text & " > 0")
+            Exit Sub
+        End If
+        ErrorProvider.SetError(txtLength, "")
+
+        If m_cCompToEdit Is Nothing Then m_cCompToEdit = New IPROSteels
+        With m_cCompToEdit
+            .IDTypeComponent = m_iIDComponent
+            .IDNormativa = m_iIDNorma
+            .UserNormative = ComboNorma.Text
+            Dim cNormative As NormativeData = ComboNormative.SelectedItem
+            .FileData = cNormative.FileDim
+            .FileMaterial = cNormative.FileMat
+            .Normative = cNormative.Name
+            .NormativeDescription = cNormative.Description
+            .Code = ComboMeasure.Text
+            If ComboThickness.Items.Count > 0 Then
+                .Thickness = Val(ComboThickness.Text.Replace(",", "."))
+            Else
+                .Thickness = 0
+            End If
+            .Material = ComboMaterial.Text
+            .NumOfDecimalInLen = ComboRound.SelectedIndex
+            .Length = dLength
+
+            .StartTaperAngle = 0
+            .EndTaperAngle = 0
+            If ToggleStartSection.Checked Then .StartTaperAngle = Val(txtAngleStart.Text.Replace(",", "."))
+            If ToggleEndSection.Checked Then .EndTaperAngle = Val(txtAngleEnd.Text.Replace(",", "."))
+            .StartTaperOrientation = ComboOrientStart.SelectedIndex
+            .EndTaperOrientation = ComboOrientEnd.SelectedIndex
+
+            .CreateConnectors = ToggleCreateJTAttach.Checked
+            .CreateStartCut = ToggleCutStart.Checked
+            .CreateEndCut = ToggleCutEnd.Checked
+            .CutTollerance = Val(txtCutToll.Text.Replace(",", "."))
+
+            .AddToBOM = ToggleBOM.Checked
+            .PartNumberAuto = ComboPNMode.SelectedIndex
+            .PartNumber = txtPN.Text
+            .Description = txtDescr.Text
+            .AddPrefixTOPartNumber = TogglePNPrefix.Checked
+            .PrefixPartNumber = txtBOMPrefix.Text
+            .PartNameMode = ComboPartName.SelectedIndex
+            .AddPrefixTOUserName = ToggleUserNamePrefix.Checked
+            .PrefixUserName = txtUserNamePrefix.Text
+
+            ' Density and finish come from the standard's material file in the material folder.
+            Dim strMaterialFolder As String = Utils.GetMaterialFolder()
+            If Not strMaterialFolder.EndsWith("\") Then strMaterialFolder &= "\"
+            Dim strTexture As String = ""
+            .Density = DataUtils.GetMaterialDensity(strMaterialFolder & .FileMaterial, .Material, strTexture)
+            .Texture = strTexture
+
+            Dim tCustoms(GridCustom.Rows.Count - 1) As tCustomData
+            For i As Integer = 0 To GridCustom.Rows.Count - 1
+                tCustoms(i).strTitle = GridCustom.Rows(i).Cells(0).Value
+                tCustoms(i).strValue = GridCustom.Rows(i).Cells(1).Value
+            Next
+            .CustomData = tCustoms
+        End With
+
+        If m_objShapePart Is Nothing Then
+            m_objShapePart = m_cCompToEdit.Create(m_cPlacement)
+            If (m_cPlacement.AttachedToStart Or m_cPlacement.AttachedToEnd) And m_cCompToEdit.CreateConnectors Then
+                m_cCompToEdit.setConnectorPosition(m_cPlacement.TShapeOverDrop.instanceshape, m_objShapePart, m_cPlacement)
+            End If
+        Else
+            ' ComboEditMode's wider scopes (all steels of the type) are not joined here; this part
+            ' is rebuilt.
+            m_cCompToEdit.CreateInPart(m_objShapePart)
+        End If
+        m_cIZElement = m_cCompToEdit.IZElementPart
+
+        ' The automatic part-number modes fill these on the steel.
+        txtPN.Text = m_cCompToEdit.PartNumber
+        txtDescr.Text = m_cCompToEdit.Description
     End Sub
 
 #End Region

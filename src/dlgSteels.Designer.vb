@@ -482,7 +482,7 @@ Partial Class dlgSteels
         Me.TabPageBOM.Controls.Add(Me.ComboPNMode)
         Me.TabPageBOM.Controls.Add(Me.ToggleBOM)
         Me.TabPageBOM.Controls.Add(Me.TogglePNPrefix)
-        Me.ErrorProvider.SetIconAlignment(Me.TabPageBOM, CType(resources.GetObject("TabPageBOM.IconAlignment"), System.Windows.Forms.ErrorIconAlignment))
+        ' No error icon alignment for a tab page: Mono's ErrorProvider cannot put its icon in a TabControl.
         resources.ApplyResources(Me.TabPageBOM, "TabPageBOM")
         Me.TabPageBOM.Name = "TabPageBOM"
         '
@@ -580,7 +580,7 @@ Partial Class dlgSteels
         Me.TabPageCustom.Controls.Add(Me.ComboCustomTitles)
         Me.TabPageCustom.Controls.Add(Me.ComboCustomValues)
         Me.TabPageCustom.Controls.Add(Me.GridCustom)
-        Me.ErrorProvider.SetIconAlignment(Me.TabPageCustom, CType(resources.GetObject("TabPageCustom.IconAlignment"), System.Windows.Forms.ErrorIconAlignment))
+        ' No error icon alignment for a tab page: Mono's ErrorProvider cannot put its icon in a TabControl.
         resources.ApplyResources(Me.TabPageCustom, "TabPageCustom")
         Me.TabPageCustom.Name = "TabPageCustom"
         Me.TabPageCustom.UseVisualStyleBackColor = True

@@ -90,7 +90,7 @@ Partial Public Class dlgSteels
     Private m_objShapePart As Object
     Private m_cIZElement As IZElement
     Private m_bLicenseExpired As Boolean
-    Private m_cCompToEdit As BradeTo
+    Private m_cCompToEdit As IPROSteels
     ''' <summary>
     ''' Also typed as Object, so the same run-time binding applies to every call made on it.
     ''' </summary>
