@@ -30,6 +30,20 @@ Partial Public Class IPROSteels
         PROF_TYPE_U = 17
         PROF_TYPE_TUBOPEN = 18
         PROF_TYPE_UPE = 19
+        ' The names the library rib compares with the section type. A rib stands beside the web of the
+        ' I sections (IShape HE, IShapeRnd IPN with its rounded flange toes). UPN and L are refused: their
+        ' LRib is the whole flange B, so the rib's L (LRib + A/2) would run past it; so are the flat and
+        ' the round bar. The HE-B, HE-M and IPE series are no types of their own here (HE and IPN hold
+        ' them), so those names match no section.
+        IShape = PROF_TYPE_HE
+        IShapeRnd = PROF_TYPE_IPN
+        Trave_L = PROF_TYPE_L
+        UPN = PROF_TYPE_UPN
+        RubberFlat = PROF_TYPE_PIATTO
+        RaggioS = PROF_TYPE_TONDO
+        Trave_HE_B = 0
+        Trave_HE_M = 0
+        Trave_IPE = 0
     End Enum
 
 #End Region

@@ -3,7 +3,7 @@ Imports System.IO
 Imports interop.ICApiIronCAD
 Imports IronCADCOMInterop
 
-Partial Public Class BradeTotairs
+Partial Public Class IPROSteelStairs
 
 #Region "Posizionamento dei profilati laterali"
 	Public Function PlaceSteelLaterals() As Boolean
@@ -28,15 +28,15 @@ Partial Public Class BradeTotairs
 			' steel type changes. Otherwise the existing profiles are kept, re-measured below
 			' and re-placed.
 			If m_iIDPrevNorma <> m_iIDNorma Or m_iPrevSteelType <> m_iSteelType Then
-				If Not m_cGARSAVIKSteelLeft Is Nothing Then
-					Dim iz As IZElement = CType(m_cGARSAVIKSteelLeft.IZElementPart, IZElement)
+				If Not m_cIPROSteelLeft Is Nothing Then
+					Dim iz As IZElement = CType(m_cIPROSteelLeft.IZElementPart, IZElement)
 					iz.RemoveEx(False)
-					m_cGARSAVIKSteelLeft = Nothing
+					m_cIPROSteelLeft = Nothing
 				End If
-				If Not m_cGARSAVIKSteelRight Is Nothing Then
-					Dim iz As IZElement = CType(m_cGARSAVIKSteelRight.IZElementPart, IZElement)
+				If Not m_cIPROSteelRight Is Nothing Then
+					Dim iz As IZElement = CType(m_cIPROSteelRight.IZElementPart, IZElement)
 					iz.RemoveEx(False)
-					m_cGARSAVIKSteelRight = Nothing
+					m_cIPROSteelRight = Nothing
 				End If
 				RemoveLanding()
 			End If
@@ -45,15 +45,15 @@ Partial Public Class BradeTotairs
 			' re-measured yet. New profiles already take m_strMeasure in CreateSteelElement.
 			If m_strPreviousMeasure <> "" Then
 				If m_strPreviousMeasure <> m_strMeasure Then
-					If Not m_cGARSAVIKSteelRight Is Nothing Then
-						m_cGARSAVIKSteelRight.ChangeMeasure(m_cGARSAVIKSteelRight.ShapePart, m_strMeasure)
-						m_dblThicknessForScrew = m_cGARSAVIKSteelRight.ThicknessForStairs
+					If Not m_cIPROSteelRight Is Nothing Then
+						m_cIPROSteelRight.ChangeMeasure(m_cIPROSteelRight.ShapePart, m_strMeasure)
+						m_dblThicknessForScrew = m_cIPROSteelRight.ThicknessForStairs
 					End If
-					If Not m_cGARSAVIKSteelLeft Is Nothing Then
-						m_cGARSAVIKSteelLeft.ChangeMeasure(m_cGARSAVIKSteelLeft.ShapePart, m_strMeasure)
+					If Not m_cIPROSteelLeft Is Nothing Then
+						m_cIPROSteelLeft.ChangeMeasure(m_cIPROSteelLeft.ShapePart, m_strMeasure)
 						' When both sides exist, the left profile's value is the one kept for
 						' the screw thickness.
-						m_dblThicknessForScrew = m_cGARSAVIKSteelLeft.ThicknessForStairs
+						m_dblThicknessForScrew = m_cIPROSteelLeft.ThicknessForStairs
 					End If
 					If Not m_cLandingSteels Is Nothing Then
 						Dim nCount As Integer = m_cLandingSteels.Length - 1
@@ -61,7 +61,7 @@ Partial Public Class BradeTotairs
 						' does not stop the others.
 						For i As Integer = nCount To 0 Step -1
 							Try
-								Dim cLanding As BradeTo = m_cLandingSteels(i)
+								Dim cLanding As IPROSteels = m_cLandingSteels(i)
 								cLanding.ChangeMeasure(cLanding.ShapePart, m_strMeasure)
 							Catch ex As Exception
 							End Try
@@ -79,67 +79,67 @@ Partial Public Class BradeTotairs
 			' 0 places both sides, 1 only the right, 2 only the left. Any other value places
 			' nothing and leaves existing profiles in place.
 			If m_iPlacement = 0 Then
-				If m_cGARSAVIKSteelRight Is Nothing Then
-					m_cGARSAVIKSteelRight = CreateSteelElement(m_dblStairsRealLength)
+				If m_cIPROSteelRight Is Nothing Then
+					m_cIPROSteelRight = CreateSteelElement(m_dblStairsRealLength)
 				End If
 
-				GetSteelBoundingBox(CType(m_cGARSAVIKSteelRight.IZElementPart, IZElement), m_dSteelL, m_dSteelW, m_dSteelH)
+				GetSteelBoundingBox(CType(m_cIPROSteelRight.IZElementPart, IZElement), m_dSteelL, m_dSteelW, m_dSteelH)
 
-				Dim cTrimExtend As New GARSAVIKNewTrimExtend
+				Dim cTrimExtend As New IPRONewTrimExtend
 				'TRIM-EXTEND
-				cTrimExtend.RemoveEndCut(m_cGARSAVIKSteelRight.ShapePart, 1)
+				cTrimExtend.RemoveEndCut(m_cIPROSteelRight.ShapePart, 1)
 				'END TRIM-EXTEND
-				PlaceSteelLateralDX(m_cGARSAVIKSteelRight)
+				PlaceSteelLateralDX(m_cIPROSteelRight)
 
-				If m_cGARSAVIKSteelLeft Is Nothing Then
-					m_cGARSAVIKSteelLeft = CreateSteelElement(m_dblStairsRealLength)
+				If m_cIPROSteelLeft Is Nothing Then
+					m_cIPROSteelLeft = CreateSteelElement(m_dblStairsRealLength)
 				End If
 				'TRIM-EXTEND
-				cTrimExtend.RemoveEndCut(m_cGARSAVIKSteelLeft.ShapePart, 1)
+				cTrimExtend.RemoveEndCut(m_cIPROSteelLeft.ShapePart, 1)
 				'END TRIM-EXTEND
-				PlaceSteelLateralSX(m_cGARSAVIKSteelLeft)
+				PlaceSteelLateralSX(m_cIPROSteelLeft)
 
-				Dim iz As IZPart = CType(m_cGARSAVIKSteelRight.IZElementPart, IZPart)
+				Dim iz As IZPart = CType(m_cIPROSteelRight.IZElementPart, IZPart)
 				' Profiles are reused across calls, so the suffix check stops " (R)" and "
 				' (L)" from piling up in the BOM part number.
 				If Not iz.BOMPartNumber.EndsWith(" (R)") Then iz.BOMPartNumber = iz.BOMPartNumber & " (R)"
-				iz = CType(m_cGARSAVIKSteelLeft.IZElementPart, IZPart)
+				iz = CType(m_cIPROSteelLeft.IZElementPart, IZPart)
 				If Not iz.BOMPartNumber.EndsWith(" (L)") Then iz.BOMPartNumber = iz.BOMPartNumber & " (L)"
 			ElseIf m_iPlacement = 1 Then
-				If Not m_cGARSAVIKSteelLeft Is Nothing Then
-					Dim iz As IZElement = CType(m_cGARSAVIKSteelLeft.IZElementPart, IZElement)
+				If Not m_cIPROSteelLeft Is Nothing Then
+					Dim iz As IZElement = CType(m_cIPROSteelLeft.IZElementPart, IZElement)
 					iz.RemoveEx(False)
-					m_cGARSAVIKSteelLeft = Nothing
+					m_cIPROSteelLeft = Nothing
 				End If
-				If m_cGARSAVIKSteelRight Is Nothing Then
-					m_cGARSAVIKSteelRight = CreateSteelElement(m_dblStairsRealLength)
+				If m_cIPROSteelRight Is Nothing Then
+					m_cIPROSteelRight = CreateSteelElement(m_dblStairsRealLength)
 				End If
-				Dim cTrimExtend As New GARSAVIKNewTrimExtend
+				Dim cTrimExtend As New IPRONewTrimExtend
 				'TRIM-EXTEND
-				cTrimExtend.RemoveEndCut(m_cGARSAVIKSteelRight.ShapePart, 1)
+				cTrimExtend.RemoveEndCut(m_cIPROSteelRight.ShapePart, 1)
 				'END TRIM-EXTEND
 
-				GetSteelBoundingBox(CType(m_cGARSAVIKSteelRight.IZElementPart, IZElement), m_dSteelL, m_dSteelW, m_dSteelH)
+				GetSteelBoundingBox(CType(m_cIPROSteelRight.IZElementPart, IZElement), m_dSteelL, m_dSteelW, m_dSteelH)
 
-				PlaceSteelLateralDX(m_cGARSAVIKSteelRight)
+				PlaceSteelLateralDX(m_cIPROSteelRight)
 			ElseIf m_iPlacement = 2 Then
-				If Not m_cGARSAVIKSteelRight Is Nothing Then
-					Dim iz As IZElement = CType(m_cGARSAVIKSteelRight.IZElementPart, IZElement)
+				If Not m_cIPROSteelRight Is Nothing Then
+					Dim iz As IZElement = CType(m_cIPROSteelRight.IZElementPart, IZElement)
 					iz.RemoveEx(False)
-					m_cGARSAVIKSteelRight = Nothing
+					m_cIPROSteelRight = Nothing
 				End If
-				If m_cGARSAVIKSteelLeft Is Nothing Then
-					m_cGARSAVIKSteelLeft = CreateSteelElement(m_dblStairsRealLength)
+				If m_cIPROSteelLeft Is Nothing Then
+					m_cIPROSteelLeft = CreateSteelElement(m_dblStairsRealLength)
 				End If
 
-				Dim cTrimExtend As New GARSAVIKNewTrimExtend
+				Dim cTrimExtend As New IPRONewTrimExtend
 				'TRIM-EXTEND
-				cTrimExtend.RemoveEndCut(m_cGARSAVIKSteelLeft.ShapePart, 1)
+				cTrimExtend.RemoveEndCut(m_cIPROSteelLeft.ShapePart, 1)
 				'END TRIM-EXTEND
 
-				GetSteelBoundingBox(CType(m_cGARSAVIKSteelLeft.IZElementPart, IZElement), m_dSteelL, m_dSteelW, m_dSteelH)
+				GetSteelBoundingBox(CType(m_cIPROSteelLeft.IZElementPart, IZElement), m_dSteelL, m_dSteelW, m_dSteelH)
 
-				PlaceSteelLateralSX(m_cGARSAVIKSteelLeft)
+				PlaceSteelLateralSX(m_cIPROSteelLeft)
 			End If
 
 			' The length is pushed only when it changed, because newly created profiles
@@ -147,8 +147,8 @@ Partial Public Class BradeTotairs
 			If m_dblPreviousLenght = m_dblStairsRealLength Then
 
 			Else
-				If Not m_cGARSAVIKSteelRight Is Nothing Then m_cGARSAVIKSteelRight.SetSteelLength(m_cGARSAVIKSteelRight.ShapePart, m_dblStairsRealLength)
-				If Not m_cGARSAVIKSteelLeft Is Nothing Then m_cGARSAVIKSteelLeft.SetSteelLength(m_cGARSAVIKSteelLeft.ShapePart, m_dblStairsRealLength)
+				If Not m_cIPROSteelRight Is Nothing Then m_cIPROSteelRight.SetSteelLength(m_cIPROSteelRight.ShapePart, m_dblStairsRealLength)
+				If Not m_cIPROSteelLeft Is Nothing Then m_cIPROSteelLeft.SetSteelLength(m_cIPROSteelLeft.ShapePart, m_dblStairsRealLength)
 				m_dblPreviousLenght = m_dblStairsRealLength
 			End If
 
@@ -168,15 +168,15 @@ Partial Public Class BradeTotairs
 	Public Function PlaceLibraryLaterals() As Boolean
 		Try
 			m_dblStairsRealLength = Math.Sqrt(m_dblStairsLength * m_dblStairsLength + m_dblStairsHeight * m_dblStairsHeight)
-			If Not m_cGARSAVIKSteelLeft Is Nothing Then
-				Dim iz As IZElement = CType(m_cGARSAVIKSteelLeft.IZElementPart, IZElement)
+			If Not m_cIPROSteelLeft Is Nothing Then
+				Dim iz As IZElement = CType(m_cIPROSteelLeft.IZElementPart, IZElement)
 				iz.RemoveEx(False)
-				m_cGARSAVIKSteelLeft = Nothing
+				m_cIPROSteelLeft = Nothing
 			End If
-			If Not m_cGARSAVIKSteelRight Is Nothing Then
-				Dim iz As IZElement = CType(m_cGARSAVIKSteelRight.IZElementPart, IZElement)
+			If Not m_cIPROSteelRight Is Nothing Then
+				Dim iz As IZElement = CType(m_cIPROSteelRight.IZElementPart, IZElement)
 				iz.RemoveEx(False)
-				m_cGARSAVIKSteelRight = Nothing
+				m_cIPROSteelRight = Nothing
 			End If
 
 			' Library parts are replaced only when the chosen model differs from the last one
@@ -270,7 +270,7 @@ Partial Public Class BradeTotairs
 		cIZPlaceStep.SetPositionTransform(m_cIZMtrxPart)
 
 		If Not m_bFrontLateralModel Then
-			Dim iUnits As New GARSAVIKUnits(m_cIZSceneDoc)
+			Dim iUnits As New IPROUnits(m_cIZSceneDoc)
 			' The right stringer sits at the stair width minus its own width, for example 1000
 			' - 80 = 920. With position 1 it sits at the full width instead.
 			Dim dblLateralWidth As Double = m_dblStairsWidth - m_dblLateralWidth
@@ -278,10 +278,10 @@ Partial Public Class BradeTotairs
 
 			' Values are given in page units and must be converted to system length units
 			' before they reach the API.
-			Dim dX1 As Double = iUnits.ConvertUnits(Nothing, dblLateralWidth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+			Dim dX1 As Double = iUnits.ConvertUnits(Nothing, dblLateralWidth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 			' Raising by half the stringer height puts the bottom edge on the base line before
 			' tilting.
-			Dim dY1 As Double = iUnits.ConvertUnits(Nothing, m_dblLateralHeight / 2.0#, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+			Dim dY1 As Double = iUnits.ConvertUnits(Nothing, m_dblLateralHeight / 2.0#, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
 			Dim iMathPoint As New ZMathPoint
 			iMathPoint.X = dX1
@@ -309,11 +309,11 @@ Partial Public Class BradeTotairs
 			Dim cIZMathMtrxRotat As IZMathMatrix = cIZUtils.CreateRotationMathMatrixAboutAxis((90 - m_dblStairsAngle) * Math.PI / 180.0#, iMathPoint, iVect)
 			cIZPlaceStep.ApplyTransform(cIZMathMtrxRotat)
 		Else
-			Dim iUnits As New GARSAVIKUnits(m_cIZSceneDoc)
+			Dim iUnits As New IPROUnits(m_cIZSceneDoc)
 			Dim dblLateralWidth As Double = m_dblStairsWidth - m_dblLateralWidth
 			If m_iPosition = 1 Then dblLateralWidth = m_dblStairsWidth
 
-			Dim dX1 As Double = iUnits.ConvertUnits(Nothing, dblLateralWidth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+			Dim dX1 As Double = iUnits.ConvertUnits(Nothing, dblLateralWidth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
 			Dim iMathPoint As New ZMathPoint
 			iMathPoint.X = dX1
@@ -343,9 +343,9 @@ Partial Public Class BradeTotairs
 		cIZPlaceStep.SetPositionTransform(m_cIZMtrxPart)
 
 		If Not m_bFrontLateralModel Then
-			Dim iUnits As New GARSAVIKUnits(m_cIZSceneDoc)
-			Dim dY1 As Double = iUnits.ConvertUnits(Nothing, m_dblLateralHeight / 2.0#, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-			Dim dblWidth As Double = iUnits.ConvertUnits(Nothing, m_dblLateralWidth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+			Dim iUnits As New IPROUnits(m_cIZSceneDoc)
+			Dim dY1 As Double = iUnits.ConvertUnits(Nothing, m_dblLateralHeight / 2.0#, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+			Dim dblWidth As Double = iUnits.ConvertUnits(Nothing, m_dblLateralWidth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 			Dim dX1 As Double = dblWidth
 			If m_iPosition = 1 Then dX1 = 0
 
@@ -375,8 +375,8 @@ Partial Public Class BradeTotairs
 			Dim oShapeElement As Object = Utils.XformIZElementToTShape(m_objPage, cIZelement)
 			oShapeElement.instanceshape.mirror(1)
 		Else
-			Dim iUnits As New GARSAVIKUnits(m_cIZSceneDoc)
-			Dim dblLateralWidth As Double = iUnits.ConvertUnits(Nothing, m_dblLateralWidth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+			Dim iUnits As New IPROUnits(m_cIZSceneDoc)
+			Dim dblLateralWidth As Double = iUnits.ConvertUnits(Nothing, m_dblLateralWidth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 			Dim dX1 As Double = dblLateralWidth
 			If m_iPosition = 1 Then dX1 = 0
 
@@ -407,15 +407,15 @@ Partial Public Class BradeTotairs
 	''' </summary>
 	Public Sub RemoveLaterals()
 		Try
-			If Not m_cGARSAVIKSteelLeft Is Nothing Then
-				Dim iz As IZElement = CType(m_cGARSAVIKSteelLeft.IZElementPart, IZElement)
+			If Not m_cIPROSteelLeft Is Nothing Then
+				Dim iz As IZElement = CType(m_cIPROSteelLeft.IZElementPart, IZElement)
 				iz.RemoveEx(False)
-				m_cGARSAVIKSteelLeft = Nothing
+				m_cIPROSteelLeft = Nothing
 			End If
-			If Not m_cGARSAVIKSteelRight Is Nothing Then
-				Dim iz As IZElement = CType(m_cGARSAVIKSteelRight.IZElementPart, IZElement)
+			If Not m_cIPROSteelRight Is Nothing Then
+				Dim iz As IZElement = CType(m_cIPROSteelRight.IZElementPart, IZElement)
 				iz.RemoveEx(False)
-				m_cGARSAVIKSteelRight = Nothing
+				m_cIPROSteelRight = Nothing
 			End If
 
 			If Not m_cIZLateralDx Is Nothing Then
@@ -442,8 +442,8 @@ Partial Public Class BradeTotairs
 	''' <summary>
 	''' On any exception this returns Nothing, and callers then dereference the result.
 	''' </summary>
-	Private Function CreateSteelElement(ByVal dblLength As Double) As BradeTo
-		Dim oSteel As New BradeTo
+	Private Function CreateSteelElement(ByVal dblLength As Double) As IPROSteels
+		Dim oSteel As New IPROSteels
 		Try
 			oSteel.CreateConnectors = False
 			oSteel.IDNormativa = m_iIDNorma
@@ -493,7 +493,7 @@ Partial Public Class BradeTotairs
 
 	Public Sub SetStepDepth(ByVal dVal As Double)
 		If Not m_cIZStepElement Is Nothing Then
-			Dim iUnits As New GARSAVIKUnits(m_cIZStepElement)
+			Dim iUnits As New IPROUnits(m_cIZStepElement)
 			Dim cIZElement As IZSceneElement = m_cIZStepElement
 			Try
 				Dim iParamMgr As IZParameterMgr
@@ -501,7 +501,7 @@ Partial Public Class BradeTotairs
 				Dim iParam As IZParameter = iParamMgr.GetParameterByName("Depth")
 				' A part without this parameter is left unchanged without any error.
 				If Not iParam Is Nothing Then
-					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 					iParam.Value = CDbl(dValue)
 				End If
 				m_objPage.update()
@@ -515,14 +515,14 @@ Partial Public Class BradeTotairs
 
 	Public Sub SetStepThickness(ByVal dVal As Double)
 		If Not m_cIZStepElement Is Nothing Then
-			Dim iUnits As New GARSAVIKUnits(m_cIZStepElement)
+			Dim iUnits As New IPROUnits(m_cIZStepElement)
 			Dim cIZElement As IZSceneElement = m_cIZStepElement
 			Try
 				Dim iParamMgr As IZParameterMgr
 				iParamMgr = cIZElement.ParameterMgr
 				Dim iParam As IZParameter = iParamMgr.GetParameterByName("Thickness")
 				If Not iParam Is Nothing Then
-					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 					iParam.Value = CDbl(dValue)
 				End If
 				m_objPage.update()
@@ -538,14 +538,14 @@ Partial Public Class BradeTotairs
 
 	Public Sub SetLandingThickness(ByVal dVal As Double)
 		If Not m_cIZLandingElm Is Nothing Then
-			Dim iUnits As New GARSAVIKUnits(m_cIZLandingElm)
+			Dim iUnits As New IPROUnits(m_cIZLandingElm)
 			Dim cIZElement As IZSceneElement = m_cIZLandingElm
 			Try
 				Dim iParamMgr As IZParameterMgr
 				iParamMgr = cIZElement.ParameterMgr
 				Dim iParam As IZParameter = iParamMgr.GetParameterByName("Thickness")
 				If Not iParam Is Nothing Then
-					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 					iParam.Value = CDbl(dValue)
 				End If
 				m_objPage.update()
@@ -565,14 +565,14 @@ Partial Public Class BradeTotairs
 	''' </summary>
 	Public Sub SetLateralHeight(ByVal dVal As Double)
 		If Not m_cIZLateralDx Is Nothing Then
-			Dim iUnits As New GARSAVIKUnits(m_cIZLateralDx)
+			Dim iUnits As New IPROUnits(m_cIZLateralDx)
 			Dim cIZElement As IZSceneElement = m_cIZLateralDx
 			Try
 				Dim iParamMgr As IZParameterMgr
 				iParamMgr = cIZElement.ParameterMgr
 				Dim iParam As IZParameter = iParamMgr.GetParameterByName("Height")
 				If Not iParam Is Nothing Then
-					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 					iParam.Value = CDbl(dValue)
 				End If
 			Catch ex As Exception
@@ -581,14 +581,14 @@ Partial Public Class BradeTotairs
 		End If
 
 		If Not m_cIZLateralSx Is Nothing Then
-			Dim iUnits As New GARSAVIKUnits(m_cIZLateralSx)
+			Dim iUnits As New IPROUnits(m_cIZLateralSx)
 			Dim cIZElement As IZSceneElement = m_cIZLateralSx
 			Try
 				Dim iParamMgr As IZParameterMgr
 				iParamMgr = cIZElement.ParameterMgr
 				Dim iParam As IZParameter = iParamMgr.GetParameterByName("Height")
 				If Not iParam Is Nothing Then
-					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+					Dim dValue As Object = iUnits.ConvertUnits(Nothing, dVal, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 					iParam.Value = CDbl(dValue)
 				End If
 			Catch ex As Exception

@@ -18,55 +18,8 @@ Imports Garsavik.BradeToNET.STRUCTURES
 
 Imports System
 
-Partial Public Class BradeTotairs
+Partial Public Class IPROSteelStairs
 
-#Region "Private Variables"
-
-    'Scalini
-
-    'Pianerottolo
-    Private m_strModelLanding As String
-    Private m_dblLandingDepth As Double
-    Private m_dblLandingThickness As Double
-    Private m_dblLandingWidth As Double
-    Private m_iLandingType As Integer
-    ''' <summary>
-    ''' The meaning and count of the slots depend on the landing type: 3 for type 0, 5 for types 1
-    ''' and 2, 7 for type 3.
-    ''' </summary>
-    Private m_cLandingSteels() As BradeTo
-    Private m_cIZLandingElm As interop.ICApiIronCAD.IZElement
-    Private m_dblLandingOffset As Double
-    Private m_iLandingOffsetPos As Integer
-    Private m_bLandingDontPlaceLastStep As Boolean
-
-    'Profilo
-    Private m_strMeasure As String
-
-    ''' <summary>
-    ''' Overwritten during PlaceLandingSteelElements and restored after the plate is placed.
-    ''' </summary>
-    Private m_iPlacement As Integer
-
-    'Steel
-    Private m_dSteelH As Double
-
-    'Step
-    Private m_dblStepDepth As Double
-    Private m_dblStepOffsetY As Double
-    Private m_dblStepOffsetDist As Double
-
-    'Prolunga
-    Private m_cGARSAVIKSteelLeft As BradeTo
-    Private m_cGARSAVIKSteelRight As BradeTo
-
-    'Preset
-    Private m_strPreviousMeasure As String
-
-    Private m_iPreviousLandingType As Integer
-    Private m_strPreviousLanding As String
-
-#End Region
 
 #Region "Private Methods"
 
@@ -133,7 +86,7 @@ Partial Public Class BradeTotairs
                     ' otherwise 920.
                     Dim dNumberOfSteel As Double = m_dblStairsWidth
 
-                    Dim garsaVikSteel As BradeTo = Nothing
+                    Dim garsaVikSteel As IPROSteels = Nothing
 
                     'LATO SINISTRO, VERSO +Y
                     If m_cLandingSteels(0) Is Nothing Then
@@ -150,7 +103,7 @@ Partial Public Class BradeTotairs
                     ' and position is forced to 1. Otherwise m_dSteelL keeps the value from an
                     ' earlier call. Because of the forced 1, the width reduction just below is
                     ' skipped in that situation.
-                    If m_cGARSAVIKSteelLeft Is Nothing And m_cGARSAVIKSteelRight Is Nothing Then
+                    If m_cIPROSteelLeft Is Nothing And m_cIPROSteelRight Is Nothing Then
                         m_iPosition = 1
                         GetSteelBoundingBox(garsaVikSteel.IZElementPart, m_dSteelL, m_dSteelW, m_dSteelH)
                     End If
@@ -206,7 +159,7 @@ Partial Public Class BradeTotairs
                         ReDim Preserve m_cLandingSteels(4)
                     End If
 
-                    Dim garsaVikSteel As BradeTo = Nothing
+                    Dim garsaVikSteel As IPROSteels = Nothing
 
                     'VERSO Y
                     If m_cLandingSteels(1) Is Nothing Then
@@ -219,7 +172,7 @@ Partial Public Class BradeTotairs
 
                     ' The beam size is measured here, before the X beam's length is computed, so
                     ' the length of slot 0 below uses the value from this call.
-                    If m_cGARSAVIKSteelLeft Is Nothing And m_cGARSAVIKSteelRight Is Nothing Then
+                    If m_cIPROSteelLeft Is Nothing And m_cIPROSteelRight Is Nothing Then
                         GetSteelBoundingBox(garsaVikSteel.IZElementPart, m_dSteelL, m_dSteelW, m_dSteelH)
                         m_iPosition = 1
                     End If
@@ -292,7 +245,7 @@ Partial Public Class BradeTotairs
                         ReDim Preserve m_cLandingSteels(4)
                     End If
 
-                    Dim garsaVikSteel As BradeTo = Nothing
+                    Dim garsaVikSteel As IPROSteels = Nothing
 
                     'VERSO Y
                     If m_cLandingSteels(0) Is Nothing Then
@@ -303,7 +256,7 @@ Partial Public Class BradeTotairs
                         garsaVikSteel.ResetSteelLength(garsaVikSteel.ShapePart, m_dblStepDepth + m_dblStepOffsetY)
                     End If
 
-                    If m_cGARSAVIKSteelLeft Is Nothing And m_cGARSAVIKSteelRight Is Nothing Then
+                    If m_cIPROSteelLeft Is Nothing And m_cIPROSteelRight Is Nothing Then
                         GetSteelBoundingBox(garsaVikSteel.IZElementPart, m_dSteelL, m_dSteelW, m_dSteelH)
                         m_iPosition = 1
                     End If
@@ -385,7 +338,7 @@ Partial Public Class BradeTotairs
 
                     Dim bIsSixed As Boolean = False
 
-                    Dim garsaVikSteel As BradeTo = Nothing
+                    Dim garsaVikSteel As IPROSteels = Nothing
 
                     'VERSO Y
                     If m_cLandingSteels(0) Is Nothing Then
@@ -399,7 +352,7 @@ Partial Public Class BradeTotairs
                     ' bIsSixed marks that the beam size was measured in this call. The left and
                     ' right X lengths below then use one beam size instead of the placement-based
                     ' amount.
-                    If m_cGARSAVIKSteelLeft Is Nothing And m_cGARSAVIKSteelRight Is Nothing Then
+                    If m_cIPROSteelLeft Is Nothing And m_cIPROSteelRight Is Nothing Then
                         GetSteelBoundingBox(garsaVikSteel.IZElementPart, m_dSteelL, m_dSteelW, m_dSteelH)
                         m_iPosition = 1
                         bIsSixed = True
@@ -418,7 +371,7 @@ Partial Public Class BradeTotairs
                     ' With no extension beams the offset reduction is always zero, whatever the
                     ' placement. The same rule is repeated in PlaceLandingElement and has to stay
                     ' in step with this block.
-                    If m_cGARSAVIKSteelLeft Is Nothing And m_cGARSAVIKSteelRight Is Nothing Then
+                    If m_cIPROSteelLeft Is Nothing And m_cIPROSteelRight Is Nothing Then
                         m_iPosition = 1
                         dAdd = 0
                     End If
@@ -592,7 +545,7 @@ Partial Public Class BradeTotairs
             End If
 
             If Not m_cIZLandingElm Is Nothing Then
-                Dim cGARSAVIKUnits As GARSAVIKUnits = New GARSAVIKUnits(m_cIZSceneDoc)
+                Dim cGARSAVIKUnits As IPROUnits = New IPROUnits(m_cIZSceneDoc)
                 Dim cIZSceneElement As interop.ICApiIronCAD.IZSceneElement = m_cIZLandingElm
 
                 Dim oConverted As Object
@@ -605,7 +558,7 @@ Partial Public Class BradeTotairs
 
                     cIZParameter = cIZParameterMgr.GetParameterByName("Thickness")
                     If Not cIZParameter Is Nothing Then
-                        oConverted = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblLandingThickness, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        oConverted = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblLandingThickness, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                         cIZParameter.Value = CDbl(oConverted)
                     End If
                 Catch ex As System.Exception
@@ -675,9 +628,9 @@ Partial Public Class BradeTotairs
                                 dDeltaY = m_dblStairsLength
                             End If
                         End If
-                        Dim dConvDY As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dDeltaY, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-                        Dim dConvGap As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dSteelL, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-                        Dim dConvHeight As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight - dOffsetY, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvDY As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dDeltaY, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvGap As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dSteelL, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvHeight As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight - dOffsetY, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
 
                         Dim dConvX As Double = dConvGap
@@ -706,13 +659,13 @@ Partial Public Class BradeTotairs
 
                         cIZParameter = cIZParameterMgr.GetParameterByName("Depth")
                         If Not cIZParameter Is Nothing Then
-                            Dim dDepthConv As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dDepth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                            Dim dDepthConv As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dDepth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                             cIZParameter.Value = dDepthConv
                         End If
 
                         cIZParameter = cIZParameterMgr.GetParameterByName("Width")
                         If Not cIZParameter Is Nothing Then
-                            Dim dWidthConv As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dWidth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                            Dim dWidthConv As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dWidth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                             cIZParameter.Value = dWidthConv
                         End If
                     Case 2
@@ -745,9 +698,9 @@ Partial Public Class BradeTotairs
                         Dim dOffsetY As Double = m_dblStepOffsetDist / Cos(m_dblStairsAngle * PI / 180)
                         ' Example: stairs width 1000, landing width 2000, gap 160 gives -840, so
                         ' the plate extends to the negative X side.
-                        Dim dConvDX As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsWidth - m_dblLandingWidth + dGap, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-                        Dim dConvDY As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsLength + m_dblStepDepth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-                        Dim dConvHeight As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight - dOffsetY, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvDX As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsWidth - m_dblLandingWidth + dGap, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvDY As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsLength + m_dblStepDepth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvHeight As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight - dOffsetY, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
                         Dim ptPoint As interop.ICApiIronCAD.ZMathPoint = New interop.ICApiIronCAD.ZMathPoint
                         ptPoint.X = dConvDX
@@ -765,12 +718,12 @@ Partial Public Class BradeTotairs
 
                         cIZParameter = cIZParameterMgr.GetParameterByName("Depth")
                         If Not cIZParameter Is Nothing Then
-                            Dim dConvDepth As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblLandingDepth - m_dSteelL * 2, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                            Dim dConvDepth As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblLandingDepth - m_dSteelL * 2, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                             cIZParameter.Value = dConvDepth
                         End If
                         cIZParameter = cIZParameterMgr.GetParameterByName("Width")
                         If Not cIZParameter Is Nothing Then
-                            Dim dConvWidth As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dWidth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                            Dim dConvWidth As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dWidth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                             cIZParameter.Value = dConvWidth
                         End If
                     Case 3
@@ -787,7 +740,7 @@ Partial Public Class BradeTotairs
                         ' This mirrors the dAdd rule used for case 3 in PlaceLandingSteelElements,
                         ' so the plate lines up with the X beams. dImport equals dImportMax there
                         ' before it is widened by two beam sizes.
-                        If m_cGARSAVIKSteelLeft Is Nothing And m_cGARSAVIKSteelRight Is Nothing Then
+                        If m_cIPROSteelLeft Is Nothing And m_cIPROSteelRight Is Nothing Then
                             dAdd = 0
                         End If
                         Dim dImport As Double
@@ -812,9 +765,9 @@ Partial Public Class BradeTotairs
                         Dim dOffsetY As Double = m_dblStepOffsetDist / Cos(m_dblStairsAngle * PI / 180)
                         ' The sign is flipped because the landing extends toward negative X from
                         ' the stair origin.
-                        Dim dConvDX As Double = cGARSAVIKUnits.ConvertUnits(Nothing, -dImport, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-                        Dim dConvDY As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsLength + m_dblStepDepth, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-                        Dim dConvHeight As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight - dOffsetY, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvDX As Double = cGARSAVIKUnits.ConvertUnits(Nothing, -dImport, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvDY As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsLength + m_dblStepDepth, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                        Dim dConvHeight As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight - dOffsetY, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
                         Dim ptPoint As interop.ICApiIronCAD.ZMathPoint = New interop.ICApiIronCAD.ZMathPoint
                         ptPoint.X = dConvDX
@@ -832,12 +785,12 @@ Partial Public Class BradeTotairs
 
                         cIZParameter = cIZParameterMgr.GetParameterByName("Depth")
                         If Not cIZParameter Is Nothing Then
-                            Dim dConvDepth As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblLandingDepth - m_dSteelL * 2, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                            Dim dConvDepth As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblLandingDepth - m_dSteelL * 2, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                             cIZParameter.Value = dConvDepth
                         End If
                         cIZParameter = cIZParameterMgr.GetParameterByName("Width")
                         If Not cIZParameter Is Nothing Then
-                            Dim dConvWidth As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblLandingWidth - m_dSteelL * 2, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                            Dim dConvWidth As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblLandingWidth - m_dSteelL * 2, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                             cIZParameter.Value = dConvWidth
                         End If
                 End Select

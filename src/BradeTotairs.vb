@@ -9,44 +9,20 @@ Imports Infragistics.Win.UltraWinEditors
 Imports Infragistics.Win
 Imports Infragistics.Win.UltraWinListView
 
-Partial Public Class BradeTotairs
-#Region "Variables"
-    '**** Interface Variables
-    Private m_cIZSceneDoc As ICApiIronCAD.IZSceneDoc
-
-    Private m_cIZBaseApp As ICApiIronCAD.IZBaseApp
-    Private m_cIZPartPreview As ICApiIronCAD.IZElement
-    Private m_objPage As Object
-
-    Private m_cIZMtrxPart As ICApiIronCAD.IZMathMatrix
-
-    Private m_dblStairsRealLength As Double
-    Private m_dblStairsLength As Double
-    Private m_dblStairsHeight As Double
-    Private m_dblStairsAngle As Double
-    Private m_dblStairsWidth As Double
-    Private m_bPlaceLanding As Boolean
-    Private m_iPosition As Integer
-    Private m_dSteelW As Double
-    Private m_dSteelL As Double
-    Private m_dblClimbing As Double
-    Private m_iStepNumber As Integer
-    Private m_bNumStepSetByUser As Boolean
-
-#End Region
+Partial Public Class IPROSteelStairs
 
     Public Function SetStairRealLength(dl As Double) As Boolean
         Try
             If Not m_cIZPartPreview Is Nothing Then
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
 
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
                 ' Only the horizontal projection goes to the box, e.g. 5000 sloped at 30° gives
                 ' about 4330. The stored run and height are not recomputed here.
                 Dim dRealH As Double = dl * Math.Cos(m_dblStairsAngle * Math.PI / 180)
                 ' Values are kept in page units and converted to system length units only when
                 ' written to the box.
-                Dim dH = cGARSAVIKUnits.ConvertUnits(Nothing, dRealH, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dH = cGARSAVIKUnits.ConvertUnits(Nothing, dRealH, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
                 cIZSizeBox.Length = dH
 
@@ -80,18 +56,18 @@ Partial Public Class BradeTotairs
 
 
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
 
                 ' The box Width holds the stair height, Length holds the run and Height holds the
                 ' stair width.
-                Dim dH = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Width, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS)
+                Dim dH = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Width, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, IPROUnits.ICUnit.UNIT_PAGEUNITS)
                 Try
                     If m_bNumStepSetByUser = False Then
                         ' Int floors the count. With climbing 170, a height of 300 gives 1, so the
                         ' box is pushed back to the last accepted height.
                         Dim iStep As Integer = Int(dH / m_dblClimbing)
                         If iStep < 2 Then
-                            Dim rW = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                            Dim rW = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                             cIZSizeBox.Width = rW
                         Else
                             m_dblStairsHeight = dH
@@ -141,8 +117,8 @@ Partial Public Class BradeTotairs
             If Not m_cIZPartPreview Is Nothing Then
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
 
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
-                Dim rW = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
+                Dim rW = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
                 cIZSizeBox.Width = rW
                 Dim cIZPart As ICApiIronCAD.IZPart = m_cIZPartPreview
@@ -191,9 +167,9 @@ Partial Public Class BradeTotairs
                 m_cIZMtrxPart = cIZMathMatrix.Copy
 
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
 
-                m_dblStairsLength = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Length, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS)
+                m_dblStairsLength = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Length, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, IPROUnits.ICUnit.UNIT_PAGEUNITS)
 
             End If
 
@@ -207,8 +183,8 @@ Partial Public Class BradeTotairs
             If Not m_cIZPartPreview Is Nothing Then
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
 
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
-                Dim dL1 = cGARSAVIKUnits.ConvertUnits(Nothing, dL, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
+                Dim dL1 = cGARSAVIKUnits.ConvertUnits(Nothing, dL, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
                 cIZSizeBox.Length = dL1
 
@@ -246,9 +222,9 @@ Partial Public Class BradeTotairs
                 m_cIZMtrxPart = cIZMathMatrix.Copy
 
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
 
-                m_dblStairsWidth = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Height, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS)
+                m_dblStairsWidth = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Height, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, IPROUnits.ICUnit.UNIT_PAGEUNITS)
 
             End If
 
@@ -262,8 +238,8 @@ Partial Public Class BradeTotairs
             If Not m_cIZPartPreview Is Nothing Then
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
 
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
-                Dim dW1 = cGARSAVIKUnits.ConvertUnits(Nothing, dW, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
+                Dim dW1 = cGARSAVIKUnits.ConvertUnits(Nothing, dW, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
                 cIZSizeBox.Height = dW1
 
@@ -319,9 +295,9 @@ Partial Public Class BradeTotairs
         Try
             If Not m_cIZPartPreview Is Nothing Then
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
-                Dim dL = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Length, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS)
-                Dim dW = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Width, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
+                Dim dL = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Length, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, IPROUnits.ICUnit.UNIT_PAGEUNITS)
+                Dim dW = cGARSAVIKUnits.ConvertUnits(Nothing, cIZSizeBox.Width, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, IPROUnits.ICUnit.UNIT_PAGEUNITS)
                 Dim dTagent = dW / (dL)
                 Dim dAngleRad = Math.Atan(dTagent)
                 m_dblStairsAngle = (dAngleRad) * 180 / Math.PI
@@ -343,8 +319,8 @@ Partial Public Class BradeTotairs
             If Not m_cIZPartPreview Is Nothing Then
                 Dim cIZSizeBox As ICApiIronCAD.IZSizeBox = m_cIZPartPreview
 
-                Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZPartPreview)
-                Dim dW1 = cGARSAVIKUnits.ConvertUnits(Nothing, dH, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim cGARSAVIKUnits As New IPROUnits(m_cIZPartPreview)
+                Dim dW1 = cGARSAVIKUnits.ConvertUnits(Nothing, dH, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
                 cIZSizeBox.Width = dW1
 
@@ -362,7 +338,7 @@ Partial Public Class BradeTotairs
 
         End Try
     End Function
-    Private Sub PlaceSteelLateralDX(cGARSAVIKSteel As BradeTo)
+    Private Sub PlaceSteelLateralDX(cGARSAVIKSteel As IPROSteels)
 
         'edge destro della scala
         Dim cIZSceneElement As ICApiIronCAD.IZSceneElement
@@ -379,7 +355,7 @@ Partial Public Class BradeTotairs
         ' already be set. The offsets below are in the preview's local axes.
         cIZSceneElement.SetPositionTransform(m_cIZMtrxPart)
 
-        Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZSceneDoc)
+        Dim cGARSAVIKUnits As New IPROUnits(m_cIZSceneDoc)
         ' Width minus the profile L; position 1 uses the full width instead.
         Dim dDX As Double = m_dblStairsWidth - m_dSteelL
         If m_iPosition = 1 Then
@@ -387,8 +363,8 @@ Partial Public Class BradeTotairs
         End If
 
 
-        Dim dblXPointMathematica As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dDX, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-        Dim dblYPointMathematica As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dSteelW / 2, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+        Dim dblXPointMathematica As Double = cGARSAVIKUnits.ConvertUnits(Nothing, dDX, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+        Dim dblYPointMathematica As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dSteelW / 2, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
         Dim cIZMathPoint As ICApiIronCAD.ZMathPoint
         cIZMathPoint = New ICApiIronCAD.ZMathPoint
@@ -436,10 +412,10 @@ Partial Public Class BradeTotairs
 
         ' The start cut is 90 minus the slope and the end cut is the slope, e.g. 60° and 30° for a
         ' 30° stair, so the two cuts always sum to 90°.
-        cGARSAVIKSteel.StartTaperOrientation = BradeTo.T_ORIENTATION.C_LSX
+        cGARSAVIKSteel.StartTaperOrientation = IPROSteels.T_ORIENTATION.C_LSX
         cGARSAVIKSteel.StartTaperAngle = 90 - m_dblStairsAngle 'dal taglio del angolo superiore lo porto a 90
 
-        cGARSAVIKSteel.EndTaperOrientation = BradeTo.T_ORIENTATION.C_TDX
+        cGARSAVIKSteel.EndTaperOrientation = IPROSteels.T_ORIENTATION.C_TDX
         cGARSAVIKSteel.EndTaperAngle = m_dblStairsAngle
 
 
@@ -452,7 +428,7 @@ Partial Public Class BradeTotairs
         ' Late-bound call on the page object, resolved at run time.
         m_objPage.update()
     End Sub
-    Private Sub PlaceSteelLateralSX(cGARSAVIKSteel As BradeTo)
+    Private Sub PlaceSteelLateralSX(cGARSAVIKSteel As IPROSteels)
 
         'edge sinistro della scala
         Dim cIZSceneElement As ICApiIronCAD.IZSceneElement
@@ -468,7 +444,7 @@ Partial Public Class BradeTotairs
 
         cIZSceneElement.SetPositionTransform(m_cIZMtrxPart)
 
-        Dim cGARSAVIKUnits As New GARSAVIKUnits(m_cIZSceneDoc)
+        Dim cGARSAVIKUnits As New IPROUnits(m_cIZSceneDoc)
 
         Dim cIZMathUtility As ICApiIronCAD.IZMathUtility
         cIZMathUtility = m_cIZBaseApp
@@ -496,9 +472,9 @@ Partial Public Class BradeTotairs
         cIZSceneElement.ApplyTransform(cIZMathMatrixRotate)
 
 
-        Dim dblYPointMathematica As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dSteelW / 2, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+        Dim dblYPointMathematica As Double = cGARSAVIKUnits.ConvertUnits(Nothing, m_dSteelW / 2, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
-        Dim dDX = cGARSAVIKUnits.ConvertUnits(Nothing, m_dSteelL, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+        Dim dDX = cGARSAVIKUnits.ConvertUnits(Nothing, m_dSteelL, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
         ' Offset by the profile L, or 0 at position 1.
         Dim dblXPointMathematica = dDX
         If m_iPosition = 1 Then
@@ -536,10 +512,10 @@ Partial Public Class BradeTotairs
 
         ' Start and end cut orientations are swapped relative to the right stringer because of the
         ' half-turn above. The angles are the same.
-        cGARSAVIKSteel.StartTaperOrientation = BradeTo.T_ORIENTATION.C_TDX
+        cGARSAVIKSteel.StartTaperOrientation = IPROSteels.T_ORIENTATION.C_TDX
         cGARSAVIKSteel.StartTaperAngle = 90 - m_dblStairsAngle 'dal taglio del angolo superiore lo porto a 90
 
-        cGARSAVIKSteel.EndTaperOrientation = BradeTo.T_ORIENTATION.C_LSX
+        cGARSAVIKSteel.EndTaperOrientation = IPROSteels.T_ORIENTATION.C_LSX
         cGARSAVIKSteel.EndTaperAngle = m_dblStairsAngle
 
         cGARSAVIKSteel.updateTaperReshape(cGARSAVIKSteel.ShapePart)

@@ -12,7 +12,7 @@ Public Class GARSAVIKPlaceAlongWire
     'Place all incoming Profiles on wire
     'The operation is started on first profile along sweep direction
     '-------------------------------------------------------------------------------
-    Public Sub PlaceSteelsOnWire(ByVal cSteel As BradeTo, ByVal cIZWireElm As IZElement, _
+    Public Sub PlaceSteelsOnWire(ByVal cSteel As IPROSteels, ByVal cIZWireElm As IZElement, _
                                  ByVal iWireIndex As Integer)
 
         ' Places one profile per wire edge, each cut to its edge length and rolled to match the
@@ -1074,7 +1074,7 @@ Public Class GARSAVIKPlaceAlongWire
         Dim t2 As Object
         t2 = preTshp2.instanceshape()
 
-        Dim cGARSAVIKExt As GARSAVIKExtend = New GARSAVIKExtend
+        Dim cGARSAVIKExt As IPROExtend = New IPROExtend
         cGARSAVIKExt.IZBaseApp = cIZSteel1.Application
         cGARSAVIKExt.ICpage = m_objPage
         cGARSAVIKExt.Steel1 = t1

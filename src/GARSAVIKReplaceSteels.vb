@@ -4,11 +4,11 @@ Imports IronCADCOMInterop
 Public Class GARSAVIKReplaceSteels
 #Region "Global Variables"
 
-    Private m_cIZMainSteel As BradeTo
+    Private m_cIZMainSteel As IPROSteels
     Private m_objPage As Object
 
-    Public WriteOnly Property MainSteel() As BradeTo
-        Set(ByVal value As BradeTo)
+    Public WriteOnly Property MainSteel() As IPROSteels
+        Set(ByVal value As IPROSteels)
             m_cIZMainSteel = value
         End Set
     End Property
@@ -65,10 +65,10 @@ Public Class GARSAVIKReplaceSteels
             Dim objInstanceShape As Object = objTShape.instanceshape
             Debug.Print(objInstanceShape.name)
             'Se è travatura
-            If Utils.isGARSAVIKSteel(objInstanceShape) Then
+            If Utils.isIPROSteel(objInstanceShape) Then
 
 
-                Dim cBradeTo As New BradeTo(objInstanceShape)
+                Dim cBradeTo As New IPROSteels(objInstanceShape)
 
                 ' Only beams whose component type equals the requested id are changed; other
                 ' steels are left alone.

@@ -1,6 +1,6 @@
 Imports IronCADCOMInterop
 
-Partial Public Class GARSAVIKSteelEndCap
+Partial Public Class IPROSteelEndCap
 
     ' Impostazioni
     ' 1 - Trov¢ estremit  : 0 = 1į, 1 = 2į
@@ -12,17 +12,6 @@ Partial Public Class GARSAVIKSteelEndCap
     ' 7 - Foro 2 Attivo   : True / False
     ' 8 - Foro 3 Attivo   : True / False
     ' 9 - Foro 4 Attivo   : True / False
-    Private m_iEndFound As Integer
-    Private m_iPlacement As Integer
-    Private m_iShapePos As Integer
-    Private m_bApplyHoles As Boolean
-    Private m_bHole1_On As Boolean
-    Private m_bHole2_On As Boolean
-    Private m_bHole3_On As Boolean
-    Private m_bHole4_On As Boolean
-    Private m_dblHoleDiam As Double
-    Private m_dblDistA As Double
-    Private m_dblDistB As Double
 
     ' Crea la geometria dell'estremitÓ
     Private Sub CreateHoles(ByVal objPart As Object, ByVal dOrgX As Double, ByVal dOrgY As Double, ByVal dLargX As Double, ByVal dAltY As Double)
@@ -164,6 +153,16 @@ Partial Public Class GARSAVIKSteelEndCap
 
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Takes the hole feature (history shape 2) off the part, as CreateHoles does with holes off.
+    ''' </summary>
+    Private Sub RemoveHoles(ByVal objPart As Object)
+        Dim dtyHist As Object = objPart.Components(EyeShapeComponentTypes.triHistory).Item(1)
+        If dtyHist.Shapes.Count > 1 Then
+            dtyHist.Shapes.remove(dtyHist.Shapes.Item(2))
+        End If
     End Sub
 
 End Class

@@ -4,14 +4,8 @@ Option Explicit On
 Imports CX_ICAOCommon.clsPlateBevel
 Imports IronCADCOMInterop
 Imports VB = Microsoft.VisualBasic
-Partial Public Class GARSAVIKSteelEndCap
+Partial Public Class IPROSteelEndCap
 	
-	Dim m_dblCapWidth As Double
-	Dim m_dblCapHeight As Double
-	Dim m_iCapType As Integer
-	Dim m_dblChamferRound As Double
-	Dim m_dblOffset As Double
-	Dim m_bTriangShape As Boolean
 
 
     ''' <summary>

@@ -6,7 +6,7 @@ Imports IronCADCOMInterop
 Imports System.Collections.Generic
 
 
-Partial Public Class GARSAVIKSteelEndCap
+Partial Public Class IPROSteelEndCap
 
     Private Sub CreateCapUPN(ByVal objPart As Object, ByVal dblH As Double, ByVal dblB As Double, ByVal dblA As Double, ByVal dblE As Double, ByVal dblR As Double, ByVal dblR1 As Double)
 

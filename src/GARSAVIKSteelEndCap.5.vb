@@ -2,7 +2,7 @@ Imports IronCADCOMInterop
 Imports System.Math
 Imports System.Windows.Forms
 
-Partial Public Class GARSAVIKSteelEndCap
+Partial Public Class IPROSteelEndCap
 
 #Region "Variables"
 

@@ -9,36 +9,8 @@ Imports interop.ICApiIronCAD
 
 ' ******************************************************************************
 ' **************** INIZIO DEL CODICE DI STAMPAGGIO CAPS ************************
-Partial Public Class GARSAVIKSteelEndCap
+Partial Public Class IPROSteelEndCap
 
-    Private m_cIZBaseApp As interop.ICApiIronCAD.IZBaseApp
-    Private m_objSteelCapShape As Object   ' As Profilo
-    Private m_cIZSteelCapElement As interop.ICApiIronCAD.IZElement
-
-    Private m_iSteelType As Integer
-    Private m_strNorma As String
-    Private m_strNormDescr As String
-    Private m_iIDNorma As Integer
-    Private m_strCodice As String
-    Private m_strUserNormative As String
-    Private m_strMatCode As String
-    Private m_strFileMaterial As String
-    Private m_dblThickness As Double
-    Private m_strCapMaterial As String
-    Private m_strCapFileMaterial As String
-    Private m_dblDensity As Double
-
-    Private m_strPartNumber As String
-    Private m_strDescription As String
-
-    Private m_bAddToBOM As Boolean
-    Private m_bUsePNPrefix As Boolean
-    Private m_strPNPrefix As String
-    Private m_iAutoPartNumber As Integer
-    Private m_iPartNameMode As Integer
-    Private m_strUserNamePrefix As String
-    Private m_bAddUserNamePrefix As Boolean
-    Private m_tDCustoms() As tCustomData
 
     ''' <summary>
     ''' Returns False only when no library folder can be found, before anything on the part is
@@ -295,7 +267,7 @@ Partial Public Class GARSAVIKSteelEndCap
     ' *****************************************************
     Private Sub AddCustomData(ByVal strTitle As String, ByVal oValue As Object, ByVal bReplace As Boolean)
         Try
-            Dim cICustomPropMgr As interop.ICApiIronCAD.IZCustomPropMgr = m_cIZSteelCapElement.CustomProperties(True)
+            Dim cICustomPropMgr As interop.ICApiIronCAD.IZCustomPropMgr = m_cIZSteelCapElement.CustomProps(True)
             ' CERCO SE ESISTE -> SOSTITUISCO
             Dim iIndex As Integer = -1
             For i As Integer = cICustomPropMgr.Count - 1 To 0 Step -1

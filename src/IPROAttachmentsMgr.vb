@@ -31,11 +31,26 @@ Public Class IPROAttachmentsMgr
     Dim m_cPtDir As ICAOCommon.ICVector4d
 
     ''' <summary>
+    ''' The steel to work on when RemoveAttachmentExpressions gets Nothing: its IZ element and tree shape.
+    ''' </summary>
+    Public WriteOnly Property SteelIZElement() As ICApiIronCAD.IZElement
+        Set(ByVal value As ICApiIronCAD.IZElement)
+            m_cIZSelSteelElm = value
+        End Set
+    End Property
+    Public WriteOnly Property SteelTShape() As Object
+        Set(ByVal value As Object)
+            m_objTShapeSelSteel = value
+        End Set
+    End Property
+
+    ''' <summary>
     ''' Returns the number of expressions cleared: the selected beam's own, plus each neighbour
     ''' whose expression refers to it. Returns 0 when the selection is not an IronPRO steel.
     ''' </summary>
     Public Function RemoveAttachmentExpressions(ByVal objShape As Object) As Integer
 
+        If objShape Is Nothing Then objShape = m_objTShapeSelSteel.instanceshape
         m_objICApp = objShape.application
         m_objPage = objShape.page
         ' Errors are swallowed on both lookups. If both fail, m_cIZBase keeps whatever it held

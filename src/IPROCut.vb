@@ -2,6 +2,7 @@ Imports IC_ICAOCommon = ICAOCommon
 Imports IC_ICOMI = IronCADCOMInterop
 Imports IC_ICApiIC = Interop.ICApiIronCAD
 
+<System.Runtime.InteropServices.ProgId("Profilati.IPROCut")>
 Public Class IPROCut
     Private m_objICApp As Object
     Private m_objPage As Object

@@ -192,9 +192,9 @@ Public Class IPROExtend
     ''' <summary>
     ''' Casts a ray along objSteel's axis, keeps the nearest hit on objRefSteel as the face, then
     ''' extends objSteel to that face. It exits when the axes do not meet or when no hit lies on the
-    ''' reference. Any exception is swallowed.
+    ''' reference. Any exception is swallowed. Returns True when the face was found.
     ''' </summary>
-    Public Sub ExtendSteelRespectSteelCMD(ByVal objSteel As Object, ByVal objRefSteel As Object)
+    Public Function ExtendSteelRespectSteelCMD(ByVal objSteel As Object, ByVal objRefSteel As Object) As Boolean
 
         Try
             Dim ptStartSteel As New ICVector4d
@@ -206,7 +206,7 @@ Public Class IPROExtend
             GetFinalPoints(objRefSteel, ptStartRefSteel, ptEndRefSteel)
 
             Dim ptIntersection As ICVector4d = CalcIntersection(ptStartRefSteel, ptEndRefSteel, ptStartSteel, ptEndSteel)
-            If ptIntersection Is Nothing Then Exit Sub
+            If ptIntersection Is Nothing Then Exit Function
 
             Dim vecDirToRefSteel As ICVector4d = New ICVector4d
             vecDirToRefSteel.SetPositionFromPoints(ptStartSteel.X, ptEndSteel.X, ptStartSteel.Y, ptEndSteel.Y, ptStartSteel.Z, ptEndSteel.Z)
@@ -292,6 +292,7 @@ Public Class IPROExtend
                         End If
                     Next
                     If bFoundFace Then
+                        ExtendSteelRespectSteelCMD = True
                         Dim bIsPROSteel As Boolean = isIPROWindSteel(objRefSteel)
                         ' The face centre stays in the ray test's inch units here;
                         ' ExtendSteelsToFaceCMD converts it to millimetres.
@@ -321,7 +322,7 @@ Public Class IPROExtend
         Catch ex As Exception
 
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Extends every member in SteelsToExtendAtFace to the face given by FaceCenter and FaceNormal.

@@ -2,7 +2,6 @@ Imports ICADApi = Interop.ICApiIronCAD
 Imports ICAD = Interop.IRONCAD
 Imports DRAW = Interop.ICApiDrawIronCAD
 Imports inc = IRONCADCOMInterop
-Imports utils = ICAOCommon
 Imports System.Math
 Imports IPRODialogMgr.IPROCrossSectionsDlg
 Imports System.Linq
@@ -18,10 +17,10 @@ Partial Public Class IPRONewTrimExtend
     ''' </summary>
     ''' <returns>ResultO</returns>
     ''' <remarks></remarks>
-    Private Function CalcNormal(ByVal cStart1 As utils.ICVector4d, ByVal cEnd1 As utils.ICVector4d, ByVal cStart2 As utils.ICVector4d, ByVal cEnd2 As utils.ICVector4d, ByVal cIntersection As utils.ICVector4d) As utils.ICVector4d
+    Private Function CalcNormal(ByVal cStart1 As ICAOCommon.ICVector4d, ByVal cEnd1 As ICAOCommon.ICVector4d, ByVal cStart2 As ICAOCommon.ICVector4d, ByVal cEnd2 As ICAOCommon.ICVector4d, ByVal cIntersection As ICAOCommon.ICVector4d) As ICAOCommon.ICVector4d
 
-        Dim cDirection1 As New utils.ICVector4d
-        Dim cDirection2 As New utils.ICVector4d
+        Dim cDirection1 As New ICAOCommon.ICVector4d
+        Dim cDirection2 As New ICAOCommon.ICVector4d
 
         cDirection1.SetPositionFromPoints(cStart1.X, cEnd1.X, cStart1.Y, cEnd1.Y, cStart1.Z, cEnd1.Z)
         cDirection1.Normalize()
@@ -30,10 +29,10 @@ Partial Public Class IPRONewTrimExtend
         cDirection2.Normalize()
 
         ' Parallel axes give a zero cross product here, so the offset direction is undefined.
-        Dim cNormal As utils.ICVector4d = cDirection1.Cross(cDirection2)
+        Dim cNormal As ICAOCommon.ICVector4d = cDirection1.Cross(cDirection2)
         cNormal.Normalize()
 
-        Dim cCutPlanePoint As New utils.ICVector4d
+        Dim cCutPlanePoint As New ICAOCommon.ICVector4d
         cCutPlanePoint.Copy(cIntersection)
         ' The result is a point, not a direction: the intersection moved 10 units along the common
         ' normal. For axes along X and Y meeting at (5,0,0), it gives (5,0,10).
@@ -52,10 +51,10 @@ Partial Public Class IPRONewTrimExtend
     ''' <param name="cEnd2"></param>
     ''' <returns>ResultO</returns>
     ''' <remarks></remarks>
-    Private Function CalcIntersection(ByVal cStart1 As utils.ICVector4d, ByVal cEnd1 As utils.ICVector4d, ByVal cStart2 As utils.ICVector4d, ByVal cEnd2 As utils.ICVector4d) As utils.ICVector4d
+    Private Function CalcIntersection(ByVal cStart1 As ICAOCommon.ICVector4d, ByVal cEnd1 As ICAOCommon.ICVector4d, ByVal cStart2 As ICAOCommon.ICVector4d, ByVal cEnd2 As ICAOCommon.ICVector4d) As ICAOCommon.ICVector4d
 
-        Dim cDirection1 As New utils.ICVector4d
-        Dim cDirection2 As New utils.ICVector4d
+        Dim cDirection1 As New ICAOCommon.ICVector4d
+        Dim cDirection2 As New ICAOCommon.ICVector4d
 
         cDirection1.SetPositionFromPoints(cStart1.X, cEnd1.X, cStart1.Y, cEnd1.Y, cStart1.Z, cEnd1.Z)
         cDirection1.Normalize()
@@ -63,29 +62,29 @@ Partial Public Class IPRONewTrimExtend
         cDirection2.SetPositionFromPoints(cStart2.X, cEnd2.X, cStart2.Y, cEnd2.Y, cStart2.Z, cEnd2.Z)
         cDirection2.Normalize()
 
-        Dim cVecSource As New utils.ICVector4d
-        Dim cVecDest As New utils.ICVector4d
+        Dim cVecSource As New ICAOCommon.ICVector4d
+        Dim cVecDest As New ICAOCommon.ICVector4d
 
         cVecSource.SetPosition(0, 0, 0)
         cVecDest.SetPosition(0, 0, 1)
 
-        Dim cNormal1 As utils.ICVector4d = cDirection1.Cross(cDirection2)
+        Dim cNormal1 As ICAOCommon.ICVector4d = cDirection1.Cross(cDirection2)
         cNormal1.Normalize()
 
-        Dim cAxis As New utils.ICVector4d
+        Dim cAxis As New ICAOCommon.ICVector4d
 
         Dim dAngle As Double
-        Dim cMtx As New utils.ICMatrix4d
+        Dim cMtx As New ICAOCommon.ICMatrix4d
 
         ' This maps the origin and +Z onto cStart2 and the common normal of both directions. The
         ' inverse then brings both axes into that local frame.
         cMtx.SetRotationFromPtAndVecToPtAndVec(cVecSource, cVecDest, cStart2, cNormal1)
         cMtx.GetVectorAxisAndAngle(cAxis, dAngle)
 
-        Dim cStartI1 As New utils.ICVector4d
-        Dim cStartI2 As New utils.ICVector4d
-        Dim cEndI1 As New utils.ICVector4d
-        Dim cEndI2 As New utils.ICVector4d
+        Dim cStartI1 As New ICAOCommon.ICVector4d
+        Dim cStartI2 As New ICAOCommon.ICVector4d
+        Dim cEndI1 As New ICAOCommon.ICVector4d
+        Dim cEndI2 As New ICAOCommon.ICVector4d
 
         cStartI1.Copy(cStart1)
         cStartI2.Copy(cStart2)
@@ -118,7 +117,7 @@ Partial Public Class IPRONewTrimExtend
                 Dim ua As Double = na / d
                 Dim ub As Double = nb / d
 
-                Dim cIntersection As New utils.ICVector4d
+                Dim cIntersection As New ICAOCommon.ICVector4d
 
                 cIntersection.X = cStartI2.X + ua * (cEndI2.X - cStartI2.X)
                 cIntersection.Y = cStartI2.Y + ua * (cEndI2.Y - cStartI2.Y)
@@ -148,7 +147,7 @@ Partial Public Class IPRONewTrimExtend
     ''' <param name="cVecStart"></param>
     ''' <param name="cVecEnd"></param>
     ''' <remarks></remarks>
-    Private Sub GetFinalPoints(ByVal objShapeSteel As Object, ByRef cVecStart As utils.ICVector4d, ByRef cVecEnd As utils.ICVector4d)
+    Private Sub GetFinalPoints(ByVal objShapeSteel As Object, ByRef cVecStart As ICAOCommon.ICVector4d, ByRef cVecEnd As ICAOCommon.ICVector4d)
 
         Dim cIZElm As ICADApi.IZElement = Utils.XformShapeToIZElement(objShapeSteel)
 
@@ -205,7 +204,7 @@ Partial Public Class IPRONewTrimExtend
     ''' <remarks></remarks>
     Public Sub RemoveEndCut(ByVal objSteels As Object, ByVal iCutType As Integer)
 
-        Dim utilObj As New utils.SceneUtils()
+        Dim utilObj As New ICAOCommon.SceneUtils()
         Dim objShape As Object = Nothing
 
         Dim iHistoryShapesCount As Integer = objSteels.components(inc.EyeShapeComponentTypes.triHistory).Item(1).Shapes.count
@@ -308,7 +307,7 @@ Partial Public Class IPRONewTrimExtend
     ''' <param name="cP3">Point 3</param>
     ''' <returns>Matrix</returns>
     ''' <remarks></remarks>
-    Private Function CalcCutPlaneIZMatrix(ByVal cP1 As utils.ICVector4d, ByVal cP2 As utils.ICVector4d, ByVal cP3 As utils.ICVector4d) As ICADApi.IZMathMatrix
+    Private Function CalcCutPlaneIZMatrix(ByVal cP1 As ICAOCommon.ICVector4d, ByVal cP2 As ICAOCommon.ICVector4d, ByVal cP3 As ICAOCommon.ICVector4d) As ICADApi.IZMathMatrix
 
         ' (a, b, c) is the cross product of P1-P2 and P1-P3, an unnormalized plane normal. For
         ' P1=(0,0,0), P2=(1,0,0), P3=(0,1,0) it is (0,0,1). Collinear points give (0,0,0).
@@ -330,11 +329,11 @@ Partial Public Class IPRONewTrimExtend
         cPlaneDirection.Y = b
         cPlaneDirection.Z = c
 
-        Dim cUnUtils As New utils.UnitUtils
+        Dim cUnUtils As New ICAOCommon.UnitUtils
 
-        Dim dX As Double = cUnUtils.ConvertUnits(m_objPage, cP1.X, utils.UnitUtils.ICUnit.cICUAngleRadians, utils.UnitUtils.ICUnit.cICUDistanceMeters)
-        Dim dY As Double = cUnUtils.ConvertUnits(m_objPage, cP1.Y, utils.UnitUtils.ICUnit.cICUAngleRadians, utils.UnitUtils.ICUnit.cICUDistanceMeters)
-        Dim dZ As Double = cUnUtils.ConvertUnits(m_objPage, cP1.Z, utils.UnitUtils.ICUnit.cICUAngleRadians, utils.UnitUtils.ICUnit.cICUDistanceMeters)
+        Dim dX As Double = cUnUtils.ConvertUnits(m_objPage, cP1.X, ICAOCommon.UnitUtils.ICUnit.cICUAngleRadians, ICAOCommon.UnitUtils.ICUnit.cICUDistanceMeters)
+        Dim dY As Double = cUnUtils.ConvertUnits(m_objPage, cP1.Y, ICAOCommon.UnitUtils.ICUnit.cICUAngleRadians, ICAOCommon.UnitUtils.ICUnit.cICUDistanceMeters)
+        Dim dZ As Double = cUnUtils.ConvertUnits(m_objPage, cP1.Z, ICAOCommon.UnitUtils.ICUnit.cICUAngleRadians, ICAOCommon.UnitUtils.ICUnit.cICUDistanceMeters)
 
         cPlaneCenterZ.X = dX
         cPlaneCenterZ.Y = dY
@@ -419,7 +418,7 @@ Partial Public Class IPRONewTrimExtend
     ''' <param name="cFaceDir">Steel Plane vector</param>
     ''' <returns>Matrix</returns>
     ''' <remarks></remarks>
-    Private Function GetIZMatrixOfPlane(ByVal cPtIntersection As utils.ICVector4d, ByVal cFaceDir As utils.ICVector4d) As ICADApi.IZMathMatrix
+    Private Function GetIZMatrixOfPlane(ByVal cPtIntersection As ICAOCommon.ICVector4d, ByVal cFaceDir As ICAOCommon.ICVector4d) As ICADApi.IZMathMatrix
 
         Dim cPlaneCenter As ICADApi.ZMathPoint = New ICADApi.ZMathPoint
         Dim cPlaneCenterZ As ICADApi.ZMathPoint = New ICADApi.ZMathPoint
@@ -435,13 +434,13 @@ Partial Public Class IPRONewTrimExtend
         cPlaneDirection.Y = cFaceDir.Y
         cPlaneDirection.Z = cFaceDir.Z
 
-        Dim cUnUtils As New utils.UnitUtils
+        Dim cUnUtils As New ICAOCommon.UnitUtils
 
         ' Each coordinate goes through ConvertUnits before being used as the plane origin, the
         ' same way as in CalcCutPlaneIZMatrix.
-        Dim dX As Double = cUnUtils.ConvertUnits(m_objPage, cPtIntersection.X, utils.UnitUtils.ICUnit.cICUAngleRadians, utils.UnitUtils.ICUnit.cICUDistanceMeters)
-        Dim dY As Double = cUnUtils.ConvertUnits(m_objPage, cPtIntersection.Y, utils.UnitUtils.ICUnit.cICUAngleRadians, utils.UnitUtils.ICUnit.cICUDistanceMeters)
-        Dim dZ As Double = cUnUtils.ConvertUnits(m_objPage, cPtIntersection.Z, utils.UnitUtils.ICUnit.cICUAngleRadians, utils.UnitUtils.ICUnit.cICUDistanceMeters)
+        Dim dX As Double = cUnUtils.ConvertUnits(m_objPage, cPtIntersection.X, ICAOCommon.UnitUtils.ICUnit.cICUAngleRadians, ICAOCommon.UnitUtils.ICUnit.cICUDistanceMeters)
+        Dim dY As Double = cUnUtils.ConvertUnits(m_objPage, cPtIntersection.Y, ICAOCommon.UnitUtils.ICUnit.cICUAngleRadians, ICAOCommon.UnitUtils.ICUnit.cICUDistanceMeters)
+        Dim dZ As Double = cUnUtils.ConvertUnits(m_objPage, cPtIntersection.Z, ICAOCommon.UnitUtils.ICUnit.cICUAngleRadians, ICAOCommon.UnitUtils.ICUnit.cICUDistanceMeters)
 
         cPlaneCenterZ.X = dX
         cPlaneCenterZ.Y = dY

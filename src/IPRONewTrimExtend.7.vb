@@ -1,6 +1,7 @@
 Imports IronCAD = IronCADCOMInterop
 Imports System.IO
-Imports ICApiIronCAD
+Imports interop
+Imports interop.ICApiIronCAD
 Imports ICAOCommon
 Imports IPROForms
 

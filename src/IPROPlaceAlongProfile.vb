@@ -345,7 +345,7 @@ Public Class IPROPlaceAlongProfile
                 cIZVecPlNorm = GetPlaneNormal(cIZVecPrevPoint1OnY, cIZVecPrevPoint2OnY, cPtTestSec3)
                 Dim cColColin As Utils.ICColinearStatus
                 cColColin = Utils.GetColinearStatus(cIZVecPlNorm, cIZNormDir)
-                If cColColin <> Utils.ICColinearStatus.icNonColinear Then
+                If cColColin <> Utils.ICColinearStatus.ICColinearStatus_NotColinear Then
                     dTakeAngle = dCurAngle
                     Exit Do
                 End If

@@ -449,6 +449,8 @@ Public Class IPRORailings
                 ' Cleared so that deleting the preview later does not also remove this assembly
                 ' through DeleteRailingsAssembly.
                 m_cIZAssRailings = Nothing
+                ' As for a run below: another model picked in the dialog replaces this assembly.
+                m_strPreviousRailing = m_strModelAssRailingName
 
                 StartEditAssRailing()
                 Exit Sub
@@ -1093,7 +1095,7 @@ Public Class IPRORailings
         Try
             Dim tShape = Utils.XformIZElementToTShape(m_objPage, cIZElement)
             If Utils.isIPROSteel(tShape.instanceshape) Then
-                Dim cIPROProfile As New IPROSteels(cIZElement, CObj(cIZElement).instanceshape)
+                Dim cIPROProfile As New IPROSteels(cIZElement, tShape.instanceshape)
                 'the thickness of the profile face is used for the railings
                 m_dblElmDropThickness = cIPROProfile.ThicknessForStairs
             End If
@@ -1213,6 +1215,8 @@ Public Class IPRORailings
                 Dim cTmpMtrx As ICApiIronCAD.IZMathMatrix = cScene.GetPositionTransform
                 'get actual Matrix
                 m_cIZMtrxPart = cTmpMtrx.Copy
+                ' The frame is kept unmirrored; the assembly's position carries the mirror.
+                If m_bMirrored Then m_cIZMtrxPart.MirrorAboutZXPlane()
             End If
         Catch ex As Exception
             MessageBox.Show("UpdateMatrix  " & ex.Message)

@@ -226,6 +226,122 @@ Partial Public Class IPROSteelEndCap
         End If
 
     End Function
+
+    ''' <summary>
+    ''' Stores the cap's data in its variable component; GetData reads the same slots back. Name
+    ''' slots 13-19 follow the steel's layout read in GetSteelData, except that 16 and 17 hold the
+    ''' cap's material: the steel's material code and file go to 20 and 21.
+    ''' </summary>
+    Private Sub SetData()
+        Dim objComp As Object
+        If m_objSteelCapShape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).Count = 0 Then
+            objComp = m_objSteelCapShape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).Add
+        Else
+            objComp = m_objSteelCapShape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).Item(1)
+        End If
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 0).Value = "IronPRO"
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 1).Value = "SteelEndCap"
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 0).Value = 0
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 1).Value = m_iSteelType
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 2).Value = m_dblS
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 3).Value = m_iPartNameMode
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 4).Value = m_iAutoPartNumber
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 5).Value = m_iIDNorma
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 6).Value = m_dblThickness
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 7).Value = m_iCapType
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 8).Value = m_iPlacement
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 9).Value = m_dblChamferRound
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 10).Value = m_iEndFound
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 11).Value = m_dblCapWidth
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 12).Value = m_dblCapHeight
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 13).Value = m_dblSteelWidth
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 14).Value = m_dblSteelHeight
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 15).Value = m_dblOffset
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 16).Value = CInt(m_bTriangShape)
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 17).Value = m_iShapePos
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 18).Value = CInt(m_bApplyHoles)
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 19).Value = CInt(m_bHole1_On)
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 20).Value = CInt(m_bHole2_On)
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 21).Value = CInt(m_bHole3_On)
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 22).Value = CInt(m_bHole4_On)
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 23).Value = m_dblHoleDiam
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 24).Value = m_dblDistX
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 25).Value = m_dblDistY
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 26).Value = m_dblDistA
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 27).Value = m_dblDistB
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 28).Value = m_dblLenReinforcement
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 29).Value = m_dblAltReinforcement
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 13).Value = m_strNorma
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 14).Value = m_strCodice
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 15).Value = m_strDataFile
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 16).Value = m_strCapMaterial
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 17).Value = m_strCapFileMaterial
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 18).Value = m_strNormDescr
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 19).Value = m_strUserNormative
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 20).Value = m_strMatCode
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 21).Value = m_strFileMaterial
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 47).Value = CInt(m_bUsePNPrefix)
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 47).Value = m_strPNPrefix
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 48).Value = CInt(m_bAddUserNamePrefix)
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 48).Value = m_strUserNamePrefix
+        objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 50).Value = m_iUnit
+    End Sub
+
+    ''' <summary>
+    ''' Reads back what SetData stored; False when the shape holds no cap data.
+    ''' </summary>
+    Private Function GetData() As Boolean
+        GetData = False
+        If m_objSteelCapShape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).Count > 0 Then
+            Dim objComp As Object = m_objSteelCapShape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).Item(1)
+            If objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 1).Value = "SteelEndCap" Then
+                m_iSteelType = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 1).Value
+                m_dblS = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 2).Value
+                m_iPartNameMode = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 3).Value
+                m_iAutoPartNumber = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 4).Value
+                m_iIDNorma = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 5).Value
+                m_dblThickness = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 6).Value
+                m_iCapType = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 7).Value
+                m_iPlacement = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 8).Value
+                m_dblChamferRound = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 9).Value
+                m_iEndFound = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 10).Value
+                m_dblCapWidth = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 11).Value
+                m_dblCapHeight = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 12).Value
+                m_dblSteelWidth = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 13).Value
+                m_dblSteelHeight = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 14).Value
+                m_dblOffset = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 15).Value
+                m_bTriangShape = CBool(objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 16).Value)
+                m_iShapePos = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 17).Value
+                m_bApplyHoles = CBool(objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 18).Value)
+                m_bHole1_On = CBool(objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 19).Value)
+                m_bHole2_On = CBool(objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 20).Value)
+                m_bHole3_On = CBool(objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 21).Value)
+                m_bHole4_On = CBool(objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 22).Value)
+                m_dblHoleDiam = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 23).Value
+                m_dblDistX = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 24).Value
+                m_dblDistY = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 25).Value
+                m_dblDistA = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 26).Value
+                m_dblDistB = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 27).Value
+                m_dblLenReinforcement = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 28).Value
+                m_dblAltReinforcement = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 29).Value
+                m_strNorma = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 13).Value
+                m_strCodice = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 14).Value
+                m_strDataFile = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 15).Value
+                m_strCapMaterial = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 16).Value
+                m_strCapFileMaterial = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 17).Value
+                m_strNormDescr = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 18).Value
+                m_strUserNormative = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 19).Value
+                m_strMatCode = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 20).Value
+                m_strFileMaterial = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 21).Value
+                m_bUsePNPrefix = CBool(objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 47).Value)
+                m_strPNPrefix = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 47).Value
+                m_bAddUserNamePrefix = CBool(objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 48).Value)
+                m_strUserNamePrefix = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 48).Value
+                m_iUnit = objComp.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triNumber, 50).Value
+                GetData = True
+            End If
+        End If
+    End Function
 #End Region
 
 #Region "Helper functions"

@@ -471,108 +471,116 @@ Partial Public Class IPROSteelEndCap
         End If
         'FINE LICENSE CHECKING
 
+        ' Without a valid licence the handler returns without touching the document or opening
+        ' the dialog.
+        If bIsTimeCodeValid Then
+            PlaceSteelEndCap(pDragDropHook, m_cIZBaseApp)
+        End If
+    End Sub
+    ''' <summary>
+    ''' What the cap drop does once the licence check has passed, with the application it found:
+    ''' the cap is made at the steel's nearer end and dlgSteelCap opens on it.
+    ''' </summary>
+    Friend Sub PlaceSteelEndCap(ByVal pDragDropHook As Object, ByVal cIZBaseApp As IZBaseApp)
+        m_cIZBaseApp = cIZBaseApp
         'Main Obj
         Dim dblZElem As Double 'Coord. Partenza
         Dim dblZRef As Double ' Coordinate Picking
         Dim dblZRet As Double 'Coord. Arrivo
 
-        ' Without a valid licence the handler returns without touching the document or opening
-        ' the dialog.
-        If bIsTimeCodeValid Then
-            m_objPage = pDragDropHook.page
-            m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc
-            'Test if dropped on a part
-            If pDragDropHook.HitElement IsNot Nothing Then
-                m_objSteelTShape = pDragDropHook.HitElement.Part(True)
-                'test if dropped on an IPROSteel
-                If (IsAnIronPROSteel(m_objSteelTShape.instanceshape)) Then
-                    ' get the steel profile
-                    m_cIZSteelElement = XFormTShapeToIZElement(m_cIZSceneDoc, pDragDropHook.HitElement.Part(True))
-                    ' get information about steel profile
-                    If GetSteelData(m_objSteelTShape.instanceshape) = False Then
-                        Exit Sub
-                    End If
-                    ' Profiles of steel types 10, 11, 12, 13 and 16 are rejected here. No cap
-                    ' or rib is created for them and no message is shown.
-                    If m_iSteelType = 10 Or
-                            m_iSteelType = 11 Or
-                            m_iSteelType = 12 Or
-                            m_iSteelType = 13 Or
-                            m_iSteelType = 16 Then
-                        Exit Sub
-                    End If
-                    ' get the drop point on the steel profile
-                    m_iPlacement = 0
-                    ' The registry default of 1 turns connectors on when the setting has never
-                    ' been saved. A stored value of "0" turns them off.
-                    m_bCreateConnectors = Val(GetSetting("IronPROXT-Steels", "Steels", "CreateJTAttach", 1)) <> 0
-                    dblZRef = pDragDropHook.HitElement.PickPointZ
-                    ' get the default cap material
-                    m_strCapMaterial = m_strMatCode
-                    m_strCapFileMaterial = m_strFileMaterial
-                    ' get the profile attachment points
-                    Dim oBoundingBox As New IPROElementBoundingBox(m_cIZSteelElement)
-                    ' If the bounding box cannot be calculated, both end coordinates stay 0
-                    ' and m_dblSteelLength keeps its earlier value. The cap is then placed at
-                    ' Z 0 of the profile.
-                    If oBoundingBox.CalculateBoundingBox(False) Then
-                        dblZElem = oBoundingBox.BoundPoint1.Z
-                        dblZRet = oBoundingBox.BoundPoint2.Z
-                        m_dblSteelLength = oBoundingBox.DistZ
-                    End If
-                    ' The far end (BoundPoint2, m_iEndFound = 1) is the default. The start end
-                    ' is chosen only when the pick point is strictly closer to it, so a tie
-                    ' goes to the far end. Example: box Z from 0 to 1000 and pick at 300 gives
-                    ' distances 300 and 700, so the start end is used and m_iEndFound becomes
-                    ' 0.
-                    Dim dblStartZ As Double = dblZRet
-                    m_iEndFound = 1
-                    Dim DistBoundPStart As Double = Abs(dblZElem - dblZRef)
-                    Dim DistBoundPEnd As Double = Abs(dblZRet - dblZRef)
-                    If DistBoundPStart < DistBoundPEnd Then
-                        dblStartZ = dblZElem
-                        m_iEndFound = 0
-                    End If
-                    ' get the rotation of the m_cIZSteelElement
-                    Dim pDX, pDY, pDZ As Double
-                    Dim pZTransformOfChildSC As IZSceneElement = m_cIZSteelElement
-                    Dim oMatrix As IZMathMatrix = pZTransformOfChildSC.GetTransformToParent()
-                    oMatrix.GetTranslation(pDX, pDY, pDZ)
-                    ' get the start point of the runner
-                    Dim dblZStart As New ZMathPoint
-                    Dim pUnits As New IPROUnits(m_cIZSteelElement)
-                    ' The bounding box values are in page units. They are converted to system
-                    ' length units before being used as a point coordinate.
-                    Dim dZLenght As Double = pUnits.ConvertUnits(Nothing, dblStartZ, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-                    dblZStart.Z = dZLenght
-                    ' Only Z is set before the transform. The point is taken on the profile's
-                    ' local Z axis at the chosen end and then carried into the parent space by
-                    ' the profile's transform.
-                    dblZStart.TransformBy(oMatrix)
-                    ' m_cIZSteelCapElement is used right after CreatePart, and nothing else in
-                    ' this method sets it.
-                    CreatePart()
-                    Dim SeEndCap As IZSceneElement = m_cIZSteelCapElement
-                    ' The cap first takes the profile's whole transform so it shares the
-                    ' profile's orientation. Then only its translation is replaced by the end
-                    ' point, which keeps the rotation and moves the origin.
-                    SeEndCap.SetPositionTransform(oMatrix)
-                    Dim oCapMatrix As IZMathMatrix = SeEndCap.GetPositionTransform
-                    oCapMatrix.SetTranslation(dblZStart.X, dblZStart.Y, dblZStart.Z)
-                    SeEndCap.SetPositionTransform(oCapMatrix)
-                    ' lancia dlgSteelCap
-                    Dim ptempHwnd As Integer
-                    ptempHwnd = pDragDropHook.application.hwnd
-                    ' The host window handle wraps the dialog's owner so the dialog stays in
-                    ' front of the CAD window.
-                    Dim oWnd As New Win32HWNDWrapper(New IntPtr(ptempHwnd))
-                    Dim dlgTmp As New dlgSteelCap
-                    dlgTmp.IPROSteelEndCap = Me
-                    ' Show with an owner is modeless, so this handler returns while the dialog
-                    ' stays open and keeps working on this instance through its
-                    ' IPROSteelEndCap property.
-                    dlgTmp.Show(oWnd)
+        m_objPage = pDragDropHook.page
+        m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc
+        'Test if dropped on a part
+        If pDragDropHook.HitElement IsNot Nothing Then
+            m_objSteelTShape = pDragDropHook.HitElement.Part(True)
+            'test if dropped on an IPROSteel
+            If (IsAnIronPROSteel(m_objSteelTShape.instanceshape)) Then
+                ' get the steel profile
+                m_cIZSteelElement = XFormTShapeToIZElement(m_cIZSceneDoc, pDragDropHook.HitElement.Part(True))
+                ' get information about steel profile
+                If GetSteelData(m_objSteelTShape.instanceshape) = False Then
+                    Exit Sub
                 End If
+                ' Profiles of steel types 10, 11, 12, 13 and 16 are rejected here. No cap
+                ' or rib is created for them and no message is shown.
+                If m_iSteelType = 10 Or
+                        m_iSteelType = 11 Or
+                        m_iSteelType = 12 Or
+                        m_iSteelType = 13 Or
+                        m_iSteelType = 16 Then
+                    Exit Sub
+                End If
+                ' get the drop point on the steel profile
+                m_iPlacement = 0
+                ' The registry default of 1 turns connectors on when the setting has never
+                ' been saved. A stored value of "0" turns them off.
+                m_bCreateConnectors = Val(GetSetting("IronPROXT-Steels", "Steels", "CreateJTAttach", 1)) <> 0
+                dblZRef = pDragDropHook.HitElement.PickPointZ
+                ' get the default cap material
+                m_strCapMaterial = m_strMatCode
+                m_strCapFileMaterial = m_strFileMaterial
+                ' get the profile attachment points
+                Dim oBoundingBox As New IPROElementBoundingBox(m_cIZSteelElement)
+                ' If the bounding box cannot be calculated, both end coordinates stay 0
+                ' and m_dblSteelLength keeps its earlier value. The cap is then placed at
+                ' Z 0 of the profile.
+                If oBoundingBox.CalculateBoundingBox(False) Then
+                    dblZElem = oBoundingBox.BoundPoint1.Z
+                    dblZRet = oBoundingBox.BoundPoint2.Z
+                    m_dblSteelLength = oBoundingBox.DistZ
+                End If
+                ' The far end (BoundPoint2, m_iEndFound = 1) is the default. The start end
+                ' is chosen only when the pick point is strictly closer to it, so a tie
+                ' goes to the far end. Example: box Z from 0 to 1000 and pick at 300 gives
+                ' distances 300 and 700, so the start end is used and m_iEndFound becomes
+                ' 0.
+                Dim dblStartZ As Double = dblZRet
+                m_iEndFound = 1
+                Dim DistBoundPStart As Double = Abs(dblZElem - dblZRef)
+                Dim DistBoundPEnd As Double = Abs(dblZRet - dblZRef)
+                If DistBoundPStart < DistBoundPEnd Then
+                    dblStartZ = dblZElem
+                    m_iEndFound = 0
+                End If
+                ' get the rotation of the m_cIZSteelElement
+                Dim pDX, pDY, pDZ As Double
+                Dim pZTransformOfChildSC As IZSceneElement = m_cIZSteelElement
+                Dim oMatrix As IZMathMatrix = pZTransformOfChildSC.GetTransformToParent()
+                oMatrix.GetTranslation(pDX, pDY, pDZ)
+                ' get the start point of the runner
+                Dim dblZStart As New ZMathPoint
+                Dim pUnits As New IPROUnits(m_cIZSteelElement)
+                ' The bounding box values are in page units. They are converted to system
+                ' length units before being used as a point coordinate.
+                Dim dZLenght As Double = pUnits.ConvertUnits(Nothing, dblStartZ, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                dblZStart.Z = dZLenght
+                ' Only Z is set before the transform. The point is taken on the profile's
+                ' local Z axis at the chosen end and then carried into the parent space by
+                ' the profile's transform.
+                dblZStart.TransformBy(oMatrix)
+                ' m_cIZSteelCapElement is used right after CreatePart, and nothing else in
+                ' this method sets it.
+                CreatePart()
+                Dim SeEndCap As IZSceneElement = m_cIZSteelCapElement
+                ' The cap first takes the profile's whole transform so it shares the
+                ' profile's orientation. Then only its translation is replaced by the end
+                ' point, which keeps the rotation and moves the origin.
+                SeEndCap.SetPositionTransform(oMatrix)
+                Dim oCapMatrix As IZMathMatrix = SeEndCap.GetPositionTransform
+                oCapMatrix.SetTranslation(dblZStart.X, dblZStart.Y, dblZStart.Z)
+                SeEndCap.SetPositionTransform(oCapMatrix)
+                ' lancia dlgSteelCap
+                Dim ptempHwnd As Integer
+                ptempHwnd = pDragDropHook.application.hwnd
+                ' The host window handle wraps the dialog's owner so the dialog stays in
+                ' front of the CAD window.
+                Dim oWnd As New Win32HWNDWrapper(New IntPtr(ptempHwnd))
+                Dim dlgTmp As New dlgSteelCap
+                dlgTmp.IPROSteelEndCap = Me
+                ' Show with an owner is modeless, so this handler returns while the dialog
+                ' stays open and keeps working on this instance through its
+                ' IPROSteelEndCap property.
+                dlgTmp.Show(oWnd)
             End If
         End If
     End Sub
@@ -617,83 +625,90 @@ Partial Public Class IPROSteelEndCap
         End If
         'FINE LICENSE CHECKING
 
+        If bIsTimeCodeValid Then
+            PlaceSteelRib(pDragDropHook, m_cIZBaseApp)
+        End If
+    End Sub
+    ''' <summary>
+    ''' What the rib drop does once the licence check has passed, as PlaceSteelEndCap with placement 1.
+    ''' </summary>
+    Friend Sub PlaceSteelRib(ByVal pDragDropHook As Object, ByVal cIZBaseApp As IZBaseApp)
+        m_cIZBaseApp = cIZBaseApp
         'Main Obj
         Dim dblZElem As Double 'Coord. Partenza
         Dim dblZRef As Double ' Coordinate Picking
         Dim dblZRet As Double 'Coord. Arrivo
 
-        If bIsTimeCodeValid Then
-            m_objPage = pDragDropHook.page
-            m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc
-            'Test if dropped on a part
-            If pDragDropHook.HitElement IsNot Nothing Then
-                m_objSteelTShape = pDragDropHook.HitElement.Part(True)
-                'test if dropped on an IPROSteel
-                If (IsAnIronPROSteel(m_objSteelTShape.instanceshape)) Then
-                    ' get the steel profile
-                    m_cIZSteelElement = XFormTShapeToIZElement(m_cIZSceneDoc, pDragDropHook.HitElement.Part(True))
-                    ' get information about steel profile
-                    If GetSteelData(m_objSteelTShape.instanceshape) = False Then
-                        Exit Sub
-                    End If
-                    If m_iSteelType = 10 Or
-                            m_iSteelType = 11 Or
-                            m_iSteelType = 12 Or
-                            m_iSteelType = 13 Or
-                            m_iSteelType = 16 Then
-                        Exit Sub
-                    End If
-                    ' get the drop point on the steel profile
-                    m_iPlacement = 1
-                    m_bCreateConnectors = Val(GetSetting("IronPROXT-Steels", "Steels", "CreateJTAttach", 1)) <> 0
-                    dblZRef = pDragDropHook.HitElement.PickPointZ
-                    ' get the default cap material
-
-                    m_strCapMaterial = m_strMatCode
-                    m_strCapFileMaterial = m_strFileMaterial
-                    ' get the profile attachment points
-                    Dim oBoundingBox As New IPROElementBoundingBox(m_cIZSteelElement)
-                    If oBoundingBox.CalculateBoundingBox(False) Then
-                        dblZElem = oBoundingBox.BoundPoint1.Z
-                        dblZRet = oBoundingBox.BoundPoint2.Z
-                        m_dblSteelLength = oBoundingBox.DistZ
-                    End If
-                    ' The nearest-end rule is the same as for the cap: the far end wins ties.
-                    Dim dblStartZ As Double = dblZRet
-                    m_iEndFound = 1
-                    Dim DistBoundPStart As Double = Abs(dblZElem - dblZRef)
-                    Dim DistBoundPEnd As Double = Abs(dblZRet - dblZRef)
-                    If DistBoundPStart < DistBoundPEnd Then
-                        dblStartZ = dblZElem
-                        m_iEndFound = 0
-                    End If
-                    ' get the rotation of the m_cIZSteelElement
-                    Dim pDX, pDY, pDZ As Double
-                    Dim pZTransformOfChildSC As IZSceneElement = m_cIZSteelElement
-                    Dim oMatrix As IZMathMatrix = pZTransformOfChildSC.GetTransformToParent()
-                    oMatrix.GetTranslation(pDX, pDY, pDZ)
-                    ' get the start point of the runner
-                    Dim dblZStart As New ZMathPoint
-                    Dim pUnits As New IPROUnits(m_cIZSteelElement)
-                    Dim dZLenght As Double = pUnits.ConvertUnits(Nothing, dblStartZ, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
-                    dblZStart.Z = dZLenght
-                    dblZStart.TransformBy(oMatrix)
-                    ' m_cIZSteelCapElement is used right after CreatePart, and nothing else in
-                    ' this method sets it.
-                    CreatePart()
-                    Dim SeEndCap As IZSceneElement = m_cIZSteelCapElement
-                    SeEndCap.SetPositionTransform(oMatrix)
-                    Dim oCapMatrix As IZMathMatrix = SeEndCap.GetPositionTransform
-                    oCapMatrix.SetTranslation(dblZStart.X, dblZStart.Y, dblZStart.Z)
-                    SeEndCap.SetPositionTransform(oCapMatrix)
-                    ' lancia dlgSteelCap
-                    Dim ptempHwnd As Integer
-                    ptempHwnd = pDragDropHook.application.hwnd
-                    Dim oWnd As New Win32HWNDWrapper(New IntPtr(ptempHwnd))
-                    Dim dlgTmp As New dlgSteelCap
-                    dlgTmp.IPROSteelEndCap = Me
-                    dlgTmp.Show(oWnd)
+        m_objPage = pDragDropHook.page
+        m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc
+        'Test if dropped on a part
+        If pDragDropHook.HitElement IsNot Nothing Then
+            m_objSteelTShape = pDragDropHook.HitElement.Part(True)
+            'test if dropped on an IPROSteel
+            If (IsAnIronPROSteel(m_objSteelTShape.instanceshape)) Then
+                ' get the steel profile
+                m_cIZSteelElement = XFormTShapeToIZElement(m_cIZSceneDoc, pDragDropHook.HitElement.Part(True))
+                ' get information about steel profile
+                If GetSteelData(m_objSteelTShape.instanceshape) = False Then
+                    Exit Sub
                 End If
+                If m_iSteelType = 10 Or
+                        m_iSteelType = 11 Or
+                        m_iSteelType = 12 Or
+                        m_iSteelType = 13 Or
+                        m_iSteelType = 16 Then
+                    Exit Sub
+                End If
+                ' get the drop point on the steel profile
+                m_iPlacement = 1
+                m_bCreateConnectors = Val(GetSetting("IronPROXT-Steels", "Steels", "CreateJTAttach", 1)) <> 0
+                dblZRef = pDragDropHook.HitElement.PickPointZ
+                ' get the default cap material
+
+                m_strCapMaterial = m_strMatCode
+                m_strCapFileMaterial = m_strFileMaterial
+                ' get the profile attachment points
+                Dim oBoundingBox As New IPROElementBoundingBox(m_cIZSteelElement)
+                If oBoundingBox.CalculateBoundingBox(False) Then
+                    dblZElem = oBoundingBox.BoundPoint1.Z
+                    dblZRet = oBoundingBox.BoundPoint2.Z
+                    m_dblSteelLength = oBoundingBox.DistZ
+                End If
+                ' The nearest-end rule is the same as for the cap: the far end wins ties.
+                Dim dblStartZ As Double = dblZRet
+                m_iEndFound = 1
+                Dim DistBoundPStart As Double = Abs(dblZElem - dblZRef)
+                Dim DistBoundPEnd As Double = Abs(dblZRet - dblZRef)
+                If DistBoundPStart < DistBoundPEnd Then
+                    dblStartZ = dblZElem
+                    m_iEndFound = 0
+                End If
+                ' get the rotation of the m_cIZSteelElement
+                Dim pDX, pDY, pDZ As Double
+                Dim pZTransformOfChildSC As IZSceneElement = m_cIZSteelElement
+                Dim oMatrix As IZMathMatrix = pZTransformOfChildSC.GetTransformToParent()
+                oMatrix.GetTranslation(pDX, pDY, pDZ)
+                ' get the start point of the runner
+                Dim dblZStart As New ZMathPoint
+                Dim pUnits As New IPROUnits(m_cIZSteelElement)
+                Dim dZLenght As Double = pUnits.ConvertUnits(Nothing, dblStartZ, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                dblZStart.Z = dZLenght
+                dblZStart.TransformBy(oMatrix)
+                ' m_cIZSteelCapElement is used right after CreatePart, and nothing else in
+                ' this method sets it.
+                CreatePart()
+                Dim SeEndCap As IZSceneElement = m_cIZSteelCapElement
+                SeEndCap.SetPositionTransform(oMatrix)
+                Dim oCapMatrix As IZMathMatrix = SeEndCap.GetPositionTransform
+                oCapMatrix.SetTranslation(dblZStart.X, dblZStart.Y, dblZStart.Z)
+                SeEndCap.SetPositionTransform(oCapMatrix)
+                ' lancia dlgSteelCap
+                Dim ptempHwnd As Integer
+                ptempHwnd = pDragDropHook.application.hwnd
+                Dim oWnd As New Win32HWNDWrapper(New IntPtr(ptempHwnd))
+                Dim dlgTmp As New dlgSteelCap
+                dlgTmp.IPROSteelEndCap = Me
+                dlgTmp.Show(oWnd)
             End If
         End If
     End Sub
@@ -780,6 +795,14 @@ Partial Public Class IPROSteelEndCap
             End If
             Exit Do
         Loop
+    End Sub
+    ''' <summary>
+    ''' IronCAD calls PreUpdate and Update on the cap's add-on (SetShapeBehavior routes them here).
+    ''' The cap keeps its geometry until the dialog rebuilds it, so there is nothing to do.
+    ''' </summary>
+    Public Sub PreUpdate(ByVal objShape As Object)
+    End Sub
+    Public Sub Update(ByVal objShape As Object)
     End Sub
 #End Region 'METODI DRAGDROP
     Public Sub UpdateConnectorState()

@@ -362,98 +362,107 @@ Public Class IPROSteelLibCap
         End If
 
         If bStat Then
-            'lancio la dialog
-            Dim oIPRODialogMgr As New IPRODialogMgr.IPRODialogMgr
-            Dim oIPROSteelDial As dlgSteelLibCap = oIPRODialogMgr.GetIPRODialog(m_cIZBaseApp, "dlgSteelLibCap")
-            ' Only one dialog at a time. An open cap dialog is brought to the front and this
-            ' instance is not handed to it. Any other open dialog blocks the launch.
-            If oIPROSteelDial Is Nothing Then
-                'Verify that no Other Dialogs are open. Only one Dialog can be at any time.
-                If oIPRODialogMgr.AreAllDialogsClosed(m_cIZBaseApp) = False Then
-                    Exit Sub
-                End If
-            Else
-                oIPROSteelDial.WindowState = Windows.Forms.FormWindowState.Normal
-                oIPROSteelDial.Activate()
-                oIPROSteelDial.Focus()
+            PlaceDroppedCap(pDragDropHook, m_cIZBaseApp)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' What the drop does once the licence check has passed, with the application it found: the
+    ''' cap takes the data of the steel under the drop and its nearer end, and dlgSteelLibCap opens.
+    ''' </summary>
+    Friend Sub PlaceDroppedCap(ByVal pDragDropHook As Object, ByVal cIZBaseApp As IRO.IZBaseApp)
+        m_cIZBaseApp = cIZBaseApp
+        'lancio la dialog
+        Dim oIPRODialogMgr As New IPRODialogMgr.IPRODialogMgr
+        Dim oIPROSteelDial As dlgSteelLibCap = oIPRODialogMgr.GetIPRODialog(m_cIZBaseApp, "dlgSteelLibCap")
+        ' Only one dialog at a time. An open cap dialog is brought to the front and this
+        ' instance is not handed to it. Any other open dialog blocks the launch.
+        If oIPROSteelDial Is Nothing Then
+            'Verify that no Other Dialogs are open. Only one Dialog can be at any time.
+            If oIPRODialogMgr.AreAllDialogsClosed(m_cIZBaseApp) = False Then
                 Exit Sub
             End If
+        Else
+            oIPROSteelDial.WindowState = Windows.Forms.FormWindowState.Normal
+            oIPROSteelDial.Activate()
+            oIPROSteelDial.Focus()
+            Exit Sub
+        End If
 
-            m_objPage = pDragDropHook.page
-            m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc()
+        m_objPage = pDragDropHook.page
+        m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc()
 
-            If Not pDragDropHook.HitElement Is Nothing Then
-                m_objSteelTShape = pDragDropHook.HitElement.Part(True)
+        If Not pDragDropHook.HitElement Is Nothing Then
+            m_objSteelTShape = pDragDropHook.HitElement.Part(True)
 
-                If Utils.isAnIronPROSteel(m_objSteelTShape.instanceshape) Then
-                    m_cIZSteelElement = Utils.XFormTShapeToIZElement(m_cIZSceneDoc, pDragDropHook.HitElement.Part(True))
+            If Utils.isAnIronPROSteel(m_objSteelTShape.instanceshape) Then
+                m_cIZSteelElement = Utils.XFormTShapeToIZElement(m_cIZSceneDoc, pDragDropHook.HitElement.Part(True))
 
-                    If Me.GetSteelData(m_objSteelTShape.instanceshape) Then
-                        ' Steel types 10, 11, 12, 13 and 16 take no cap, and no dialog opens for
-                        ' them.
-                        If (m_iSteelType = 10) Or (m_iSteelType = 11) Or (m_iSteelType = 12) Or (m_iSteelType = 13) Or (m_iSteelType = 16) Then
-                            Exit Sub
-                        End If
-
-                        'upgrade delle vecchie versioni di steel (<=1.0.0.5) --------------------------------
-                        If m_objSteelTShape.instanceshape.Components(IRI.EyeShapeComponentTypes.triParameters).Count = 0 Then
-                            Dim oIPROSteel As IPROSteels = New IPROSteels(m_objSteelTShape.instanceshape, m_cIZSteelElement)
-                            oIPROSteel.UpdateParams()
-                        Else                            'Non ha il parametro che categorizza le varie librerie --> è vecchio e lo aggiorno
-                            Dim oCompParams As Object = m_objSteelTShape.instanceshape.Components(IRI.EyeShapeComponentTypes.triParameters).Item(1)
-                            If oCompParams.NumberOfParameters < 2 Then
-                                Dim oIPROSteel As IPROSteels = New IPROSteels(m_cIZSteelElement, m_objSteelTShape.instanceshape)
-                                oIPROSteel.UpdateParams()
-                            End If
-                        End If
-
-                        'Setto il nome del sistema di Steel
-                        m_strSysSteelName = m_cIZSteelElement.SystemName
-
-                        Dim dblHitZ As Double = pDragDropHook.HitElement.PickPointZ
-                        ' The cap starts with the steel's material and material file. The dialog
-                        ' can change them afterwards.
-                        m_strCapMaterial = m_strMatCode
-                        m_strCapFileMaterial = m_strFileMaterial
-
-                        Dim dblSEndZ1 As Double
-                        Dim dblSEndZ2 As Double
-
-                        Dim oIPROElementBoundingBox As IPROElementBoundingBox = New IPROElementBoundingBox(m_cIZSteelElement)
-                        If oIPROElementBoundingBox.CalculateBoundingBox(False) Then
-                            dblSEndZ1 = oIPROElementBoundingBox.BoundPoint1.z
-                            dblSEndZ2 = oIPROElementBoundingBox.BoundPoint2.z
-                            m_dblSteelLength = oIPROElementBoundingBox.DistZ
-                        End If
-
-                        'mi calcolo quale delle 2 estremità del profilo è la più vicina 
-                        'al punto dove ho lanciato la dialog per capire su quale estremità
-                        'devo attaccare il tappo
-                        Dim dblSEndZ As Double = dblSEndZ2
-                        m_iEndFound = 1
-
-                        Dim dbl1 As Double = Math.Abs(dblSEndZ1 - dblHitZ)
-                        Dim dbl2 As Double = Math.Abs(dblSEndZ2 - dblHitZ)
-                        ' The end nearer the pick point is chosen, and a tie goes to end 1. For
-                        ' example, ends at z 0 and 1200 with a hit at z 900 give distances 900 and
-                        ' 300, so end 1 is chosen. If the bounding box fails, both ends stay 0 and
-                        ' end 1 is chosen.
-                        If dbl1 < dbl2 Then
-                            dblSEndZ = dblSEndZ1
-                            m_iEndFound = 0
-                        End If
-
-                        'lancio la dialog
-                        Dim hWnd As Integer = pDragDropHook.application.hwnd
-                        Dim oWin32Frame As New Win32HWNDWrapper(hWnd)
-                        Dim oNewSteelDial As New dlgSteelLibCap
-
-                        ' The dialog is registered before Show, so a second launch finds it and
-                        ' reactivates it instead of opening another.
-                        oIPRODialogMgr.StoreIPRODialog(m_cIZBaseApp, oNewSteelDial, "dlgSteelLibCap")
-                        oNewSteelDial.IPROSteelLibCap = Me
-                        oNewSteelDial.Show(oWin32Frame)
+                If Me.GetSteelData(m_objSteelTShape.instanceshape) Then
+                    ' Steel types 10, 11, 12, 13 and 16 take no cap, and no dialog opens for
+                    ' them.
+                    If (m_iSteelType = 10) Or (m_iSteelType = 11) Or (m_iSteelType = 12) Or (m_iSteelType = 13) Or (m_iSteelType = 16) Then
+                        Exit Sub
                     End If
+
+                    'upgrade delle vecchie versioni di steel (<=1.0.0.5) --------------------------------
+                    If m_objSteelTShape.instanceshape.Components(IRI.EyeShapeComponentTypes.triParameters).Count = 0 Then
+                        Dim oIPROSteel As IPROSteels = New IPROSteels(m_cIZSteelElement, m_objSteelTShape.instanceshape)
+                        oIPROSteel.UpdateParams()
+                    Else                            'Non ha il parametro che categorizza le varie librerie --> è vecchio e lo aggiorno
+                        Dim oCompParams As Object = m_objSteelTShape.instanceshape.Components(IRI.EyeShapeComponentTypes.triParameters).Item(1)
+                        If oCompParams.NumberOfParameters < 2 Then
+                            Dim oIPROSteel As IPROSteels = New IPROSteels(m_cIZSteelElement, m_objSteelTShape.instanceshape)
+                            oIPROSteel.UpdateParams()
+                        End If
+                    End If
+
+                    'Setto il nome del sistema di Steel
+                    m_strSysSteelName = m_cIZSteelElement.SystemName
+
+                    Dim dblHitZ As Double = pDragDropHook.HitElement.PickPointZ
+                    ' The cap starts with the steel's material and material file. The dialog
+                    ' can change them afterwards.
+                    m_strCapMaterial = m_strMatCode
+                    m_strCapFileMaterial = m_strFileMaterial
+
+                    Dim dblSEndZ1 As Double
+                    Dim dblSEndZ2 As Double
+
+                    Dim oIPROElementBoundingBox As IPROElementBoundingBox = New IPROElementBoundingBox(m_cIZSteelElement)
+                    If oIPROElementBoundingBox.CalculateBoundingBox(False) Then
+                        dblSEndZ1 = oIPROElementBoundingBox.BoundPoint1.z
+                        dblSEndZ2 = oIPROElementBoundingBox.BoundPoint2.z
+                        m_dblSteelLength = oIPROElementBoundingBox.DistZ
+                    End If
+
+                    'mi calcolo quale delle 2 estremità del profilo è la più vicina 
+                    'al punto dove ho lanciato la dialog per capire su quale estremità
+                    'devo attaccare il tappo
+                    Dim dblSEndZ As Double = dblSEndZ2
+                    m_iEndFound = 1
+
+                    Dim dbl1 As Double = Math.Abs(dblSEndZ1 - dblHitZ)
+                    Dim dbl2 As Double = Math.Abs(dblSEndZ2 - dblHitZ)
+                    ' The end nearer the pick point is chosen, and a tie goes to end 1. For
+                    ' example, ends at z 0 and 1200 with a hit at z 900 give distances 900 and
+                    ' 300, so end 1 is chosen. If the bounding box fails, both ends stay 0 and
+                    ' end 1 is chosen.
+                    If dbl1 < dbl2 Then
+                        dblSEndZ = dblSEndZ1
+                        m_iEndFound = 0
+                    End If
+
+                    'lancio la dialog
+                    Dim hWnd As Integer = pDragDropHook.application.hwnd
+                    Dim oWin32Frame As New Win32HWNDWrapper(hWnd)
+                    Dim oNewSteelDial As New dlgSteelLibCap
+
+                    ' The dialog is registered before Show, so a second launch finds it and
+                    ' reactivates it instead of opening another.
+                    oIPRODialogMgr.StoreIPRODialog(m_cIZBaseApp, oNewSteelDial, "dlgSteelLibCap")
+                    oNewSteelDial.IPROSteelLibCap = Me
+                    oNewSteelDial.Show(oWin32Frame)
                 End If
             End If
         End If
@@ -495,55 +504,75 @@ Public Class IPROSteelLibCap
         End If
 
         If bStat Then
-            'lancio la dialog
-            Dim oIPRODialogMgr As New IPRODialogMgr.IPRODialogMgr
-            Dim oIPROSteelDial As dlgSteelLibCap = oIPRODialogMgr.GetIPRODialog(m_cIZBaseApp, "dlgSteelLibCap")
-            If oIPROSteelDial Is Nothing Then
-                'Verify that no Other Dialogs are open. Only one Dialog can be at any time.
-                If oIPRODialogMgr.AreAllDialogsClosed(m_cIZBaseApp) = False Then
-                    Exit Sub
-                End If
-            Else
-                oIPROSteelDial.WindowState = Windows.Forms.FormWindowState.Normal
-                oIPROSteelDial.Activate()
-                oIPROSteelDial.Focus()
+            EditCap(objPart, m_cIZBaseApp)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' What the double click does once the licence check has passed, with the application it
+    ''' found: the selected cap's stored data and BOM are read and dlgSteelLibCap opens on them.
+    ''' </summary>
+    Friend Sub EditCap(ByVal objPart As Object, ByVal cIZBaseApp As IRO.IZBaseApp)
+        m_cIZBaseApp = cIZBaseApp
+        'lancio la dialog
+        Dim oIPRODialogMgr As New IPRODialogMgr.IPRODialogMgr
+        Dim oIPROSteelDial As dlgSteelLibCap = oIPRODialogMgr.GetIPRODialog(m_cIZBaseApp, "dlgSteelLibCap")
+        If oIPROSteelDial Is Nothing Then
+            'Verify that no Other Dialogs are open. Only one Dialog can be at any time.
+            If oIPRODialogMgr.AreAllDialogsClosed(m_cIZBaseApp) = False Then
                 Exit Sub
             End If
+        Else
+            oIPROSteelDial.WindowState = Windows.Forms.FormWindowState.Normal
+            oIPROSteelDial.Activate()
+            oIPROSteelDial.Focus()
+            Exit Sub
+        End If
 
-            m_objSteelCapShape = objPart
-            m_objPage = m_objSteelCapShape.application.activepage
-            m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc()
+        m_objSteelCapShape = objPart
+        m_objPage = m_objSteelCapShape.application.activepage
+        m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc()
 
-            'recupero l'elemento selezionato
-            Try
-                Dim oselMgr As IRO.IZSelectionMgr = m_cIZSceneDoc.SelectionMgr
-                Dim oSelectedElements As Object = oselMgr.GetSelectedElements()
-                If Not oSelectedElements Is Nothing Then
-                    If oSelectedElements.length > 0 Then
-                        ' The first selected element is taken as the cap being edited.
-                        m_cIZSteelCapElement = oSelectedElements(0)
-                    End If
+        'recupero l'elemento selezionato
+        Try
+            Dim oselMgr As IRO.IZSelectionMgr = m_cIZSceneDoc.SelectionMgr
+            Dim oSelectedElements As Object = oselMgr.GetSelectedElements()
+            If Not oSelectedElements Is Nothing Then
+                If oSelectedElements.length > 0 Then
+                    ' The first selected element is taken as the cap being edited.
+                    m_cIZSteelCapElement = oSelectedElements(0)
                 End If
-            Catch e As Exception
-            End Try
+            End If
+        Catch e As Exception
+        End Try
 
-            If Not m_cIZSteelCapElement Is Nothing Then
-                ' The edit dialog opens only when the shape carries the "SteelLibCap" data and the
-                ' BOM values could be read.
-                If Me.GetData() Then
-                    If Me.GetBOMInformation() Then
-                        Dim hWnd As Integer = m_objSteelCapShape.application.hwnd
-                        Dim oWin32Frame As New Win32HWNDWrapper(hWnd)
-                        Dim oNewSteelDial As New dlgSteelLibCap
+        If Not m_cIZSteelCapElement Is Nothing Then
+            ' The edit dialog opens only when the shape carries the "SteelLibCap" data and the
+            ' BOM values could be read.
+            If Me.GetData() Then
+                GetSteelElement()
+                If Me.GetBOMInformation() Then
+                    Dim hWnd As Integer = m_objSteelCapShape.application.hwnd
+                    Dim oWin32Frame As New Win32HWNDWrapper(hWnd)
+                    Dim oNewSteelDial As New dlgSteelLibCap
 
-                        oIPRODialogMgr.StoreIPRODialog(m_cIZBaseApp, oNewSteelDial, "dlgSteelLibCap")
-                        oNewSteelDial.IPROSteelLibCap = Me
-                        oNewSteelDial.OnEdit = True
-                        oNewSteelDial.Show(oWin32Frame)
-                    End If
+                    oIPRODialogMgr.StoreIPRODialog(m_cIZBaseApp, oNewSteelDial, "dlgSteelLibCap")
+                    oNewSteelDial.IPROSteelLibCap = Me
+                    oNewSteelDial.OnEdit = True
+                    oNewSteelDial.Show(oWin32Frame)
                 End If
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' IronCAD calls PreUpdate and Update on the cap's add-on (SetShapeBehavior routes them here).
+    ''' The cap follows the steel through its parameter expressions, so there is nothing to do.
+    ''' </summary>
+    Public Sub PreUpdate(ByVal objShape As Object)
+    End Sub
+
+    Public Sub Update(ByVal objShape As Object)
     End Sub
 
     Public Sub DeleteCapLibElement()
@@ -1275,7 +1304,7 @@ Public Class IPROSteelLibCap
 
     Public Function GetCustomData() As tCustomData()
         Try
-            Dim cIZCustomPropMgr As IRO.IZCustomPropMgr = m_cIZSteelCapElement(True)
+            Dim cIZCustomPropMgr As IRO.IZCustomPropMgr = m_cIZSteelCapElement.CustomProps(True)
             Dim tDCustoms(cIZCustomPropMgr.Count) As tCustomData
 
             ' The array has Count + 1 slots, so the last one stays empty. On any failure the
@@ -1303,7 +1332,7 @@ Public Class IPROSteelLibCap
             m_strPartNumber = cIZPart.BOMPartNumber
             m_bAddToBOM = cIZPart.IncludedInBOM
 
-            Dim cIZCustomPropMgr As IRO.IZCustomPropMgr = m_cIZSteelCapElement(True)
+            Dim cIZCustomPropMgr As IRO.IZCustomPropMgr = m_cIZSteelCapElement.CustomProps(True)
             m_tDCustoms = New tCustomData(25) {}
 
             ' 26 slots are used by default. Above 25 properties the array is resized to Count + 6
@@ -1330,7 +1359,7 @@ Public Class IPROSteelLibCap
 
     Private Sub AddCustomData(ByVal strTitle As String, ByVal oValue As Object, ByVal bReplace As Boolean)
         Try
-            Dim cIZCustomPropMgr As IRO.IZCustomPropMgr = m_cIZSteelCapElement(True)
+            Dim cIZCustomPropMgr As IRO.IZCustomPropMgr = m_cIZSteelCapElement.CustomProps(True)
 
             Dim nCustomIndex As Integer = -1
             ' The search runs from the end, so the last property with a matching title is the one
@@ -1388,6 +1417,7 @@ Public Class IPROSteelLibCap
         oIShape1.Variable(IRI.EyeVariableComponentVariables.triNumber, 14).Value = m_dblOffsetL2
 
         oIShape1.Variable(IRI.EyeVariableComponentVariables.triName, 10).Value = m_strLibModel
+        oIShape1.Variable(IRI.EyeVariableComponentVariables.triName, 11).Value = m_strSysSteelName
 
         oIShape1.Variable(IRI.EyeVariableComponentVariables.triName, 13).Value = m_strNorma
         oIShape1.Variable(IRI.EyeVariableComponentVariables.triName, 14).Value = m_strCodice
@@ -1429,6 +1459,10 @@ Public Class IPROSteelLibCap
                 m_dblOffsetL2 = cCompVariables.Variable(IRI.EyeVariableComponentVariables.triNumber, 14).Value
 
                 m_strLibModel = cCompVariables.Variable(IRI.EyeVariableComponentVariables.triName, 10).Value
+                ' The model in place and the steel it is bound to, as PlaceCapElement and the
+                ' parameter expressions of the drop left them.
+                m_strPreviousLibModel = m_strLibModel
+                m_strSysSteelName = cCompVariables.Variable(IRI.EyeVariableComponentVariables.triName, 11).Value
 
                 m_strNorma = cCompVariables.Variable(IRI.EyeVariableComponentVariables.triName, 13).Value
                 m_strCodice = cCompVariables.Variable(IRI.EyeVariableComponentVariables.triName, 14).Value
@@ -1453,8 +1487,25 @@ Public Class IPROSteelLibCap
         End If
     End Function
 
+    ''' <summary>
+    ''' Finds the steel the cap is bound to (by its system name, among the cap's siblings), so that an
+    ''' edit binds, places and attaches the cap as the drop did.
+    ''' </summary>
+    Private Sub GetSteelElement()
+        Dim cIZParent As IRO.IZElement = m_cIZSteelCapElement.GetParent
+        Dim cIZChild As IRO.IZElement = cIZParent.GetFirstChild
+        Do While Not cIZChild Is Nothing
+            If cIZChild.SystemName = m_strSysSteelName Then
+                m_cIZSteelElement = cIZChild
+                m_objSteelTShape = Utils.XformIZElementToTShape(m_objPage, cIZChild)
+                Exit Do
+            End If
+            cIZChild = cIZParent.GetNextChild
+        Loop
+    End Sub
+
     Private Function GetCustomData(ByVal cIZElem As IRO.IZElement) As Boolean
-        Dim cIZCustomPropMgr As IRO.IZCustomPropMgr = cIZElem(True)
+        Dim cIZCustomPropMgr As IRO.IZCustomPropMgr = cIZElem.CustomProps(True)
 
         ReDim m_tDCustoms(cIZCustomPropMgr.Count)
 

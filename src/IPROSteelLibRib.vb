@@ -364,83 +364,92 @@ Imports IronCADCOMInterop
         End If
         '''''''''''''''''''''''''''''''''''''''''
         If bLicOk Then
-            Dim ipDialogMgr As New IPRODialogMgr.IPRODialogMgr
-            'check if this dialog is already open
-            Dim ipDlg As dlgSteelLibRib = ipDialogMgr.GetIPRODialog(m_cIZBaseApp, "dlgSteelLibRib")
-            ' Only one rib dialog is allowed. An open one is brought back to the front. If any
-            ' other IPRO dialog is open, the command stops without a message.
-            If ipDlg Is Nothing Then
-                If Not ipDialogMgr.AreAllDialogsClosed(m_cIZBaseApp) Then
-                    Exit Sub
-                End If
-            Else
-                ipDlg.WindowState = Windows.Forms.FormWindowState.Normal
-                ipDlg.Activate()
-                ipDlg.Focus()
-                Exit Sub
-            End If
-            m_objPage = pDragDropHook.page
-            m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc
-            ' The drop must hit an element that is an IronPRO profile with readable profile data,
-            ' otherwise nothing is created.
-            If pDragDropHook.HitElement Is Nothing Then Exit Sub
-            m_objSteelTShape = pDragDropHook.HitElement.part(True)
-            If Not isAnIronPROSteel(m_objSteelTShape.instanceshape) Then Exit Sub
-            m_cIZSteelElement = XFormTShapeToIZElement(m_cIZSceneDoc, pDragDropHook.HitElement.part(True))
-            If Not GetSteelData(m_objSteelTShape.instanceshape) Then Exit Sub
-            ' These profile types are refused with a message. Ribs are not placed on them.
-            If (m_iSteelType = IPROSteels.SteelTypes.Trave_L) Or (m_iSteelType = IPROSteels.SteelTypes.Trave_HE_B) Or _
-                (m_iSteelType = IPROSteels.SteelTypes.Trave_HE_M) Or (m_iSteelType = IPROSteels.SteelTypes.Trave_IPE) Or _
-                (m_iSteelType = IPROSteels.SteelTypes.UPN) Or (m_iSteelType = IPROSteels.SteelTypes.RaggioS) _
-                Or (m_iSteelType = IPROSteels.SteelTypes.RubberFlat) Then
-                MsgBox(My.Resources.No_SteelRib, MsgBoxStyle.Exclamation)
-                Exit Sub
-            End If
-            ' A profile with no parameter component, or with fewer than two parameters, gets its
-            ' parameters rebuilt before the rib refers to them.
-            If m_objSteelTShape.instanceshape.Components(EyeShapeComponentTypes.triParameters).Count = 0 Then
-                Dim cSteel As New IPROSteels(m_objSteelTShape.instanceshape, m_cIZSteelElement)
-                cSteel.UpdateParams()
-            Else
-                If m_objSteelTShape.instanceshape.Components(EyeShapeComponentTypes.triParameters).Item(1).NumberOfParameters < 2 Then
-                    Dim cSteel As New IPROSteels(m_cIZSteelElement, m_objSteelTShape.instanceshape)
-                    cSteel.UpdateParams()
-                End If
-            End If
-            m_strSysSteelName = m_cIZSteelElement.SystemName
-            Dim modelZ As Double = pDragDropHook.hitelement.PickPointZ
-            ' A new rib starts with the profile's material code and material file. The dialog may
-            ' change them later.
-            m_strRibMaterial = m_strMatCode
-            m_strRibFileMaterial = m_strFileMaterial
-            Dim cIPROBoundingBox As New IPROElementBoundingBox(m_cIZSteelElement)
-            Dim boundPoint1Z, boundPoint2Z As Double
-            If cIPROBoundingBox.CalculateBoundingBox(False) Then
-                boundPoint1Z = cIPROBoundingBox.BoundPoint1.z
-                boundPoint2Z = cIPROBoundingBox.BoundPoint2.z
-                m_dblSteelLength = cIPROBoundingBox.DistZ
-            End If
-            Dim anchorZ As Double
-            anchorZ = boundPoint2Z
-            m_iEndFound = 1
-            Dim distA As Double = System.Math.Abs(boundPoint1Z - modelZ)
-            Dim distB As Double = System.Math.Abs(boundPoint2Z - modelZ)
-            ' The end whose Z is nearer the pick point wins, and a tie goes to end 1. Example:
-            ' bounds at Z 0 and 1000 with a pick at 300 gives distA 300 and distB 700, so end 0 is
-            ' chosen. If the bounding box cannot be computed, both bounds stay 0 and end 1 is
-            ' chosen.
-            If distA < distB Then
-                anchorZ = boundPoint1Z
-                m_iEndFound = 0
-            End If
-            Dim hwnd As Integer = pDragDropHook.application.hwnd
-            Dim hwndWrapper As New Win32HWNDWrapper(CType(hwnd, IntPtr))
-            ' instantiate and show the dialog
-            Dim ipDlgSteelLibRib As New dlgSteelLibRib
-            ipDialogMgr.StoreIPRODialog(m_cIZBaseApp, ipDlgSteelLibRib, "dlgSteelLibRib")
-            ipDlgSteelLibRib.IPROSteelLibRib = Me
-            ipDlgSteelLibRib.Show(hwndWrapper)
+            PlaceDroppedRib(pDragDropHook, m_cIZBaseApp)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' What the drop does once the licence check has passed, with the application it found: the
+    ''' rib takes the data of the steel under the drop and its nearer end, and dlgSteelLibRib opens.
+    ''' </summary>
+    Friend Sub PlaceDroppedRib(ByVal pDragDropHook As Object, ByVal cIZBaseApp As IZBaseApp)
+        m_cIZBaseApp = cIZBaseApp
+        Dim ipDialogMgr As New IPRODialogMgr.IPRODialogMgr
+        'check if this dialog is already open
+        Dim ipDlg As dlgSteelLibRib = ipDialogMgr.GetIPRODialog(m_cIZBaseApp, "dlgSteelLibRib")
+        ' Only one rib dialog is allowed. An open one is brought back to the front. If any
+        ' other IPRO dialog is open, the command stops without a message.
+        If ipDlg Is Nothing Then
+            If Not ipDialogMgr.AreAllDialogsClosed(m_cIZBaseApp) Then
+                Exit Sub
+            End If
+        Else
+            ipDlg.WindowState = Windows.Forms.FormWindowState.Normal
+            ipDlg.Activate()
+            ipDlg.Focus()
+            Exit Sub
+        End If
+        m_objPage = pDragDropHook.page
+        m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc
+        ' The drop must hit an element that is an IronPRO profile with readable profile data,
+        ' otherwise nothing is created.
+        If pDragDropHook.HitElement Is Nothing Then Exit Sub
+        m_objSteelTShape = pDragDropHook.HitElement.part(True)
+        If Not isAnIronPROSteel(m_objSteelTShape.instanceshape) Then Exit Sub
+        m_cIZSteelElement = XFormTShapeToIZElement(m_cIZSceneDoc, pDragDropHook.HitElement.part(True))
+        If Not GetSteelData(m_objSteelTShape.instanceshape) Then Exit Sub
+        ' These profile types are refused with a message. Ribs are not placed on them.
+        If (m_iSteelType = IPROSteels.SteelTypes.Trave_L) Or (m_iSteelType = IPROSteels.SteelTypes.Trave_HE_B) Or _
+            (m_iSteelType = IPROSteels.SteelTypes.Trave_HE_M) Or (m_iSteelType = IPROSteels.SteelTypes.Trave_IPE) Or _
+            (m_iSteelType = IPROSteels.SteelTypes.UPN) Or (m_iSteelType = IPROSteels.SteelTypes.RaggioS) _
+            Or (m_iSteelType = IPROSteels.SteelTypes.RubberFlat) Then
+            MsgBox(My.Resources.No_SteelRib, MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        ' A profile with no parameter component, or with fewer than two parameters, gets its
+        ' parameters rebuilt before the rib refers to them.
+        If m_objSteelTShape.instanceshape.Components(EyeShapeComponentTypes.triParameters).Count = 0 Then
+            Dim cSteel As New IPROSteels(m_cIZSteelElement, m_objSteelTShape.instanceshape)
+            cSteel.UpdateParams()
+        Else
+            If m_objSteelTShape.instanceshape.Components(EyeShapeComponentTypes.triParameters).Item(1).NumberOfParameters < 2 Then
+                Dim cSteel As New IPROSteels(m_cIZSteelElement, m_objSteelTShape.instanceshape)
+                cSteel.UpdateParams()
+            End If
+        End If
+        m_strSysSteelName = m_cIZSteelElement.SystemName
+        Dim modelZ As Double = pDragDropHook.hitelement.PickPointZ
+        ' A new rib starts with the profile's material code and material file. The dialog may
+        ' change them later.
+        m_strRibMaterial = m_strMatCode
+        m_strRibFileMaterial = m_strFileMaterial
+        Dim cIPROBoundingBox As New IPROElementBoundingBox(m_cIZSteelElement)
+        Dim boundPoint1Z, boundPoint2Z As Double
+        If cIPROBoundingBox.CalculateBoundingBox(False) Then
+            boundPoint1Z = cIPROBoundingBox.BoundPoint1.z
+            boundPoint2Z = cIPROBoundingBox.BoundPoint2.z
+            m_dblSteelLength = cIPROBoundingBox.DistZ
+        End If
+        Dim anchorZ As Double
+        anchorZ = boundPoint2Z
+        m_iEndFound = 1
+        Dim distA As Double = System.Math.Abs(boundPoint1Z - modelZ)
+        Dim distB As Double = System.Math.Abs(boundPoint2Z - modelZ)
+        ' The end whose Z is nearer the pick point wins, and a tie goes to end 1. Example:
+        ' bounds at Z 0 and 1000 with a pick at 300 gives distA 300 and distB 700, so end 0 is
+        ' chosen. If the bounding box cannot be computed, both bounds stay 0 and end 1 is
+        ' chosen.
+        If distA < distB Then
+            anchorZ = boundPoint1Z
+            m_iEndFound = 0
+        End If
+        Dim hwnd As Integer = pDragDropHook.application.hwnd
+        Dim hwndWrapper As New Win32HWNDWrapper(CType(hwnd, IntPtr))
+        ' instantiate and show the dialog
+        Dim ipDlgSteelLibRib As New dlgSteelLibRib
+        ipDialogMgr.StoreIPRODialog(m_cIZBaseApp, ipDlgSteelLibRib, "dlgSteelLibRib")
+        ipDlgSteelLibRib.IPROSteelLibRib = Me
+        ipDlgSteelLibRib.Show(hwndWrapper)
     End Sub
 
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -493,51 +502,71 @@ Imports IronCADCOMInterop
         End If
         '''''''''''''''''''''''''''''''''''''''''
         If bLicOk Then
-            Dim ipDialogMgr As New IPRODialogMgr.IPRODialogMgr
-            'check if this dialog is already open
-            Dim ipDlg As dlgSteelLibRib = ipDialogMgr.GetIPRODialog(m_cIZBaseApp, "dlgSteelLibRib")
-            If ipDlg Is Nothing Then
-                If Not ipDialogMgr.AreAllDialogsClosed(m_cIZBaseApp) Then
-                    Exit Sub
-                End If
-            Else
-                ipDlg.WindowState = Windows.Forms.FormWindowState.Normal
-                ipDlg.Activate()
-                ipDlg.Focus()
-                Exit Sub
-            End If
-            m_objSteelLibShape = objPart
-            m_objPage = m_objSteelLibShape.application.activepage
-            m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc
-            Try
-                With m_cIZSceneDoc.SelectionMgr
-                    ' While editing, the rib element is the first selected element. With no
-                    ' selection the dialog is not shown.
-                    Dim selObj As Object = .GetSelectedElements()
-                    If Not selObj Is Nothing Then
-                        If selObj.length > 0 Then
-                            m_cIZSteelLibElement = selObj(0)
-                        End If
-                    End If
-                End With
-            Catch ex As Exception
-            End Try
-            If m_cIZSteelLibElement Is Nothing Then
-                Exit Sub
-            End If
-            ' GetData fails unless the shape carries the "SteelLibRib" tag, so double-clicking
-            ' other shapes does nothing.
-            If Not GetData() Then Exit Sub
-            If Not GetBOMInformation() Then Exit Sub
-            ' instantiate and show the dialog
-            Dim hwnd As Integer = m_objSteelLibShape.application.hwnd
-            Dim hwndWrapper As New Win32HWNDWrapper(CType(hwnd, IntPtr))
-            Dim ipDlgSteelLibRib As New dlgSteelLibRib
-            ipDialogMgr.StoreIPRODialog(m_cIZBaseApp, ipDlgSteelLibRib, "dlgSteelLibRib")
-            ipDlgSteelLibRib.IPROSteelLibRib = Me
-            ipDlgSteelLibRib.OnEdit = True
-            ipDlgSteelLibRib.Show(hwndWrapper)
+            EditRib(objPart, m_cIZBaseApp)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' What the double click does once the licence check has passed, with the application it
+    ''' found: the selected rib's stored data and BOM are read and dlgSteelLibRib opens on them.
+    ''' </summary>
+    Friend Sub EditRib(ByVal objPart As Object, ByVal cIZBaseApp As IZBaseApp)
+        m_cIZBaseApp = cIZBaseApp
+        Dim ipDialogMgr As New IPRODialogMgr.IPRODialogMgr
+        'check if this dialog is already open
+        Dim ipDlg As dlgSteelLibRib = ipDialogMgr.GetIPRODialog(m_cIZBaseApp, "dlgSteelLibRib")
+        If ipDlg Is Nothing Then
+            If Not ipDialogMgr.AreAllDialogsClosed(m_cIZBaseApp) Then
+                Exit Sub
+            End If
+        Else
+            ipDlg.WindowState = Windows.Forms.FormWindowState.Normal
+            ipDlg.Activate()
+            ipDlg.Focus()
+            Exit Sub
+        End If
+        m_objSteelLibShape = objPart
+        m_objPage = m_objSteelLibShape.application.activepage
+        m_cIZSceneDoc = m_cIZBaseApp.ActiveDoc
+        Try
+            With m_cIZSceneDoc.SelectionMgr
+                ' While editing, the rib element is the first selected element. With no
+                ' selection the dialog is not shown.
+                Dim selObj As Object = .GetSelectedElements()
+                If Not selObj Is Nothing Then
+                    If selObj.length > 0 Then
+                        m_cIZSteelLibElement = selObj(0)
+                    End If
+                End If
+            End With
+        Catch ex As Exception
+        End Try
+        If m_cIZSteelLibElement Is Nothing Then
+            Exit Sub
+        End If
+        ' GetData fails unless the shape carries the "SteelLibRib" tag, so double-clicking
+        ' other shapes does nothing.
+        If Not GetData() Then Exit Sub
+        GetSteelElement()
+        If Not GetBOMInformation() Then Exit Sub
+        ' instantiate and show the dialog
+        Dim hwnd As Integer = m_objSteelLibShape.application.hwnd
+        Dim hwndWrapper As New Win32HWNDWrapper(CType(hwnd, IntPtr))
+        Dim ipDlgSteelLibRib As New dlgSteelLibRib
+        ipDialogMgr.StoreIPRODialog(m_cIZBaseApp, ipDlgSteelLibRib, "dlgSteelLibRib")
+        ipDlgSteelLibRib.IPROSteelLibRib = Me
+        ipDlgSteelLibRib.OnEdit = True
+        ipDlgSteelLibRib.Show(hwndWrapper)
+    End Sub
+
+    ''' <summary>
+    ''' IronCAD calls PreUpdate and Update on the rib's add-on (SetShapeBehavior routes them here).
+    ''' The rib follows the steel through its parameter expressions, so there is nothing to do.
+    ''' </summary>
+    Public Sub PreUpdate(ByVal objShape As Object)
+    End Sub
+
+    Public Sub Update(ByVal objShape As Object)
     End Sub
 
     Public Sub DeleteLibElement()
@@ -1344,6 +1373,7 @@ Imports IronCADCOMInterop
         oHistory.Variable(EyeVariableComponentVariables.triNumber, 13).Value = m_dblOffsetL1
         oHistory.Variable(EyeVariableComponentVariables.triNumber, 14).Value = m_dblOffsetL2
         oHistory.Variable(EyeVariableComponentVariables.triName, 10).Value = m_strLibModel
+        oHistory.Variable(EyeVariableComponentVariables.triName, 11).Value = m_strSysSteelName
         oHistory.Variable(EyeVariableComponentVariables.triName, 13).Value = m_strNorma
         oHistory.Variable(EyeVariableComponentVariables.triName, 14).Value = m_strCodice
         oHistory.Variable(EyeVariableComponentVariables.triName, 15).Value = m_strDataFile
@@ -1380,6 +1410,10 @@ Imports IronCADCOMInterop
                 m_dblOffsetL1 = objShape.Variable(EyeVariableComponentVariables.triNumber, 13).Value
                 m_dblOffsetL2 = objShape.Variable(EyeVariableComponentVariables.triNumber, 14).Value
                 m_strLibModel = objShape.Variable(EyeVariableComponentVariables.triName, 10).Value
+                ' The model in place and the steel it is bound to, as PlaceLibElement and the
+                ' parameter expressions of the drop left them.
+                m_strPreviousLibModel = m_strLibModel
+                m_strSysSteelName = objShape.Variable(EyeVariableComponentVariables.triName, 11).Value
                 m_strNorma = objShape.Variable(EyeVariableComponentVariables.triName, 13).Value
                 m_strCodice = objShape.Variable(EyeVariableComponentVariables.triName, 14).Value
                 m_strDataFile = objShape.Variable(EyeVariableComponentVariables.triName, 15).Value
@@ -1403,6 +1437,23 @@ Imports IronCADCOMInterop
             End If
         End If
     End Function
+
+    ''' <summary>
+    ''' Finds the steel the rib is bound to (by its system name, among the rib's siblings), so that an
+    ''' edit binds, turns and attaches the rib as the drop did.
+    ''' </summary>
+    Private Sub GetSteelElement()
+        Dim cIZParent As IZElement = m_cIZSteelLibElement.GetParent
+        Dim cIZChild As IZElement = cIZParent.GetFirstChild
+        Do While Not cIZChild Is Nothing
+            If cIZChild.SystemName = m_strSysSteelName Then
+                m_cIZSteelElement = cIZChild
+                m_objSteelTShape = XformIZElementToTShape(m_objPage, cIZChild)
+                Exit Do
+            End If
+            cIZChild = cIZParent.GetNextChild
+        Loop
+    End Sub
 
     Private Function GetCustomData(ByVal cIZElem As IZElement) As Boolean
         Dim cIZCustomPropMgr As IZCustomPropMgr = cIZElem.GetBomCustomPropMgr(True)

@@ -3,7 +3,7 @@ Imports IPRO.Library.Data
 Imports Infragistics.Win
 Imports System.Runtime.InteropServices
 
-Imports interop = Interop.ICApiIronCAD
+Imports interop
 
 Imports cx = ICAO.cx_ICAOCommon
 Imports pEx = IPROMain
@@ -21,12 +21,12 @@ Partial Public Class IPROSteelStairs
         ' to system length units using that stringer's own unit context.
         If m_cIZLateralDx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralDx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralDx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("Width")
                 If cIZParam IsNot Nothing Then
                     Dim objWidth
@@ -42,12 +42,12 @@ Partial Public Class IPROSteelStairs
 
         If m_cIZLateralSx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralSx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralSx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("Width")
                 If cIZParam IsNot Nothing Then
                     Dim objWidth
@@ -73,12 +73,12 @@ Partial Public Class IPROSteelStairs
     Public Sub SetLateralThickness(ByVal dVal As Double)
         If m_cIZLateralDx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralDx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralDx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("Thickness")
                 If cIZParam IsNot Nothing Then
                     Dim objThickness
@@ -94,12 +94,12 @@ Partial Public Class IPROSteelStairs
 
         If m_cIZLateralSx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralSx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralSx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("Thickness")
                 If cIZParam IsNot Nothing Then
                     Dim objThickness
@@ -121,12 +121,12 @@ Partial Public Class IPROSteelStairs
     Public Sub SetLateralFlangeC(ByVal dVal As Double)
         If m_cIZLateralDx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralDx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralDx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("C")
                 If cIZParam IsNot Nothing Then
                     Dim objC
@@ -142,12 +142,12 @@ Partial Public Class IPROSteelStairs
 
         If m_cIZLateralSx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralSx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralSx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("C")
                 If cIZParam IsNot Nothing Then
                     Dim objC
@@ -169,12 +169,12 @@ Partial Public Class IPROSteelStairs
     Private Sub SetLateralLength(ByVal dVal As Double)
         If m_cIZLateralDx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralDx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralDx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("Length")
                 If cIZParam IsNot Nothing Then
                     Dim objWidth
@@ -190,12 +190,12 @@ Partial Public Class IPROSteelStairs
 
         If m_cIZLateralSx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralSx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralSx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("Length")
                 If cIZParam IsNot Nothing Then
                     Dim objWidth
@@ -217,12 +217,12 @@ Partial Public Class IPROSteelStairs
 
         If m_cIZLateralDx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralDx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralDx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("Angle")
                 If cIZParam IsNot Nothing Then
                     cIZParam.Value = dblStairAngleRad
@@ -233,12 +233,12 @@ Partial Public Class IPROSteelStairs
 
         If m_cIZLateralSx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralSx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralSx
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("Angle")
                 If cIZParam IsNot Nothing Then
                     cIZParam.Value = dblStairAngleRad
@@ -255,13 +255,13 @@ Partial Public Class IPROSteelStairs
     Public Sub SetLateralStairValues()
         If m_cIZLateralDx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralDx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralDx
 
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("StairLength")
                 If cIZParam IsNot Nothing Then
                     Dim objWidth
@@ -275,9 +275,9 @@ Partial Public Class IPROSteelStairs
             End Try
 
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("StairHeight")
                 If cIZParam IsNot Nothing Then
                     Dim objWidth
@@ -293,13 +293,13 @@ Partial Public Class IPROSteelStairs
 
         If m_cIZLateralSx IsNot Nothing Then
             Dim objUTMain As New IPROUnits(m_cIZLateralSx)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZLateralSx
 
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("StairLength")
                 If cIZParam IsNot Nothing Then
                     Dim objWidth
@@ -313,9 +313,9 @@ Partial Public Class IPROSteelStairs
             End Try
 
             Try
-                Dim cIZParMgr As interop.IZParameterMgr
+                Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
                 cIZParMgr = cIZSceEle.ParameterMgr
-                Dim cIZParam As interop.IZParameter
+                Dim cIZParam As ICApiIronCAD.IZParameter
                 cIZParam = cIZParMgr.GetParameterByName("StairHeight")
                 If cIZParam IsNot Nothing Then
                     Dim objWidth
@@ -334,8 +334,8 @@ Partial Public Class IPROSteelStairs
     ''' This returns Nothing when the file is missing or the load throws. m_bFrontLateralModel is
     ''' reset first, so the flag never carries over from a previously loaded model.
     ''' </summary>
-    Private Function InsertLateral() As interop.IZElement
-        Dim cIZBaseAppSetups As interop.IZBaseAppSetups
+    Private Function InsertLateral() As ICApiIronCAD.IZElement
+        Dim cIZBaseAppSetups As ICApiIronCAD.IZBaseAppSetups
         m_bFrontLateralModel = False
         cIZBaseAppSetups = m_cIZBaseApp
         cIZBaseAppSetups.SilentMode = True
@@ -345,16 +345,16 @@ Partial Public Class IPROSteelStairs
         Dim strLateralPath As String = strLibraryPath & m_strModelLateral & ".ics"
         If System.IO.File.Exists(strLateralPath) Then
             Try
-                Dim cIZAss As interop.IZAssembly
+                Dim cIZAss As ICApiIronCAD.IZAssembly
                 cIZAss = m_cIZAssStairs
-                Dim cIZElementL As interop.IZElement
+                Dim cIZElementL As ICApiIronCAD.IZElement
                 cIZElementL = cIZAss.AddChildFromExternalFile(strLateralPath, False)
-                Dim cIZSceeneElement As interop.IZSceneElement
+                Dim cIZSceeneElement As ICApiIronCAD.IZSceneElement
                 cIZSceeneElement = cIZElementL
                 Try
-                    Dim cIZParmMgr As interop.IZParameterMgr
+                    Dim cIZParmMgr As ICApiIronCAD.IZParameterMgr
                     cIZParmMgr = cIZSceeneElement.ParameterMgr
-                    Dim cIZParm As interop.IZParameter
+                    Dim cIZParm As ICApiIronCAD.IZParameter
                     cIZParm = cIZParmMgr.GetParameterByName("FrontalModel")
                     If cIZParm IsNot Nothing Then
                         ' Any positive FrontalModel value marks the model as frontal. Zero, a
@@ -380,14 +380,14 @@ Partial Public Class IPROSteelStairs
     ''' </summary>
     Private Function InsertStep() As Boolean
         Dim bReturn As Boolean
-        Dim cIZBaseAppSetups As interop.IZBaseAppSetups
+        Dim cIZBaseAppSetups As ICApiIronCAD.IZBaseAppSetups
         cIZBaseAppSetups = m_cIZBaseApp
         cIZBaseAppSetups.SilentMode = True
         Dim strLibraryPath As String = Utils.GetStairsStepsFolder()
         Dim strStepPath As String = strLibraryPath & m_strModelStepName & ".ics"
         If System.IO.File.Exists(strStepPath) Then
             Try
-                Dim cIZAss As interop.IZAssembly
+                Dim cIZAss As ICApiIronCAD.IZAssembly
                 cIZAss = m_cIZAssStairs
                 m_cIZStepElement = cIZAss.AddChildFromExternalFile(strStepPath, False)
                 bReturn = True
@@ -403,14 +403,14 @@ Partial Public Class IPROSteelStairs
     ''' </summary>
     Private Function InsertLanding() As Boolean
         Dim bReturn As Boolean
-        Dim cIZBaseAppSetups As interop.IZBaseAppSetups
+        Dim cIZBaseAppSetups As ICApiIronCAD.IZBaseAppSetups
         cIZBaseAppSetups = m_cIZBaseApp
         cIZBaseAppSetups.SilentMode = True
         Dim strLibraryPath As String = Utils.GetStairsLandingFolder()
         Dim strLandingPath As String = strLibraryPath & m_strModelLanding & ".ics"
         If System.IO.File.Exists(strLandingPath) Then
             Try
-                Dim cIZAss As interop.IZAssembly
+                Dim cIZAss As ICApiIronCAD.IZAssembly
                 cIZAss = m_cIZAssStairs
                 m_cIZLandingElm = cIZAss.AddChildFromExternalFile(strLandingPath, False)
                 bReturn = True
@@ -440,12 +440,12 @@ Partial Public Class IPROSteelStairs
                 End If
             End If
             Dim objUT As New IPROUnits(m_cIZSceneDoc)
-            Dim cIZSceEle As interop.IZSceneElement
+            Dim cIZSceEle As ICApiIronCAD.IZSceneElement
             cIZSceEle = m_cIZStepElement
-            Dim cIZParMgr As interop.IZParameterMgr
-            Dim cIZParam As interop.IZParameter
-            Dim cIZParamD As interop.IZParameter
-            Dim cIZParamT As interop.IZParameter
+            Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
+            Dim cIZParam As ICApiIronCAD.IZParameter
+            Dim cIZParamD As ICApiIronCAD.IZParameter
+            Dim cIZParamT As ICApiIronCAD.IZParameter
             Try
                 cIZParMgr = cIZSceEle.ParameterMgr
                 cIZParam = cIZParMgr.GetParameterByName("Width")
@@ -479,9 +479,9 @@ Partial Public Class IPROSteelStairs
             End Try
 
             Try
-                Dim cIZAttMgrStair As interop.IZAttributeMgr
+                Dim cIZAttMgrStair As ICApiIronCAD.IZAttributeMgr
                 cIZAttMgrStair = m_cIZStepElement.AttributeMgr
-                Dim cIZAttSetStepStairs As interop.IZAttributeSet
+                Dim cIZAttSetStepStairs As ICApiIronCAD.IZAttributeSet
                 ' This tags the template step with an attribute set named "IPROSteelStairsStep".
                 cIZAttSetStepStairs = cIZAttMgrStair.CreateAttributeSet("IPROSteelStairsStep")
             Catch ex As Exception
@@ -498,14 +498,14 @@ Partial Public Class IPROSteelStairs
     ''' This returns Nothing when no step template has been inserted. Otherwise it returns the first
     ''' element produced by CreateLinks with a count of 1.
     ''' </summary>
-    Private Function CopyStepElement() As interop.IZElement
-        Dim cIZEleTemp As interop.IZElement
+    Private Function CopyStepElement() As ICApiIronCAD.IZElement
+        Dim cIZEleTemp As ICApiIronCAD.IZElement
         If m_cIZStepElement IsNot Nothing Then
-            Dim cIZSv As interop.IZSceneElement
-            Dim cIZMtxLocal As interop.ZMathMatrix
+            Dim cIZSv As ICApiIronCAD.IZSceneElement
+            Dim cIZMtxLocal As ICApiIronCAD.ZMathMatrix
             Dim cIZEleClone As Object
             cIZSv = m_cIZStepElement
-            cIZMtxLocal = New interop.ZMathMatrix
+            cIZMtxLocal = New ICApiIronCAD.ZMathMatrix
             cIZEleClone = cIZSv.CreateLinks(1, cIZMtxLocal)
             cIZEleTemp = cIZEleClone(0)
         Else
@@ -513,7 +513,7 @@ Partial Public Class IPROSteelStairs
         End If
         Return cIZEleTemp
     End Function
-    Private Sub PlaceStep(ByVal cIZStep As interop.IZElement, ByVal dH As Double)
+    Private Sub PlaceStep(ByVal cIZStep As ICApiIronCAD.IZElement, ByVal dH As Double)
         Dim ObjUT As New IPROUnits(cIZStep)
         Dim dblX, dblY, dblZ As Double
         m_cIZMtrxPart.GetTranslation(dblX, dblY, dblZ)
@@ -526,7 +526,7 @@ Partial Public Class IPROSteelStairs
             dblX2 = 0
         End If
 
-        Dim sviTemp As interop.IZSceneElement
+        Dim sviTemp As ICApiIronCAD.IZSceneElement
         sviTemp = cIZStep
         ' The part matrix is applied first so the step takes its orientation. Only the translation
         ' is replaced below, so that rotation is kept.
@@ -543,11 +543,11 @@ Partial Public Class IPROSteelStairs
 
         Dim dblY2 As Double = ObjUT.ConvertUnits(Nothing, dblY1, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
-        Dim cIZPointTemp As interop.ZMathPoint
-        Dim cIZNewMtx As interop.ZMathMatrix
+        Dim cIZPointTemp As ICApiIronCAD.ZMathPoint
+        Dim cIZNewMtx As ICApiIronCAD.ZMathMatrix
 
-        cIZPointTemp = New interop.ZMathPoint
-        cIZNewMtx = New interop.ZMathMatrix
+        cIZPointTemp = New ICApiIronCAD.ZMathPoint
+        cIZNewMtx = New ICApiIronCAD.ZMathMatrix
 
         cIZPointTemp.X = dblX2
         cIZPointTemp.Y = dblY2
@@ -557,7 +557,7 @@ Partial Public Class IPROSteelStairs
         ' them into the position written into the step's own transform.
         cIZPointTemp.TransformBy(m_cIZMtrxPart)
 
-        Dim cIZMatComponent As interop.IZMathMatrix
+        Dim cIZMatComponent As ICApiIronCAD.IZMathMatrix
         cIZMatComponent = sviTemp.GetPositionTransform()
         cIZMatComponent.SetTranslation(cIZPointTemp.X, cIZPointTemp.Y, cIZPointTemp.Z)
 
@@ -569,13 +569,13 @@ Partial Public Class IPROSteelStairs
 
     End Sub
 
-    Private Sub ApplyParamsToStep(ByVal cIZStepElm As interop.IZElement)
+    Private Sub ApplyParamsToStep(ByVal cIZStepElm As ICApiIronCAD.IZElement)
         Dim ObjUT As New IPROUnits(cIZStepElm)
 
-        Dim cIZSceEle As interop.IZSceneElement
-        Dim cIZParMgr As interop.IZParameterMgr
-        Dim cIZParam As interop.IZParameter
-        Dim cIZParamScrewOffset As interop.IZParameter
+        Dim cIZSceEle As ICApiIronCAD.IZSceneElement
+        Dim cIZParMgr As ICApiIronCAD.IZParameterMgr
+        Dim cIZParam As ICApiIronCAD.IZParameter
+        Dim cIZParamScrewOffset As ICApiIronCAD.IZParameter
         cIZSceEle = cIZStepElm
 
 

@@ -104,7 +104,7 @@ Partial Public Class IPROSteelStairs
         ' The profile is extended against the left member only when one exists. This runs after
         ' both rotations so the extend works on the final pose.
         If Not m_cIPROSteelLeft Is Nothing Then
-            Dim cIPROExtend As New LibraryData.IPROExtend
+            Dim cIPROExtend As New IPROExtend
             With cIPROExtend
                 .ICPage = m_objPage
                 .IZBaseApp = m_cIZBaseApp
@@ -182,7 +182,7 @@ Partial Public Class IPROSteelStairs
         ' The profile is extended against the right member only when one exists, after the
         ' rotation has set the final pose.
         If Not m_cIPROSteelRight Is Nothing Then
-            Dim cIPROExtend As New LibraryData.IPROExtend
+            Dim cIPROExtend As New IPROExtend
             With cIPROExtend
                 .ICPage = m_objPage
                 .IZBaseApp = m_cIZBaseApp
@@ -434,7 +434,7 @@ Partial Public Class IPROSteelStairs
         ' skips the extend.
         If Not m_cLandingSteels(1) Is Nothing Then
             Dim cIPROSteelPrev As IPROSteels = m_cLandingSteels(1)
-            Dim cIPROExtend As New LibraryData.IPROExtend
+            Dim cIPROExtend As New IPROExtend
             With cIPROExtend
                 .ICPage = m_objPage
                 .IZBaseApp = m_cIZBaseApp
@@ -574,7 +574,7 @@ Partial Public Class IPROSteelStairs
         ' skips the extend.
         If Not m_cLandingSteels(0) Is Nothing Then
             Dim cIPROSteelPrev As IPROSteels = m_cLandingSteels(0)
-            Dim cIPROExtend As New LibraryData.IPROExtend
+            Dim cIPROExtend As New IPROExtend
             With cIPROExtend
                 .ICPage = m_objPage
                 .IZBaseApp = m_cIZBaseApp

@@ -33,6 +33,10 @@ Partial Public Class IPROSteelStairs
     Private m_dblLandingThickness As Double
     Private m_dblLandingWidth As Double
     Private m_iLandingType As Integer
+    ''' <summary>
+    ''' The meaning and count of the slots depend on the landing type: 3 for type 0, 5 for types 1
+    ''' and 2, 7 for type 3.
+    ''' </summary>
     Private m_cLandingSteels() As IPROSteels
     Private m_cIZLandingElm As IZElement
     Private m_dblLandingOffset As Double
@@ -518,6 +522,17 @@ Partial Public Class IPROSteelStairs
 
         If bLicensed = False Then Return
 
+        EditStair(objAssStair, m_cIZBaseApp)
+    End Sub
+
+    ''' <summary>
+    ''' What the double click does once the licence check has passed, with the application it found:
+    ''' the selected stair's children and attribute set are read back, a preview is built and
+    ''' dlgSteelStairs opens in edit mode.
+    ''' </summary>
+    Friend Sub EditStair(ByVal objAssStair As Object, ByVal cIZBaseApp As zcsade.IZBaseApp)
+        m_cIZBaseApp = cIZBaseApp
+        Dim objIronCADApp As Object = objAssStair.application
         Dim objDlgMgr As IPRODialogMgr.IPRODialogMgr = New IPRODialogMgr.IPRODialogMgr
         ' One stairs dialog per application. If one is already open, it is restored and brought
         ' forward, and nothing is re-read from the scene.
@@ -781,6 +796,17 @@ Partial Public Class IPROSteelStairs
             End If
         End If
 
+        PlaceDroppedStair(objAssStair, pDragDropHook, m_cIZBaseApp, bLicensed)
+    End Sub
+
+    ''' <summary>
+    ''' What the drop does after the licence check, with the application it found and the check's
+    ''' result: a refused (or unselected) drop is deleted; otherwise the preview's box is read and
+    ''' dlgSteelStairs opens on it.
+    ''' </summary>
+    Friend Sub PlaceDroppedStair(ByVal objAssStair As Object, ByVal pDragDropHook As Object, ByVal cIZBaseApp As zcsade.IZBaseApp, ByVal bLicensed As Boolean)
+        m_cIZBaseApp = cIZBaseApp
+        Dim objDlgMgr As IPRODialogMgr.IPRODialogMgr = New IPRODialogMgr.IPRODialogMgr
         ' The page is taken before the licence result is acted on, because the delete branch below
         ' needs it to refresh.
         m_objPage = pDragDropHook.page

@@ -429,16 +429,16 @@ Partial Public Class IPROSteels
                 Select Case ext_sup_UM.ToLower
                     Case "mmq"
                     Case "cmq"
-                        ext_sup = ext_sup / 10
-                    Case "dmq"
                         ext_sup = ext_sup / 100
+                    Case "dmq"
+                        ext_sup = ext_sup / 10000
                     Case "mq"
-                        ext_sup = ext_sup / 1000
+                        ext_sup = ext_sup / 1000000
                     Case Else
                         ' An unknown unit falls back to "mmq".
                         ext_sup_UM = "mmq"
                 End Select
-                AddCustomData(ext_sup_Desc, Math.Round(m_dblPerimeter * m_dblL, iNumOfDecimals_ext_sup).ToString().Replace(",", "."), True)
+                AddCustomData(ext_sup_Desc, Math.Round(ext_sup, iNumOfDecimals_ext_sup).ToString().Replace(",", "."), True)
             End If
         Catch ex As Exception
 

@@ -53,8 +53,8 @@ Partial Public Class IPROSteels
                 CreateTArr(m_objShapePart, Val(strValues(1)), Val(strValues(3)), Val(strValues(4)), Val(strValues(5)), Val(strValues(6)), Val(strValues(7)), Val(strValues(4)), dblL)
             Case SteelTypes.PROF_TYPE_TUBO
                 CreateTubo(m_objShapePart, Val(strValues(1)), dS, dblL)
-                ' For example, a catalogue value of 30 gives 30 × 2π ≈ 188.5.
-                m_dblPerimeter = Val(strValues(1)) * Math.PI * 2
+                ' The catalogue value is the diameter: 30 gives 30 × π ≈ 94.2.
+                m_dblPerimeter = Val(strValues(1)) * Math.PI
             Case SteelTypes.PROF_TYPE_CAVRETT
                 GetIntExtRadius(dRIntCav, dRIntExt, iUnit)
                 CreateRettCavo(m_objShapePart, Val(strValues(1)), Val(strValues(4)), dRIntExt, dRIntCav, dS, dblL)
@@ -496,6 +496,78 @@ Public Partial Class IPROSteels
         setBOMInformations(objPart)
         objPart.update()
         objPart.page.update()
+    End Sub
+
+    '----------------------------------------------------------------------------
+    ' Name:		UpdateParams
+    ' Purpose:  Gives the steel the parameters the library caps and ribs bind to
+    '           (Params\S, RInt, A, E, R, LRib...): the section is read from the data
+    '           file as in CreateInPart and written by the ParamUtils function of its type
+    ' Input:    none
+    ' Output:   none
+    ' Returns:	none
+    '----------------------------------------------------------------------------
+    Public Sub UpdateParams()
+        Dim vElement() As String = Nothing
+        Dim v() As String = Nothing
+        Dim dRExt As Double, dRInt As Double
+        Dim strLibraryDataFolder As String = GetLibraryDataFolder(m_iIDNorma)
+        If strLibraryDataFolder = "" Then
+            strLibraryDataFolder = GetNormeFolder() & "Norme\User\" & m_strUserNormative & "\"
+            If Not Directory.Exists(strLibraryDataFolder) Then Exit Sub
+        End If
+        If Not GetComponentData(strLibraryDataFolder & GetLibraryCompFolder(0) & m_strDataFile, m_strCodice, m_iUnit, vElement) Then Exit Sub
+        ' The values in scene units, picked by position as CreateComponent gives them to the builders.
+        ConverArrayToSceneUnit(m_objShapePart.page, vElement, v, m_iUnit)
+        Dim dS As Double = ConvertToSceneUnit(m_objShapePart.page, m_dblS, m_iUnit)
+        Select Case m_iSteelType
+            Case SteelTypes.PROF_TYPE_HE
+                CreateParamHE(m_objShapePart, Val(v(1)), Val(v(3)), Val(v(4)), Val(v(5)), Val(v(6)))
+            Case SteelTypes.PROF_TYPE_IPN
+                CreateParamIPN(m_objShapePart, Val(v(1)), Val(v(3)), Val(v(4)), Val(v(5)), Val(v(6)), Val(v(7)))
+            Case SteelTypes.PROF_TYPE_UPN
+                CreateParamUPN(m_objShapePart, Val(v(1)), Val(v(3)), Val(v(4)), Val(v(5)), Val(v(6)), Val(v(7)))
+            Case SteelTypes.PROF_TYPE_L
+                CreateParamL(m_objShapePart, Val(v(1)), Val(v(3)), Val(v(4)), Val(v(5)), Val(v(6)))
+            Case SteelTypes.PROF_TYPE_T
+                CreateParamT(m_objShapePart, Val(v(1)), Val(v(3)), Val(v(4)), Val(v(5)))
+            Case SteelTypes.PROF_TYPE_TARR
+                CreateParamTArr(m_objShapePart, Val(v(1)), Val(v(3)), Val(v(4)), Val(v(5)), Val(v(6)), Val(v(7)), Val(v(4)))
+            Case SteelTypes.PROF_TYPE_TUBO
+                CreateParamTubo(m_objShapePart, Val(v(1)), dS)
+            Case SteelTypes.PROF_TYPE_CAVRETT
+                GetIntExtRadius(dRExt, dRInt, m_iUnit)
+                CreateParamRettCavo(m_objShapePart, Val(v(1)), Val(v(4)), dRInt, dRExt, dS)
+            Case SteelTypes.PROF_TYPE_CAVQUADRO
+                GetIntExtRadius(dRExt, dRInt, m_iUnit)
+                CreateParamRettCavo(m_objShapePart, Val(v(1)), Val(v(1)), dRInt, dRExt, dS)
+            Case SteelTypes.PROF_TYPE_PIATTO
+                CreateParamRett(m_objShapePart, Val(v(1)), dS)
+            Case SteelTypes.PROF_TYPE_TONDO
+                CreateParamTondo(m_objShapePart, Val(v(1)))
+            Case SteelTypes.PROF_TYPE_QUADRO
+                CreateParamRett(m_objShapePart, Val(v(1)), Val(v(1)))
+            Case SteelTypes.PROF_TYPE_OMEGA
+                GetIntExtRadius(dRExt, dRInt, m_iUnit)
+                CreateParamOmega(m_objShapePart, Val(v(1)), Val(v(4)), Val(v(5)), Val(v(6)), dS, dRExt, dRInt)
+            Case SteelTypes.PROF_TYPE_C
+                GetIntExtRadius(dRExt, dRInt, m_iUnit)
+                CreateParamC(m_objShapePart, Val(v(1)), Val(v(4)), Val(v(5)), dS, dRExt, dRInt)
+            Case SteelTypes.PROF_TYPE_LF
+                GetIntExtRadius(dRExt, dRInt, m_iUnit)
+                CreateParamLF(m_objShapePart, Val(v(1)), Val(v(4)), dS, dRExt, dRInt)
+            Case SteelTypes.PROF_TYPE_Z
+                GetIntExtRadius(dRExt, dRInt, m_iUnit)
+                CreateParamZ(m_objShapePart, Val(v(1)), Val(v(4)), Val(v(5)), dS, dRExt, dRInt)
+            Case SteelTypes.PROF_TYPE_U
+                GetIntExtRadius(dRExt, dRInt, m_iUnit)
+                CreateParamU(m_objShapePart, Val(v(1)), Val(v(4)), dS, dRExt, dRInt)
+            Case SteelTypes.PROF_TYPE_TUBOPEN
+                GetIntExtRadius(dRExt, dRInt, m_iUnit)
+                CreateParamTubOpen(m_objShapePart, Val(v(1)), Val(v(4)), dS, dRExt, dRInt)
+            Case SteelTypes.PROF_TYPE_UPE
+                CreateParamUPE(m_objShapePart, Val(v(1)), Val(v(3)), Val(v(4)), Val(v(5)), Val(v(6)), Val(v(7)))
+        End Select
     End Sub
 
 End Class

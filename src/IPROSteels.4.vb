@@ -46,38 +46,38 @@ Partial Public Class IPROSteels
                 Dim dAngle As Double = 90
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dx + x / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dx + x / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 ' The face frame sits half the face width in from the start end. Faces 1 and 3 use
                 ' x and faces 2 and 4 use y.
-                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + x / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + x / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 objMatrix.SetTranslation(dX1, dY1, dZ1)
             Case 2 ' Face 2
                 vtAxisRot.SetPosition(-1.0, 0, 0)
                 Dim dAngle As Double = 90
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy + y / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + y / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy + y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 objMatrix.SetTranslation(dX1, dY1, dZ1)
             Case 3 ' Face 3
                 vtAxisRot.SetPosition(0, -1.0, 0)
                 Dim dAngle As Double = 90
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dx - x / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + x / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dx - x / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + x / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 objMatrix.SetTranslation(dX1, dY1, dZ1)
             Case 4 ' Face 4
                 vtAxisRot.SetPosition(1.0, 0, 0)
                 Dim dAngle As Double = 90
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy - y / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + y / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy - y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 objMatrix.SetTranslation(dX1, dY1, dZ1)
         End Select
 
@@ -132,9 +132,9 @@ Partial Public Class IPROSteels
                 Dim dAngle As Double = 90
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dx + x / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - x / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dx + x / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - x / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 objMatrix.SetTranslation(dX1, dY1, dZ1)
             Case 2 ' Face 2
                 vtAxisRot.SetPosition(-1.0, 0, 0)
@@ -144,27 +144,27 @@ Partial Public Class IPROSteels
                 ' Ruota matrice
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy + y / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - y / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy + y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 objMatrix.SetTranslation(dX1, dY1, dZ1)
             Case 3 ' Face 3
                 vtAxisRot.SetPosition(0, -1.0, 0)
                 Dim dAngle As Double = 90
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dx - x / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - x / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dx - x / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - x / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 objMatrix.SetTranslation(dX1, dY1, dZ1)
             Case 4 ' Face 4
                 vtAxisRot.SetPosition(1.0, 0, 0)
                 Dim dAngle As Double = 90
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy - y / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - y / 2.0), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+                Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy - y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+                Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 objMatrix.SetTranslation(dX1, dY1, dZ1)
         End Select
 
@@ -274,11 +274,11 @@ Partial Public Class IPROSteels
             End If
         End If
 
-        dX1 = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-        dY1 = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+        dX1 = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+        dY1 = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
         ' The start setback adds to zc, while the end setback subtracts from zc + z, so both move
         ' inward.
-        dZ1 = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + dThicknessRotation), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+        dZ1 = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + dThicknessRotation), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
         objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle, True)
 
@@ -393,10 +393,10 @@ Partial Public Class IPROSteels
 
         objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle, True)
 
-        dX1 = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
-        dY1 = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+        dX1 = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
+        dY1 = ConvertFromPageUnitToUnit(m_objShapePart.page, dy, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
         ' The end position is measured back from the far end of the box, zc + z.
-        dZ1 = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - dThicknessRotation), ICAOCommon.UnitUtils.ICUnit.icMillimeters)
+        dZ1 = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - dThicknessRotation), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
 
         objMatrix.SetTranslation(dX1, dY1, dZ1)
 

@@ -828,7 +828,7 @@ Partial Public Class IPROSteels
                         cPlacement.OverDropAttachPointIndex = 1
                     End If
                 End If
-            ElseIf cIZHit.Type = eZElementType.Z_ELEMENT_WIRE Or cIZHit.Type = eZElementType.Z_ELEMENT_WIRE_PART Then
+            ElseIf cIZHit.Type = eZElementType.Z_ELEMENT_WIRE Or cIZHit.Type = eZElementType.Z_ELEMENT_WIRE_PART Or cIZHit.Type = eZElementType.Z_ELEMENT_PROFILE Or cIZHit.Type = eZElementType.Z_ELEMENT_PROFILE_PART Then
                 Dim cIZWire As IZWire = cIZHit
                 cPlacement.WireElement = cIZHit
                 ' The edge hit, by its id among the wire's curves; the first edge otherwise.

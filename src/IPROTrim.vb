@@ -86,7 +86,7 @@ Public Class IPROTrim
 #Region "inizializzazione comando Cut And Trim"
     ''' <summary>
     ''' With the right button and at least two items, item 1 is the reference and every later
-    ''' IronPRO steel is a member. If any members were collected, the trim runs at once. Otherwise,
+    ''' IronPRO steel is a member. If any members were collected, the cut and trim runs at once. Otherwise,
     ''' or after any exception, the dialog opens.
     ''' </summary>
     Public Sub StartCutAndTrimSteelsCMD(ByVal objSelection As Object, ByVal bRightButtonDown As Boolean)
@@ -113,7 +113,7 @@ Public Class IPROTrim
 
                     If m_objSteelsTotrim IsNot Nothing Then
                         If m_objSteelsTotrim.Length > 0 Then
-                            ApplyTrimCmd()
+                            ApplyCutAndTrimCmd()
                             Return
 
                         End If

@@ -57,15 +57,15 @@ Public Class Placement
     End Function
 
     ''' <summary>
-    ''' Places copies of the steel along the other edges of the wire it was dropped on.
+    ''' Places copies of the steel along the other edges of the wire it was dropped on, or along the
+    ''' other curves of the 2D profile it was dropped on.
     ''' </summary>
     Public Sub PlaceSteelsOnWire(ByVal cSteel As IPROSteels)
-        ' GARSAVIKPlaceAlongWire joins the build with the attachments issue; until then it is looked
-        ' up by name, and without it nothing is placed.
-        Dim tPlaceAlongWire As Type = GetType(Placement).Assembly.GetType("Profilati.GARSAVIKPlaceAlongWire")
-        If tPlaceAlongWire Is Nothing Then Exit Sub
-        Dim objPlaceAlongWire As Object = Activator.CreateInstance(tPlaceAlongWire)
-        objPlaceAlongWire.PlaceSteelsOnWire(cSteel, WireElement, WireIndex)
+        If WireElement.Type = eZElementType.Z_ELEMENT_PROFILE Or WireElement.Type = eZElementType.Z_ELEMENT_PROFILE_PART Then
+            Call New IPROPlaceAlongProfile().PlaceSteelsOnProfile(cSteel, WireElement, WireIndex)
+        Else
+            Call New GARSAVIKPlaceAlongWire().PlaceSteelsOnWire(cSteel, WireElement, WireIndex)
+        End If
     End Sub
 
 End Class

@@ -1758,6 +1758,25 @@ Module Utils
     End Function
 
     ''' <summary>
+    ''' The section types as dlgSteelLibCap names them: the hollow sections, which can take an internal cap.
+    ''' </summary>
+    Public Enum SteelType
+        TubeProfil = IPROSteels.SteelTypes.PROF_TYPE_TUBO
+        RectHollowProfil = IPROSteels.SteelTypes.PROF_TYPE_CAVRETT
+    End Enum
+
+    Public Class IPROSteelLib
+        ''' <summary>
+        ''' The section types dlgSteelLibRib offers the rib placement for: the I sections, where the rib
+        ''' stands on one side of the web or, turned, on the other.
+        ''' </summary>
+        Public Enum eSupportLibElement
+            elRib = IPROSteels.SteelTypes.PROF_TYPE_HE
+            elCrushRib = IPROSteels.SteelTypes.PROF_TYPE_IPN
+        End Enum
+    End Class
+
+    ''' <summary>
     ''' Reads a folder as dlgSteelStairsDir writes it: the value strValueName of the application key, else the
     ''' library folder (IPROLibraryDir) followed by strSubFolder. The result ends in a separator.
     ''' </summary>

@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class dlgCutBySteels
+Partial Class dlgSteelsCutAndTrim
     Inherits System.Windows.Forms.Form
 
     'Form esegue l'override del metodo Dispose per pulire l'elenco dei componenti.
@@ -22,7 +22,7 @@ Partial Class dlgCutBySteels
     'Non modificarla utilizzando l'editor del codice.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(dlgCutBySteels))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(dlgSteelsCutAndTrim))
         Me.PicturePreview = New System.Windows.Forms.PictureBox
         Me.btnNext = New System.Windows.Forms.Button
         Me.lblInfo = New System.Windows.Forms.Label

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 Imports interop
-Public Class dlgCutBySteels
+Public Class dlgSteelsCutAndTrim
     Private cIPROTrimSteel As IPROTrim 'CLASSE PER IL TRIM DEL PROFILATO
     Private bSteelToCutAccepted As Boolean
     Private bTrimSteelsAccepted As Boolean
@@ -170,6 +170,7 @@ Public Class dlgCutBySteels
     End Sub
 
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles btnOk.Click
+        cIPROTrimSteel.ApplyCutAndTrimCmd()
         Me.Close()
     End Sub
 End Class

@@ -159,9 +159,12 @@ Public Class dlgRailingAss
             End If
 
             'jack activation 
-            Dim lG3DW As Integer = m_cIPRORailings.IZBaseApp.Frame.HWND
-            apiSetFocus(lG3DW)
-            apiPostMessage(lG3DW, WM_KEYDOWN, 121, Nothing) ' F10 key
+            Try
+                Dim lG3DW As Integer = m_cIPRORailings.IZBaseApp.Frame.HWND
+                apiSetFocus(lG3DW)
+                apiPostMessage(lG3DW, WM_KEYDOWN, 121, Nothing) ' F10 key
+            Catch ex As Exception
+            End Try
         End If
         m_bOnInit = False
     End Sub
@@ -501,7 +504,11 @@ Public Class dlgRailingAss
             .Columns(0).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
             .Columns(1).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
             ' Column 2 is hidden, zero width and read-only. Column 1 is the only editable column.
-            .Columns(2).Width = 0
+            ' Mono refuses a width under MinimumWidth, which .NET clamps to it.
+            Try
+                .Columns(2).Width = 0
+            Catch ex As Exception
+            End Try
 
             .Columns(0).SortMode = DataGridViewColumnSortMode.NotSortable
             .Columns(1).SortMode = DataGridViewColumnSortMode.NotSortable

@@ -1,4 +1,4 @@
-Imports Profilati.interop.ICApiIronCAD
+Imports interop.ICApiIronCAD
 Imports System.IO
 Imports Infragistics.Win
 
@@ -293,9 +293,12 @@ Partial Public Class dlgRailings
             '########################################################################
             ' set focus on active doc to prevent legacy light mode
             '########################################################################
-            Dim hWndActiveDoc As Integer = m_cIPRORailings.IZBaseApp.Frame.HWND
-            apiSetFocus(hWndActiveDoc)
-            apiPostMessage(hWndActiveDoc, WM_KEYDOWN, 121, Nothing)
+            Try
+                Dim hWndActiveDoc As Integer = m_cIPRORailings.IZBaseApp.Frame.HWND
+                apiSetFocus(hWndActiveDoc)
+                apiPostMessage(hWndActiveDoc, WM_KEYDOWN, 121, Nothing)
+            Catch ex As Exception
+            End Try
         End If
 
         ' From here on, control changes are no longer part of initialisation.

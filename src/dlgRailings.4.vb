@@ -7,9 +7,6 @@ Imports Infragistics.Win.Misc
 Partial Public Class dlgRailings
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function apiSetFocus Lib "user32" Alias "SetFocus" (ByVal hWnd As Integer) As Integer
-    Private Declare Function apiPostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As String) As Integer
-
     ''' <summary>
     ''' Activating an assembly stores its name and places it straight away. Any exception raised
     ''' while placing is caught here and goes no further.

@@ -107,7 +107,7 @@ Partial Public Class dlgRailings
         ' The stored value lives under exactly this key name. Renaming the key leaves the earlier
         ' value behind under the old name.
         SaveSetting("IronPROXT-Railings", "Dialog", "EndStartHandrailExtension", Val(txtEndExtension.Text.Replace(",", ".")))
-        SaveSetting("IronPROXT-Railings", "Dialog", "SelectedRailingFileAss", dropBtnRailingAss.Text)
+        SaveSetting("IronPROXT-Railings", "Dialog", "SelectedRailingAssFile", dropBtnRailingAss.Text)
         SaveSetting("IronPROXT-Railings", "Dialog", "SelectedRailingFile", dropBtnRailingElement.Text)
         SaveSetting("IronPROXT-Railings", "Dialog", "SelectedIntermediateRailFile", dropBtnIntermediateRailElement.Text)
         SaveSetting("IronPROXT-Railings", "Dialog", "SelectedKickStripFile", dropBtnKickStripElement.Text)
@@ -328,7 +328,11 @@ Partial Public Class dlgRailings
             .AllowUserToAddRows = False
             .Columns(0).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
             .Columns(1).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
-            .Columns(2).Width = 0
+            ' Mono refuses a width under MinimumWidth, which .NET clamps to it.
+            Try
+                .Columns(2).Width = 0
+            Catch ex As Exception
+            End Try
             '
             .Columns(0).SortMode = DataGridViewColumnSortMode.NotSortable
             .Columns(1).SortMode = DataGridViewColumnSortMode.NotSortable

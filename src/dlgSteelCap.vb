@@ -350,8 +350,11 @@ Public Class dlgSteelCap
         ' Verifica per triball
         verifySelection()
 
-        Call apiSetFocus(m_cIPROSteelCap.IZBaseApp.Frame.HWND)
-        Call apiPostMessage(m_cIPROSteelCap.IZBaseApp.Frame.HWND, WM_KEYDOWN, System.Windows.Forms.Keys.F10, Nothing)
+        Try
+            Call apiSetFocus(m_cIPROSteelCap.IZBaseApp.Frame.HWND)
+            Call apiPostMessage(m_cIPROSteelCap.IZBaseApp.Frame.HWND, WM_KEYDOWN, System.Windows.Forms.Keys.F10, Nothing)
+        Catch ex As Exception
+        End Try
 
     End Sub
 

@@ -325,7 +325,7 @@ Public Class dlgSteelLibCap
                 ComboType.SelectedIndex = 2
             End If
             If ComboType.Items.Count = 4 Then
-                ComboType.Items.Remove(4)
+                ComboType.Items.RemoveAt(3)
             End If
         Else
             If ComboType.Items.Count = 3 Then

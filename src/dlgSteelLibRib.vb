@@ -236,24 +236,30 @@ Public Class dlgSteelLibRib
         ' Only in insert mode is focus moved to the CAD frame, with the same key message that
         ' btnTriBall sends.
         If Not m_bOnEdit Then
-            Dim Win As Integer
-            'Give the active window keyboard focus.
-            Win = m_cIPROSteelLibRib.IZBaseApp.Frame.HWND
-            apiSetFocus(Win)
-            ' PostMessage queues key code 121 to the frame window and returns without waiting for
-            ' it to be handled.
-            apiPostMessage(Win, WM_KEYDOWN, 121, Nothing)
+            Try
+                Dim Win As Integer
+                'Give the active window keyboard focus.
+                Win = m_cIPROSteelLibRib.IZBaseApp.Frame.HWND
+                apiSetFocus(Win)
+                ' PostMessage queues key code 121 to the frame window and returns without waiting for
+                ' it to be handled.
+                apiPostMessage(Win, WM_KEYDOWN, 121, Nothing)
+            Catch ex As Exception
+            End Try
         End If
 
         m_bOnInit = False
 
     End Sub
     Private Sub btnTriBall_Click(sender As System.Object, e As System.EventArgs) Handles btnTriBall.Click
-        Dim Win As Integer
-        'Give the active window keyboard focus.
-        Win = m_cIPROSteelLibRib.IZBaseApp.Frame.HWND
-        apiSetFocus(Win)
-        apiPostMessage(Win, WM_KEYDOWN, 121, Nothing)
+        Try
+            Dim Win As Integer
+            'Give the active window keyboard focus.
+            Win = m_cIPROSteelLibRib.IZBaseApp.Frame.HWND
+            apiSetFocus(Win)
+            apiPostMessage(Win, WM_KEYDOWN, 121, Nothing)
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>
@@ -590,7 +596,7 @@ Public Class dlgSteelLibRib
             txtOffsetL1.Text = txtOffsetL2.Text
         End If
         If ToggleLockOffset.Checked Then
-            txtOffsetL2.Text = txtOffsetL2.Text
+            txtOffsetL1.Text = txtOffsetL2.Text
             txtOffsetW1.Text = txtOffsetL2.Text
             txtOffsetW2.Text = txtOffsetL2.Text
         End If
@@ -875,7 +881,7 @@ Public Class dlgSteelLibRib
             Else
                 ' Without a folder the thickness combo stays empty, but it still accepts typed
                 ' text.
-                MessageBox.Show("Folder " & strLibFolder & "not found !", "IPROSteels", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Folder " & strUserLibFolder & " not found !", "IPROSteels", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 'Rilascia l'oggetto
                 Exit Sub
             End If

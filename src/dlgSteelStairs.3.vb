@@ -317,7 +317,7 @@ Partial Public Class dlgSteelStairs
         UltraListViewLaterals.Width = Val(GetSetting("IronPROXT-SteelStairs", "Dialog", "ListViewLateral_W", UltraListViewLaterals.Width))
         UltraListViewLaterals.Height = Val(GetSetting("IronPROXT-SteelStairs", "Dialog", "ListViewLateral_H", UltraListViewLaterals.Height))
         ' The view style is stored as its integer value and cast back. The default is 1.
-        UltraListViewLaterals.View = CType(Val(GetSetting("IronPROXT-SteelStairs", "Dialog", "ViewLateral", 1)), UltraListViewStyle)
+        UltraListViewLaterals.View = CType(Val(GetSetting("IronPROXT-SteelStairs", "Dialog", "ViewLaterals", 1)), UltraListViewStyle)
         ' Icon sizes are scaled by the DPI factors. For a factor of 1.5 the image becomes 195x128
         ' and the item 202x135. CInt rounds halves to even, so 127.5 gives 128 and 202.5 gives
         ' 202.

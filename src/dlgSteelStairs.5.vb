@@ -383,10 +383,13 @@ Partial Public Class dlgSteelStairs
     ''' </summary>
     Private Sub btnTriBall_Click(sender As Object, e As EventArgs) Handles btnTriBall.Click
 
-        Dim lContainerWnd As Integer = m_cIPROSteelStairs.IZBaseApp.Frame.HWND
-        'press tribell window key combination 
-        apiSetFocus(lContainerWnd)
-        apiPostMessage(lContainerWnd, WM_KEYDOWN, 121, Nothing)
+        Try
+            Dim lContainerWnd As Integer = m_cIPROSteelStairs.IZBaseApp.Frame.HWND
+            'press tribell window key combination 
+            apiSetFocus(lContainerWnd)
+            apiPostMessage(lContainerWnd, WM_KEYDOWN, 121, Nothing)
+        Catch ex As Exception
+        End Try
     End Sub
     ''' <summary>
     ''' Settings are saved and the placement is applied before the preview is removed and the form

@@ -59,11 +59,6 @@ Partial Public Class dlgSteelStairs
     ''' before it is first set sees False.
     ''' </summary>
     Private m_bOnInit As Boolean
-    ''' <summary>
-    ''' This reference is Nothing until it is assigned, so members reached through it need the
-    ''' assignment to have happened first.
-    ''' </summary>
-    Private m_cBradeTotairs As BradeTotairs
     Private m_bOnEdit As Boolean
     Private m_bApplyPressed As Boolean
     Private m_bUpdateNeed As Boolean

@@ -556,7 +556,7 @@ ErrorHandler:
             ' rounds it, so 250.6 becomes 251. Replace turns a comma decimal separator into a
             ' point.
             If m_bOnEdit = False Then
-                Dim length As Integer
+                Dim length As Double
                 length = Val(GetSetting("IronPROXT-Steels", "Steels", "Length", "100"))
 
                 If Not (m_cPlacement Is Nothing) Then
@@ -816,9 +816,17 @@ ErrorHandler:
                 m_cCompToEdit.setConnectorPosition(m_cPlacement.TShapeOverDrop.instanceshape, m_objShapePart, m_cPlacement)
             End If
         Else
-            ' ComboEditMode's wider scopes (all steels of the type) are not joined here; this part
-            ' is rebuilt.
+            ' ComboEditMode 1 and 2 give the steel's data to every steel of the part's former type, in
+            ' its assembly or in the whole scene; 0 rebuilds this part only.
+            Dim iPartType As Integer = 0
+            If ComboEditMode.SelectedIndex > 0 Then iPartType = New IPROSteels(m_objShapePart).IDTypeComponent
             m_cCompToEdit.CreateInPart(m_objShapePart)
+            If ComboEditMode.SelectedIndex > 0 Then
+                Dim cReplaceSteels As New GARSAVIKReplaceSteels
+                cReplaceSteels.MainSteel = m_cCompToEdit
+                cReplaceSteels.ICPage = m_objPage
+                If ComboEditMode.SelectedIndex = 1 Then cReplaceSteels.ChangeSteelsInAssembly(iPartType, True) Else cReplaceSteels.ChangeSteelsInScene(iPartType, True)
+            End If
         End If
         m_cIZElement = m_cCompToEdit.IZElementPart
 

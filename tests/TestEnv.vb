@@ -1,5 +1,8 @@
 Imports Microsoft.Win32
 
+' The tests share the registry, the settings and the open forms: they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Test helper: points the registry values that an installer would write at the repository's data/ folder.
 ''' </summary>

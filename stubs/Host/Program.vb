@@ -218,7 +218,7 @@ Namespace IronCADHost
         End Sub
 
         ''' <summary>Calls COMMAND on the add-in's command class (ProgId Profilati.IPROCommands) with
-        ''' (application, page, selection, right, shift).</summary>
+        ''' (application, page, the page's selection of shapes (1-based), right, shift).</summary>
         Private Sub RunCommand(ByVal strCommand As String, ByVal bRight As Boolean, ByVal bShift As Boolean)
             Dim t As Type = ICDocument.FindClassByProgId("Profilati.IPROCommands")
             If t Is Nothing Then
@@ -231,7 +231,7 @@ Namespace IronCADHost
                 m_form.WriteLine("Profilati.IPROCommands has no command " & strCommand & ".")
                 Return
             End If
-            Dim sel As Object() = m_app.Document.SelectedElements.Cast(Of Object)().ToArray()
+            Dim sel As Object = m_app.Document.SelectedItems(IronCADCOMInterop.EyeSelectedItemsTypes.triShape)
             Dim target As Object = If(mi.IsStatic, Nothing, Activator.CreateInstance(t))
             ICDocument.CallMethod(target, mi, New Object() {m_app, m_app.Document, sel, bRight, bShift})
             m_form.WriteLine("Ran " & strCommand & ".")

@@ -1,5 +1,6 @@
 ' Stand-in for IronCAD's expression evaluation of variables and parameters: numbers, + - * / ^, parentheses,
 ' sqrt/abs/sin/cos/tan (degrees), and references such as "S", "Parent\Part12\Params\S", "Parent\Part12\Shape1\Sizebox\Width".
+' Expressions given through the ICApi (IZParameter.Expression) are in system units (metres, radians), others in page units.
 Imports IronCADCOMInterop
 
 Namespace ICStandIn
@@ -11,6 +12,12 @@ Namespace ICStandIn
             Public Pos As Integer
             Public Node As ICNode
             Public Depth As Integer
+            ''' <summary>References give system units (metres, radians) instead of page units.</summary>
+            Public SystemUnits As Boolean
+
+            Private Function Scaled(ByVal p As ICParam) As Double
+                Return If(SystemUnits AndAlso p.IsLength, p.PageValue * Node.Doc.UnitScale, p.PageValue)
+            End Function
 
             Private Sub SkipWs()
                 While Pos < Text.Length AndAlso Char.IsWhiteSpace(Text(Pos))
@@ -119,7 +126,7 @@ Namespace ICStandIn
                     Dim n As ICNode = Node
                     While n IsNot Nothing
                         Dim p As ICParam = n.Params.FirstOrDefault(Function(x) String.Equals(x.Name, path, StringComparison.OrdinalIgnoreCase))
-                        If p IsNot Nothing Then Return p.PageValue
+                        If p IsNot Nothing Then Return Scaled(p)
                         n = n.ParentNode
                     End While
                     Throw New FormatException("Unknown name " & path)
@@ -133,10 +140,13 @@ Namespace ICStandIn
                         Dim nm As String = segs(i + 1)
                         Dim p As ICParam = cur.Params.FirstOrDefault(Function(x) String.Equals(x.Name, nm, StringComparison.OrdinalIgnoreCase))
                         If p Is Nothing Then Throw New FormatException("Unknown parameter " & nm)
-                        Return p.PageValue
+                        Return Scaled(p)
                     ElseIf (String.Equals(s, "Sizebox", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(s, "Position", StringComparison.OrdinalIgnoreCase) OrElse
                             String.Equals(s, "Anchor", StringComparison.OrdinalIgnoreCase)) AndAlso i + 1 < segs.Length Then
-                        Return ComponentValue(cur, s.ToLowerInvariant(), segs(i + 1).ToLowerInvariant())
+                        Dim d As Double = ComponentValue(cur, s.ToLowerInvariant(), segs(i + 1).ToLowerInvariant())
+                        If Not SystemUnits Then Return d
+                        If segs(i + 1).ToLowerInvariant() = "rotangle" Then Return d * Math.PI / 180
+                        Return If(segs(i + 1).ToLowerInvariant().StartsWith("rot"), d, d * Node.Doc.UnitScale)
                     Else
                         Dim nm As String = s
                         Dim nxt As ICNode = cur.Children.FirstOrDefault(Function(x) String.Equals(x.SysName, nm, StringComparison.OrdinalIgnoreCase))
@@ -171,11 +181,11 @@ Namespace ICStandIn
         <ThreadStatic> Private t_iDepth As Integer
 
         ''' <summary>Evaluates an expression for a node; False when it cannot (the stored value is used then).</summary>
-        Public Function TryEvaluate(ByVal node As ICNode, ByVal strExpr As String, ByRef dResult As Double) As Boolean
+        Public Function TryEvaluate(ByVal node As ICNode, ByVal strExpr As String, ByRef dResult As Double, Optional ByVal bSystemUnits As Boolean = False) As Boolean
             If node Is Nothing OrElse String.IsNullOrWhiteSpace(strExpr) OrElse t_iDepth > 20 Then Return False
             t_iDepth += 1
             Try
-                Dim p As New Parser With {.Text = strExpr, .Node = node}
+                Dim p As New Parser With {.Text = strExpr, .Node = node, .SystemUnits = bSystemUnits}
                 Dim v As Double = p.ParseExpr()
                 If p.Pos < strExpr.Trim().Length AndAlso strExpr.Substring(p.Pos).Trim() <> "" Then Return False
                 If Double.IsNaN(v) OrElse Double.IsInfinity(v) Then Return False

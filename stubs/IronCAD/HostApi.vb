@@ -287,6 +287,8 @@ Namespace ICStandIn
                 pc.SetValue(EyePositionAndAnchorComponentVariables.triZ, pc.GetDouble(EyePositionAndAnchorComponentVariables.triZ) + z)
             Next
             Dim hook As ICDragDropHook = MakeHook(onElement, x, y, z)
+            ' As in IronCAD, the dropped item is the selection when its handler runs.
+            If shape IsNot Nothing Then [Select](shape)
             If info.ProgId = "" OrElse info.Handler = "" Then
                 LastMessage = "Dropped " & IO.Path.GetFileName(strItemPath) & " (no add-in handler)."
                 Return shape

@@ -17,7 +17,7 @@
 '   param NAME VALUE [length|scalar] [EXPRESSION]  a parameter (length by default)
 '   property TITLE VALUE                           a custom property
 '   attribute SET NAME VALUE                       an attribute (number, true/false or text)
-'   connector NAME X Y Z [ZX ZY ZZ [XX XY XZ]]     a connector: origin, Z axis, X axis (part coordinates)
+'   connector NAME X Y Z [ZX ZY ZZ [XX XY XZ]]     a connector: origin (a value may be an expression), Z axis, X axis (part coordinates)
 '   bom PARTNUMBER DESCRIPTION [yes|no]            BOM data (included by default)
 '   density KG/M3 | material NAME | color R G B [TRANSPARENCY%] | thickness T
 '   classid {GUID}          add-on and UI behaviour components: double-click, pre-update and update run the add-on
@@ -192,10 +192,16 @@ Namespace ICStandIn
                 Case "attribute" : n.AttrMgr.CreateAttributeSet(t(1)).Add(t(2), ValueOf(t(3)), False)
                 Case "connector"
                     Dim u As Double = s * n.Doc.UnitScale
-                    Dim o As Double() = {Num(t(2)) * u, Num(t(3)) * u, Num(t(4)) * u}
+                    ' An origin value that is not a number is an expression (page units), followed when read.
+                    Dim ex As String() = {t(2), t(3), t(4)}
+                    Dim o(2) As Double
+                    For i As Integer = 0 To 2
+                        If Double.TryParse(ex(i), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, o(i)) Then o(i) *= u : ex(i) = ""
+                    Next
                     Dim z As Double() = If(t.Count >= 8, New Double() {Num(t(5)), Num(t(6)), Num(t(7))}, New Double() {0, 0, 1})
                     Dim x As Double() = If(t.Count >= 11, New Double() {Num(t(8)), Num(t(9)), Num(t(10))}, Nothing)
                     n.CreateConnector(eZConnectorType.Z_CONNECTOR_AXES, t(1), New ZMathMatrix(MathUtil.Frame(o, z, x)))
+                    If ex.Any(Function(e) e <> "") Then n.Connectors.Last().Expr = ex : n.Connectors.Last().Owner = n
                 Case "bom"
                     n.BomPN = t(1)
                     n.BomDesc = If(t.Count > 2, t(2), "")

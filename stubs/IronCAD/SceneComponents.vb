@@ -501,6 +501,7 @@ Namespace ICStandIn
         Private m_strExpression As String = ""
         Private m_eType As eZParamType
         Private m_bEvaluating As Boolean
+        Private m_bSystemUnits As Boolean
         Friend NotesText As String = ""
 
         Friend Sub New(ByVal owner As ICNode, ByVal strName As String, ByVal eType As eZParamType)
@@ -523,7 +524,7 @@ Namespace ICStandIn
                     m_bEvaluating = True
                     Try
                         Dim d As Double
-                        If Expressions.TryEvaluate(Owner, m_strExpression, d) Then Return d
+                        If Expressions.TryEvaluate(Owner, m_strExpression, d, m_bSystemUnits) Then Return If(m_bSystemUnits AndAlso IsLength, d / Owner.Doc.UnitScale, d)
                     Finally
                         m_bEvaluating = False
                     End Try
@@ -542,15 +543,30 @@ Namespace ICStandIn
             Set(ByVal value As Object)
                 Dim d As Double = CDbl(value)
                 PageValue = If(IsLength, d / Owner.Doc.UnitScale, d)
+                ' A value given through the API replaces the parameter's expression.
+                m_strExpression = ""
             End Set
         End Property
 
-        Public Property Expression As String Implements IZParameter.Expression
+        ''' <summary>The expression as the Eye model and .ics files give it: numbers and references in page units.</summary>
+        Public Property Expression As String
             Get
                 Return m_strExpression
             End Get
             Set(ByVal value As String)
                 m_strExpression = If(value, "")
+                m_bSystemUnits = False
+            End Set
+        End Property
+
+        ''' <summary>The expression as the ICApi gives it: numbers and references in system units (metres, radians).</summary>
+        Private Property ApiExpression As String Implements IZParameter.Expression
+            Get
+                Return m_strExpression
+            End Get
+            Set(ByVal value As String)
+                m_strExpression = If(value, "")
+                m_bSystemUnits = True
             End Set
         End Property
 
@@ -576,6 +592,7 @@ Namespace ICStandIn
             Dim p As New ICParam(newOwner, m_strName, m_eType)
             p.m_dValue = m_dValue
             p.m_strExpression = m_strExpression
+            p.m_bSystemUnits = m_bSystemUnits
             p.NotesText = NotesText
             Return p
         End Function

@@ -25,8 +25,9 @@ Namespace ICAOCommon
             icCLNRPall_TheVectorsAreParallel = 1
         End Enum
 
-        ' Sine of the largest angle still taken as colinear.
-        Private Const COLINEAR_TOL As Double = 0.000001
+        ' Sine of the largest angle still taken as colinear: callers test directions they turned by angles read
+        ' from a cosine rounded to 5 decimals (about 1E-5 off at 30 degrees).
+        Private Const COLINEAR_TOL As Double = 0.0001
 
         Private m_dX As Double
         Private m_dY As Double
