@@ -5,8 +5,6 @@ Imports CX_ICAOCommon.clsPlateBevel
 Imports IronCADCOMInterop
 Imports VB = Microsoft.VisualBasic
 Partial Public Class IPROSteelEndCap
-	
-
 
     ''' <summary>
     ''' Builds or rebuilds the end cap on objPart. Placement 0 draws a centred rectangle and adds

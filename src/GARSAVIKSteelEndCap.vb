@@ -11,7 +11,6 @@ Imports interop.ICApiIronCAD
 ' **************** INIZIO DEL CODICE DI STAMPAGGIO CAPS ************************
 Partial Public Class IPROSteelEndCap
 
-
     ''' <summary>
     ''' Returns False only when no library folder can be found, before anything on the part is
     ''' changed. Every later step runs inside its own Try, so a failure there is dropped and the

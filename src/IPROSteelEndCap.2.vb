@@ -67,18 +67,18 @@ Partial Public Class IPROSteelEndCap
 		If (GetComponentData(dataFoler & libraryCompFolder & m_strDataFile, m_strCodice, m_iUnit, objComponentData)) Then
 			ConverArrayToSceneUnit(m_objPage, objComponentData, objComponentDataSceneUnit, m_iUnit)
 
-			' Reads the raw library values in m_iUnit, not scene units. Types 7 and 9 give a
-			' square cap from index 1. Unlisted types keep the previous width and height.
+			' Reads the library values converted to scene units, as the cap builders get them. Types
+			' 7 and 9 give a square cap from index 1. Unlisted types keep the previous width and height.
 			Select Case m_iSteelType
 				Case 1, 2, 3, 4, 5, 6, 19
-					m_dblCapWidth = Val(objComponentData(1))
-					m_dblCapHeight = Val(objComponentData(3))
+					m_dblCapWidth = Val(objComponentDataSceneUnit(1))
+					m_dblCapHeight = Val(objComponentDataSceneUnit(3))
 				Case 7, 9
-					m_dblCapWidth = Val(objComponentData(1))
-					m_dblCapHeight = Val(objComponentData(1))
+					m_dblCapWidth = Val(objComponentDataSceneUnit(1))
+					m_dblCapHeight = Val(objComponentDataSceneUnit(1))
 				Case 8, 14, 15, 17, 18
-					m_dblCapWidth = Val(objComponentData(1))
-					m_dblCapHeight = Val(objComponentData(4))
+					m_dblCapWidth = Val(objComponentDataSceneUnit(1))
+					m_dblCapHeight = Val(objComponentDataSceneUnit(4))
 			End Select
 
 			m_dblSteelWidth = m_dblCapWidth

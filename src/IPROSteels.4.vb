@@ -459,4 +459,45 @@ Partial Public Class IPROSteels
 
 #End Region 'Set Length
 
+#Region "Stairs"
+
+    ''' <summary>
+    ''' Taper orientations (0, 90, 180, 270 degrees as 0 to 3) a stair stringer's cuts take. Both
+    ''' tilt the cut about the profile's X axis, the axis the stringer is turned about, one each way.
+    ''' </summary>
+    Public Enum T_ORIENTATION
+        C_LSX = 1
+        C_TDX = 3
+    End Enum
+
+    ''' <summary>
+    ''' The thickness, in page units, of the profile face the steps and railing posts are screwed
+    ''' to: the profile's own thickness when it has one, else the web value (field 4) of its data row.
+    ''' </summary>
+    Public ReadOnly Property ThicknessForStairs() As Double
+        Get
+            If m_dblS > 0 Then Return ConvertToSceneUnit(m_objShapePart.page, m_dblS, m_iUnit)
+            Dim strFolder As String = GetLibraryDataFolder(m_iIDNorma)
+            If strFolder = "" Then strFolder = GetNormeFolder() & "Norme\User\" & m_strUserNormative & "\"
+            Dim iUnit As ICAOCommon.UnitUtils.ICUnit
+            Dim vElement() As String = Nothing
+            If GetComponentData(strFolder & GetLibraryCompFolder(0) & m_strDataFile, m_strCodice, iUnit, vElement) AndAlso vElement.Length > 4 Then
+                Return ConvertToSceneUnit(m_objShapePart.page, Val(vElement(4)), iUnit)
+            End If
+            Return 0
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Gives the profile the length dLen again from its own start: the extrude goes back to Z 0,
+    ''' where an extend may have moved it, and takes the new length.
+    ''' </summary>
+    Public Sub ResetSteelLength(ByVal objShapeSteel As Object, ByVal dLen As Double)
+        Dim objISteel As Object = GetIShapeSteel(objShapeSteel)
+        objISteel.Components(IronCADCOMInterop.EyeShapeComponentTypes.triPosition).Item(1).Variable(IronCADCOMInterop.EyePositionAndAnchorComponentVariables.triZ).Value = 0
+        SetSteelLength(objShapeSteel, dLen)
+    End Sub
+
+#End Region
+
 End Class

@@ -119,11 +119,14 @@ Public Class AttachTests
         ' Text reads as 0 as the dialog leaves it: only coincident connectors would attach.
         RunAttach("abc", a, b, c)
         Assert.Equal(dStartB, StartConnector(b))
-        ' 150 between all the like connectors of A and B: the first pair (the starts) is attached and B moves onto A;
-        ' C is 600 away from A and far from the moved B.
+        ' 150 between all the like connectors of A and B: the first pair (the starts) is attached and B turns onto A's
+        ' line, below it; C is 600 away from A and far from the moved B.
         RunAttach("200", a, b, c)
-        Assert.Equal(StartConnector(a), StartConnector(b))
+        Assert.Contains("attached " & b.Name & " #" & b.Id, Doc.ListText())
+        Assert.Equal({0.0, 0.0, -1.0}, Vec(b, 0, 0, 1))
+        Assert.NotEqual(dStartB, StartConnector(b))
         Assert.Equal({0.6, 0.0, 0.0}, Vec(c, 0, 0, 0, True))
+        Assert.DoesNotContain("attached " & c.Name & " #" & c.Id, Doc.ListText())
     End Sub
 
     <Fact>

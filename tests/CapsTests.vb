@@ -6,10 +6,8 @@ Imports Profilati
 
 ''' <summary>
 ''' End caps and ribs (IPROSteelEndCap, dlgSteelCap) on steels the add-in builds. The drops are tried behind the
-''' licence check: the tests call what the drop handlers call once the check has passed. The cap dialogs keep their
-''' settings under the registry key "IronPROXT-SteelCap", which the library cap dialog shares: hence the collection.
+''' licence check: the tests call what the drop handlers call once the check has passed.
 ''' </summary>
-<Collection("IronPROXT-SteelCap settings")>
 Public Class CapsTests
     Implements IDisposable
 
@@ -210,6 +208,12 @@ Public Class CapsTests
         dlg.btnOk.PerformClick()
         Assert.Equal(iFaces - 1, CType(CType(LastPart(), IZPart).GetBody().GetFaceIds(), Array).Length)
         Assert.Equal(1, FeatureCount(LastPart()))
+
+        ' In an inch document the cap still takes the section's size.
+        Doc.LengthUnit = eZLengthUnit.Z_INCH
+        Dim steelIn As ICNode = NewSteel(1, "HE.dat", "HE 100 A")
+        DropOn(steelIn, 900).btnOk.PerformClick()
+        Assert.Equal(Box(steelIn).Take(2), Box(LastPart()).Take(2))
     End Sub
 
     <Fact>

@@ -1,10 +1,31 @@
 Imports ICStandIn
 Imports interop.ICApiIronCAD
+Imports IronCADCOMInterop
 Imports Profilati
+Imports System.Windows.Forms
 
+''' <summary>
+''' Issue 9: new trim, new extend, mitre of three steels and quick trim (IPRONewTrimExtend and its dialogs).
+''' </summary>
 Public Class NewTrimTests
+    Implements IDisposable
 
-    Private ReadOnly m_cApp As New ICApplication()
+    Private Shared ReadOnly m_frmHost As New Form
+    Private ReadOnly m_cApp As New ICApplication(m_frmHost.Handle.ToInt32())
+
+    Public Sub New()
+        Dim strData As String = TestEnv.DataDir
+        For Each strKey In {"StartToll", "EndToll"}
+            SaveSetting("IronPROXT-Steels", "Dialog", strKey, "0")
+        Next
+        SaveSetting("IronPROXT-Steels", "Dialog", "MinDistance", "3000")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot m_frmHost).ToList()
+            f.Dispose()
+        Next
+    End Sub
 
     Private ReadOnly Property Doc As ICDocument
         Get
@@ -12,32 +33,241 @@ Public Class NewTrimTests
         End Get
     End Property
 
-    Private Function NewSteel(ByVal dLen As Double, ByVal x As Double, ByVal y As Double, ByVal z As Double, Optional ByVal rx As Double = 0, Optional ByVal ry As Double = 0, Optional ByVal rz As Double = 1, Optional ByVal dAngle As Double = 0) As ICNode
-        Dim s As String = TestEnv.DataDir
-        Dim c As New IPROSteels
-        c.IDTypeComponent = 8
-        c.IDNormativa = 0
-        c.FileData = "RHS.dat"
-        c.FileMaterial = "Steel.mat"
-        c.Code = "RHS 100x50"
-        c.Thickness = 4
-        c.Material = "S235"
-        c.Length = dLen
-        Dim p As New Placement With {.Parent = Doc.shape}
-        p.VecPosition.SetPosition(x, y, z)
-        p.VecRotation.SetPosition(rx, ry, rz)
-        p.AngleRotation = dAngle
-        Return CType(c.Create(p), ICNode)
+#Region "Helpers"
+    ''' <summary>A steel of the EN library made as the steel dialog makes it: from (x, y, z) along local Z turned by
+    ''' dAngle about (rx, ry, rz). RHS 100x50 by default (100 along local X).</summary>
+    Private Function NewSteel(ByVal dLen As Double, ByVal x As Double, ByVal y As Double, ByVal z As Double, Optional ByVal rx As Double = 0, Optional ByVal ry As Double = 0,
+                              Optional ByVal rz As Double = 1, Optional ByVal dAngle As Double = 0, Optional ByVal strCode As String = "RHS 100x50") As ICNode
+        Dim strFile As String = strCode.Split(" "c)(0)
+        Dim iType As Integer = Array.IndexOf({"", "HE", "IPN", "", "", "", "", "CHS", "RHS"}, strFile)
+        If strFile = "UPE" Then iType = 19
+        Dim cSteel As New IPROSteels With {.IDTypeComponent = iType, .IDNormativa = 0, .FileData = strFile & ".dat", .FileMaterial = "Steel.mat", .Code = strCode,
+            .Thickness = If(iType >= 7, 4, 0), .Material = "S235", .Normative = "EN", .Length = dLen, .CreateConnectors = True}
+        Dim cPlacement As New Placement With {.Parent = Doc.shape, .AngleRotation = dAngle}
+        cPlacement.VecPosition.SetPosition(x, y, z)
+        cPlacement.VecRotation.SetPosition(rx, ry, rz)
+        Return CType(cSteel.Create(cPlacement), ICNode)
     End Function
+
+    ''' <summary>Start and end of the steel's axis (page units, global), as the commands read them.</summary>
+    Private Function Ends(ByVal part As ICNode) As Double()
+        Dim cFaces As New IPROSteelSizeboxFaces(part)
+        cFaces.CalculateBoundingBoxFaces()
+        Return {cFaces.SteelStart.X, cFaces.SteelStart.Y, cFaces.SteelStart.Z, cFaces.SteelEnd.X, cFaces.SteelEnd.Y, cFaces.SteelEnd.Z}
+    End Function
+
+    Private Sub AssertPoint(ByVal dExpected As Double(), ByVal dActual As Double(), Optional ByVal iFrom As Integer = 0)
+        For i As Integer = 0 To 2
+            Assert.Equal(dExpected(i), dActual(iFrom + i), 1)
+        Next
+    End Sub
+
+    Private Function Height(ByVal part As ICNode) As Double
+        Return CDbl(part.Components(EyeShapeComponentTypes.triHistory).Item(1).Shapes.Item(1).Components(EyeShapeComponentTypes.triSizeBox).Item(1).Variable(EyeSizeboxComponentVariables.triHeight).Value)
+    End Function
+
+    ''' <summary>The history shapes named EndCut, with the end (number slot 2) each one is tagged with.</summary>
+    Private Function Cuts(ByVal part As ICNode) As List(Of ICNode)
+        Return CType(CType(part, IZElement).GetChildren(), Object()).Cast(Of ICNode)().Where(Function(n) n.Name = "EndCut").ToList()
+    End Function
+
+    Private Function CutEnd(ByVal cut As ICNode) As Integer
+        Return CInt(cut.Components(EyeShapeComponentTypes.triVariable).Item(1).Variable(EyeVariableComponentVariables.triNumber, 2).Value)
+    End Function
+
+    ''' <summary>Origin (page units) and Z axis of a cut, global.</summary>
+    Private Function CutPlane(ByVal cut As ICNode) As Double()
+        Dim m As ZMathMatrix = CType(cut, IZSceneElement).GetTransformToGlobal()
+        Dim o As New ZMathPoint
+        o.TransformBy(m)
+        Dim n As New ZMathVector With {.Z = 1}
+        n.TransformBy(m)
+        Return {o.X * 1000, o.Y * 1000, o.Z * 1000, n.X, n.Y, n.Z}
+    End Function
+
+    ''' <summary>Runs a command of the commands' start on the selection, as the host's "run" does.</summary>
+    Private Sub RunCommand(ByVal strCommand As String, ByVal bRight As Boolean, ByVal bShift As Boolean, ByVal ParamArray sel As ICNode())
+        Doc.Select(sel)
+        GetType(IPROCommands).GetMethod(strCommand).Invoke(New IPROCommands, New Object() {m_cApp, Doc, Doc.SelectedItems(EyeSelectedItemsTypes.triShape), bRight, bShift})
+    End Sub
+
+    Private Function Wizard() As dlgSteelsNewTrimExtend
+        Return Application.OpenForms.OfType(Of dlgSteelsNewTrimExtend)().SingleOrDefault()
+    End Function
+
+    Private Sub Click(ByVal dlg As Form, ByVal strButton As String)
+        CType(dlg.Controls.Find(strButton, True)(0), Button).PerformClick()
+    End Sub
+
+    Private Function Color(ByVal part As ICNode) As Integer
+        Return CType(part, IZPart).SurfaceFinish.SurfaceColor
+    End Function
+#End Region
+
+    <Fact>
+    Public Sub NewTrimWizardTrimsTheSteelsToTheReference()
+        ' A rises at 30 degrees in the XZ plane; the column R stands at x = 1200, its face at x = 1150.
+        Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 60)
+        Dim r As ICNode = NewSteel(2000, 1200, 0, 0)
+        Dim iColor As Integer = Color(a)
+        RunCommand("NewTrimSteels", False, False, a)
+        Dim dlg As dlgSteelsNewTrimExtend = Wizard()
+        Assert.Equal("Trim1", dlg.TabSelection.SelectedTab.Name)
+        Assert.Equal(RGB(255, 0, 0), Color(a))
+        Doc.Select(r)
+        Click(dlg, "BtnSelRefTrim")
+        Assert.Equal("Trim2", dlg.TabSelection.SelectedTab.Name)
+        Assert.Equal(RGB(0, 255, 0), Color(r))
+        dlg.txtEndToll.Text = "10"
+        Click(dlg, "BtnConfirmTrim")
+        Assert.Null(Wizard())
+        Assert.Equal(iColor, Color(a))
+        Assert.Equal(iColor, Color(r))
+        Assert.Equal("10", GetSetting("IronPROXT-Steels", "Dialog", "EndToll"))
+        ' The axis meets the face 1150 / cos 30 along it; the end tolerance takes 10 off, 1.5 x 100 is left for the cut.
+        Dim dAxis As Double = 1150 / Math.Cos(Math.PI / 6)
+        Assert.Equal(dAxis - 10 + 150, Height(a), 3)
+        Dim cut As ICNode = Cuts(a).Single()
+        Assert.Equal(1, CutEnd(cut))
+        Dim p As Double() = CutPlane(cut)
+        AssertPoint({(dAxis - 10) * Math.Cos(Math.PI / 6), 0, (dAxis - 10) / 2}, p)
+        Assert.Equal(1.0, Math.Abs(p(3)), 6)
+    End Sub
+
+    <Fact>
+    Public Sub NewTrimWithoutTheWizard()
+        Dim r As ICNode = NewSteel(2000, 1200, 0, -500)
+        Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
+        Dim b As ICNode = NewSteel(1000, 0, 0, 400, 0, 1, 0, 90)
+        Dim c As ICNode = NewSteel(1000, 0, 0, 800, 0, 1, 0, 90)
+        ' Right button on two steels: the first is trimmed to the second; on one steel: quick trim; Shift: quick trim.
+        RunCommand("NewTrimSteels", True, False, a, r)
+        RunCommand("NewTrimSteels", True, False, b)
+        RunCommand("NewTrimSteels", False, True, c)
+        Assert.Null(Wizard())
+        For Each s In {a, b, c}
+            Assert.Equal(1150.0, Height(s), 3)
+            Assert.Empty(Cuts(s))
+        Next
+        Assert.Equal(2000.0, Height(r), 3)
+    End Sub
+
+    <Fact>
+    Public Sub NewExtendMitresTwoSteelsWithTheRightButton()
+        ' A runs along X to x = 1000 (50 wide in the XY plane), B along Y from (1200, 0) (100 wide).
+        Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
+        Dim b As ICNode = NewSteel(1000, 1200, 0, 0, 1, 0, 0, -90)
+        RunCommand("NewExtendSteels", True, False, a, b)
+        Assert.Null(Wizard())
+        ' Both run on past the crossing of the axes by twice the larger section size, 200.
+        Assert.Equal(1400.0, Height(a), 3)
+        Assert.Equal(1200.0, Height(b), 3)
+        AssertPoint({1200, -200, 0}, Ends(b))
+        Assert.Equal("1400", CType(a, IZElement).CustomPropMgr_.Item("Length"))
+        ' One cut plane for both, through the crossing and the outer and inner corners (1250, -25) and (1150, 25).
+        Dim pa As Double() = CutPlane(Cuts(a).Single())
+        Dim pb As Double() = CutPlane(Cuts(b).Single())
+        AssertPoint({1200, 0, 0}, pa)
+        AssertPoint({1200, 0, 0}, pb)
+        Dim n As Double() = {1 / Math.Sqrt(5), 2 / Math.Sqrt(5), 0}
+        Assert.Equal(1.0, Math.Abs(pa(3) * n(0) + pa(4) * n(1)), 6)
+        ' Each steel keeps the other side of the plane.
+        AssertPoint({-pa(3), -pa(4), -pa(5)}, pb, 3)
+        Assert.Equal({1, 0}, {CutEnd(Cuts(a)(0)), CutEnd(Cuts(b)(0))})
+        ' The connectors of the cut ends are gone.
+        Assert.DoesNotContain(a.Connectors, Function(c) c.Name.StartsWith("IPROSteels_N (T"))
+        Assert.Equal(5, a.Connectors.Count)
+        Assert.DoesNotContain(b.Connectors, Function(c) c.Name.StartsWith("IPROSteels_N (B"))
+        Assert.Equal(5, b.Connectors.Count)
+    End Sub
+
+    <Fact>
+    Public Sub MitreOfTwoTubesCutsOnTheBisector()
+        Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90, "CHS 48.3")
+        Dim b As ICNode = NewSteel(1000, 1200, 0, 0, 1, 0, 0, -90, "CHS 48.3")
+        RunCommand("NewExtendSteels", True, False, a, b)
+        Dim pa As Double() = CutPlane(Cuts(a).Single())
+        AssertPoint({1200, 0, 0}, pa)
+        Assert.Equal(1.0, Math.Abs(pa(3) + pa(4)) / Math.Sqrt(2), 6)
+        AssertPoint({-pa(3), -pa(4), -pa(5)}, CutPlane(Cuts(b).Single()), 3)
+    End Sub
+
+    <Fact>
+    Public Sub NewExtendWizardTrimsToASteelOrExtendsToAFace()
+        Dim r As ICNode = NewSteel(2000, 1200, 0, -500)
+        ' The face of F is turned by 30 degrees about Z: its outer face lies 50 off the axis at (1200, 0).
+        Dim f As ICNode = NewSteel(2000, 1200, 0, 1000, 0, 0, 1, 30)
+        Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
+        Dim b As ICNode = NewSteel(1000, 0, 0, 1500, 0, 1, 0, 90)
+        ' One steel selected: the dialog asks for the reference; a steel leads to the join options.
+        RunCommand("NewExtendSteels", False, False, a)
+        Dim dlg As dlgSteelsNewTrimExtend = Wizard()
+        Assert.Equal("Extend1", dlg.TabSelection.SelectedTab.Name)
+        Doc.Select(r)
+        Click(dlg, "BtnNextExtType")
+        Assert.Equal("Extend2", dlg.TabSelection.SelectedTab.Name)
+        dlg.CheckCutSelected.Checked = True
+        Click(dlg, "btnConfirmExtend")
+        Assert.Null(Wizard())
+        Assert.Equal(1150.0, Height(a), 3)
+        Assert.Equal(2000.0, Height(r), 3)
+        ' Nothing selected: first the steel, then a planar face.
+        RunCommand("NewExtendSteels", False, False)
+        dlg = Wizard()
+        Assert.Equal("Extend0", dlg.TabSelection.SelectedTab.Name)
+        Doc.Select(b)
+        Click(dlg, "BtnNextToExtend")
+        Assert.Equal("Extend1", dlg.TabSelection.SelectedTab.Name)
+        Dim body As IZBody = CType(f, IZPart).GetBody()
+        Dim iFace As Integer = CType(body.GetFaceIds(), Object()).Cast(Of Integer)().First(
+            Function(id)
+                Dim pt As IZMathPoint = Nothing, nv As IZMathVector = Nothing
+                CType(body, IZBodyFace).GetFaceMidInfo(id, pt, nv)
+                nv.TransformBy(CType(f, IZSceneElement).GetTransformToGlobal())
+                Return Math.Abs(nv.X + Math.Cos(Math.PI / 6)) < 0.000001 AndAlso Math.Abs(nv.Y + 0.5) < 0.000001
+            End Function)
+        Doc.SelectFace(f, iFace)
+        Click(dlg, "BtnNextExtType")
+        Assert.Equal("Extend3", dlg.TabSelection.SelectedTab.Name)
+        Click(dlg, "BtnConfirmExtendToFace")
+        Assert.Null(Wizard())
+        ' The axis meets the face's plane at x = 1200 - 50 / cos 30; at 150 degrees the end is cut, 1.5 x 100 past it.
+        Dim dHit As Double = 1200 - 50 / Math.Cos(Math.PI / 6)
+        Assert.Equal(dHit + 150, Height(b), 3)
+        Dim p As Double() = CutPlane(Cuts(b).Single())
+        AssertPoint({dHit, 0, 1500}, p)
+        AssertPoint({-Math.Cos(Math.PI / 6), -0.5, 0}, p, 3)
+    End Sub
 
     <Fact>
     Public Sub Scratch()
+        Dim he As ICNode = NewSteel(2000, 1200, 0, -500, strCode:="HE 100 A")
+        Dim ipn As ICNode = NewSteel(2000, 1200, 1000, -500, strCode:="IPN 100")
+        Dim upe As ICNode = NewSteel(2000, 1200, 2000, -500, strCode:="UPE 120")
         Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
-        Dim b As ICNode = NewSteel(1000, 1200, 0, 0, 1, 0, 0, -90)
-        IO.File.WriteAllText("/tmp/issue9/out/before.txt", Doc.ListText())
-        Doc.Select(a, b)
-        Dim cmd As New IPROCommands
-        cmd.NewExtendSteels(m_cApp, Doc, Doc.SelectedItems(), True, False)
-        IO.File.WriteAllText("/tmp/issue9/out/after.txt", Doc.ListText())
+        Dim b As ICNode = NewSteel(1000, 0, 1000, 0, 0, 1, 0, 90)
+        Dim c As ICNode = NewSteel(1000, 0, 2000, 0, 0, 1, 0, 90)
+        For Each st In {he, ipn, upe}
+            Call New IPROSteels(st).UpdateParams()
+        Next
+        Dim log As String = String.Join(" ", Ends(upe)) & vbLf & String.Join(" ", Ends(c)) & vbLf
+        Dim ctx As New ZRayTestContext With {.RayPoint = m_cApp.CreateMathPoint(New Double() {0, 2, 0}), .RayDirection = m_cApp.CreateMathVector(New Double() {1, 0, 0}), .RayRadius = 0.0000001, .RayTestRequestTypes = 22}
+        Dim arr As IZArray = Doc.RayTest(ctx)
+        Dim cnt As Long
+        arr.Count(cnt)
+        For i As Integer = 0 To CInt(cnt) - 1
+            Dim h As IZRayTestResult = Nothing
+            arr.Get(i, h)
+            Dim pt As ZMathPoint = h.HitPoint
+            pt.TransformBy(CType(h.HitElement, IZSceneElement).GetTransformToGlobal())
+            Dim nv As ZMathVector = h.NormalDirection
+            nv.TransformBy(CType(h.HitElement, IZSceneElement).GetTransformToGlobal())
+            log &= "hit #" & h.HitElement.Id & " " & pt.ToString() & " n " & nv.ToString() & vbLf
+        Next
+        RunCommand("NewTrimSteels", True, False, a, he)
+        RunCommand("NewTrimSteels", True, False, b, ipn)
+        RunCommand("NewTrimSteels", True, False, c, upe)
+        IO.File.WriteAllText("/tmp/issue9/out/after.txt", log & Doc.ListText())
     End Sub
+
 End Class

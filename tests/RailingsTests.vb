@@ -22,6 +22,12 @@ Public Class RailingsTests
             DeleteSetting("IronPROXT-Railings")
         Catch ex As Exception
         End Try
+        ' The library folders fall back to the library (data/Library) when the folder dialog has set none.
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\Prirevo\\IronPROXT\\")
+            For Each strDir In {"Railing", "Handrail", "InterRails", "KickStrip", "AssRailing"}
+                key.DeleteValue("IPROSteel" & strDir & "Dir", False)
+            Next
+        End Using
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -197,9 +203,15 @@ Public Class RailingsTests
         Dim handrail As ICNode = Kids(run, "Handrail_40x40")(0)
         Assert.Equal({2980.0, 0, 820}, Pos(handrail))
         Assert.Equal(3000.0, Prm(handrail, "Length"))
-        Assert.Equal(3000.0, Prm(Kids(run, "Flat_100x5")(0), "Length"))
+        Dim strip As ICNode = Kids(run, "Flat_100x5")(0)
+        Assert.Equal({3000.0, 20}, {Prm(strip, "Length"), Pos(strip)(1)})
         Assert.Equal("Post_40x40", Attr(run, "IPRORailings", "RailingName"))
         Assert.Equal("4", GetSetting("IronPROXT-Railings", "Dialog", "RailingsNumber"))
+        ' Mirrored, the run keeps to the edge and turns to the other side of it.
+        dlg.ToggleMirror.Checked = True
+        dlg.btnApply.PerformClick()
+        Assert.Equal({3000.0, -20}, {Prm(strip, "Length"), Pos(strip)(1)})
+        Assert.Equal(2980.0, Pos(posts(0))(0))
         dlg.btnOk.PerformClick()
         Assert.True(dlg.IsDisposed)
         Assert.Empty(Kids(run, "RailingsPreview"))
@@ -245,9 +257,10 @@ Public Class RailingsTests
         Assert.True(dlg.ToggleKickStrip.Checked)
         dlg.UDNumber.Value = 2
         dlg.txtHeight.Text = "1000"
+        dlg.txtLength.Text = "2000"
         dlg.ValidateChildren()
         dlg.btnApply.PerformClick()
-        Assert.Equal({2980.0, 20}, Kids(run, "Post_40x40").Select(Function(p) Pos(p)(0)))
+        Assert.Equal({2980.0, 1020}, Kids(run, "Post_40x40").Select(Function(p) Pos(p)(0)))
         Assert.All(Kids(run, "Post_40x40"), Sub(p) Assert.Equal(1000.0, Prm(p, "Height")))
         Assert.Single(Kids(run, "Bar_20x20"))
         Assert.Equal({2980.0, 0, 1020}, Pos(Kids(run, "Handrail_40x40")(0)))

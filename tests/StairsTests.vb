@@ -3,15 +3,25 @@ Imports ICStandIn
 Imports interop.ICApiIronCAD
 Imports Profilati
 
+''' <summary>
+''' Steel stairs: the drop and the double click (behind their licence checks), dlgSteelStairs' Apply, OK and Cancel,
+''' the settings and library-folder dialogs, and the size rules the stair rests on.
+''' </summary>
 Public Class StairsTests
     Implements IDisposable
 
     Private ReadOnly m_frame As New Form()
     Private ReadOnly m_cApp As ICApplication
+    Private ReadOnly m_strItem As String
 
     Public Sub New()
-        Dim s As String = TestEnv.DataDir
+        m_strItem = IO.Path.Combine(TestEnv.DataDir, "Catalog", "SteelStairs.ics")
         m_cApp = New ICApplication(m_frame.Handle.ToInt32())
+        Try
+            DeleteSetting("IronPROXT-SteelStairs")
+        Catch ex As ArgumentException
+        End Try
+        ' What the settings dialog writes for the EN U channels (UPN).
         For Each kv In {"SteelType|3", "IDNorma|0", "Normative|EN 10279", "DataFile|UPN.dat", "UserLibFolder|", "Material|S235"}
             SaveSetting("IronPROXT-SteelStairs", "LateralSteel", kv.Split("|"c)(0), kv.Split("|"c)(1))
         Next
@@ -30,36 +40,199 @@ Public Class StairsTests
         End Get
     End Property
 
-    <Fact>
-    Public Sub Explore()
-        Dim strItem As String = IO.Path.Combine(TestEnv.DataDir, "Catalog", "SteelStairs.ics")
-        Dim shape As ICNode = Doc.Drop(strItem)
-        Console.WriteLine(Doc.LastMessage)
-        Console.WriteLine(Doc.ListText())
-        Dim ass As ICNode = Doc.LoadFile(strItem)(0)
+    ''' <summary>The catalogue item dropped and selected, the drop handler's work after its licence check, and the
+    ''' dialog it opens given the focus (which reads the preview's box).</summary>
+    Private Function NewStair(ByRef stair As IPROSteelStairs) As dlgSteelStairs
+        Dim ass As ICNode = Doc.LoadFile(m_strItem)(0)
         Doc.Select(ass)
-        Dim st As New IPROSteelStairs
-        st.PlaceDroppedStair(ass, Doc.MakeHook(Nothing, 0, 0, 0), m_cApp, True)
-        Dim dlg As dlgSteelStairs = Application.OpenForms.OfType(Of dlgSteelStairs)().First()
-        dlg.Activate()
-        Application.DoEvents()
-        Console.WriteLine("active=" & (Form.ActiveForm Is dlg) & " vis=" & dlg.Visible)
-        Console.WriteLine(st.GetStairLength() & " " & st.IsMatrixPositionChanged() & " " & st.GetStairHeight() & " " & st.GetStairAngle() & " " & st.GetStairWidth() & " " & st.GetNumberOfSteps() & " " & st.GetRealClimb())
-        dlg.GetType().GetMethod("dlgSteelStairActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, {Nothing, Nothing})
-        Console.WriteLine(dlg.txtLength.Text & " " & dlg.txtHeight.Text & " " & dlg.txtWidth.Text & " " & dlg.txtAngle.Text & " steps " & dlg.txtSteps.Text & " meas " & dlg.ComboMeasure.Text)
+        stair = New IPROSteelStairs()
+        stair.PlaceDroppedStair(ass, Doc.MakeHook(Nothing, 0, 0, 0), m_cApp, True)
+        Return Focused(Application.OpenForms.OfType(Of dlgSteelStairs)().Single())
+    End Function
+
+    Private Shared Function Focused(ByVal dlg As dlgSteelStairs) As dlgSteelStairs
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, {EventArgs.Empty})
+        Return dlg
+    End Function
+
+    ''' <summary>The stair's children carrying the attribute set, in child order.</summary>
+    Private Function Tagged(ByVal strSet As String) As List(Of ICNode)
+        Dim ass As IZElement = Doc.TopElements.Last()
+        Return CType(ass.GetChildren(), Object()).Cast(Of ICNode)().Where(Function(n) CType(n, IZElement).AttributeMgr.GetAttributeSet(strSet) IsNot Nothing).ToList()
+    End Function
+
+    Private Shared Function Pos(ByVal n As ICNode) As Double()
+        Dim x, y, z As Double
+        CType(n, IZSceneElement).GetPositionTransform().GetTranslation(x, y, z)
+        Return {Math.Round(x * 1000, 3), Math.Round(y * 1000, 3), Math.Round(z * 1000, 3)}
+    End Function
+
+    Private Shared Function Param(ByVal n As ICNode, ByVal strName As String) As Double
+        Return Math.Round(CDbl(CType(n, IZSceneElement).ParameterMgr.GetParameterByName(strName).Value) * 1000, 3)
+    End Function
+
+    Private Shared Function Custom(ByVal n As ICNode, ByVal strTitle As String) As String
+        Return CStr(CType(n, IZElement).CustomProps(False).GetValueByName(strTitle))
+    End Function
+
+    Private Function StairAttr(ByVal strName As String) As Object
+        Return CType(Doc.TopElements.Last(), IZElement).AttributeMgr.GetAttributeSet("IPROSteelStairs")(strName).AttributeValue
+    End Function
+
+    <Fact>
+    Public Sub PlaceIsRefusedAndBehindItsCheckApplyBuildsTheStair()
+        Doc.Drop(m_strItem)
+        Assert.Empty(Doc.TopElements)
+        Assert.Empty(Application.OpenForms.OfType(Of dlgSteelStairs)())
+
+        Dim st As IPROSteelStairs = Nothing
+        Dim dlg As dlgSteelStairs = NewStair(st)
+        Assert.Equal({"3000.00", "2800.00", "1000.00", "43.03", "16", "175.00"}, {dlg.txtLength.Text, dlg.txtHeight.Text, dlg.txtWidth.Text, dlg.txtAngle.Text, dlg.txtSteps.Text, dlg.txtStepRealClimb.Text})
+        dlg.btnApply.PerformClick()
+
+        ' Side channels UPN 100 (B 50) inside the width, turned by 90° - 43.03° onto the slope, cut flat on the floor.
+        Dim dx As ICNode = Tagged("IPROSteelStairs_SteelDX").Single(), sx As ICNode = Tagged("IPROSteelStairs_SteelSX").Single()
+        Assert.Equal(950.0, Pos(dx)(0))
+        Assert.Equal(50.0, Pos(sx)(0))
+        Assert.EndsWith(" (R)", CType(dx, IZPart).BOMPartNumber)
+        Assert.EndsWith(" (L)", CType(sx, IZPart).BOMPartNumber)
+        Assert.Equal("46.975", Custom(dx, "Start Cut Angle"))
+        Assert.Equal({"90", "270"}, {Custom(dx, "Start Orientation Cut Angle"), Custom(sx, "Start Orientation Cut Angle")})
+        ' 2800 / 170 gives 16 risers of 175; the landing's level gets none (the dialog's default), so 15 steps
+        ' between the channels, screwed through their 6 mm web.
+        Dim steps As List(Of ICNode) = Tagged("IPROSteelStairsStep")
+        Assert.Equal(15, steps.Count)
+        Assert.Equal({50.0, 187.5, 175.0}, Pos(steps(0)))
+        Assert.Equal({50.0, 2812.5, 2625.0}, Pos(steps(14)))
+        Assert.Equal({900.0, 6.0}, {Param(steps(0), "Width"), Param(steps(0), "ScrewOffset")})
+        ' Landing of the stair's width: three channels and a plate grown by the step left out.
+        Assert.Equal(3, Tagged("IPROSteelStairs_SteelLanding").Count)
+        Dim land As ICNode = Tagged("IPROSteelStairs_LandingElement").Single()
+        Assert.Equal({50.0, 3000.0, 2800.0}, Pos(land))
+        Assert.Equal({1000.0, 900.0}, {Param(land, "Depth"), Param(land, "Width")})
+        Assert.Equal({2800.0, 16.0, 0.0}, {CDbl(StairAttr("StairsHeight")), CDbl(StairAttr("StepNumber")), CDbl(StairAttr("SteelPlacement"))})
+        Assert.Equal("UPN 100", StairAttr("SteelMeasure"))
+        ' Lowering the preview and applying again resets the same landing channels and joins them anew.
+        Dim beams As List(Of ICNode) = Tagged("IPROSteelStairs_SteelLanding")
+        CType(st.PreviewPart, IZSizeBox).Width = 2.0
+        Focused(dlg).btnApply.PerformClick()
+        Assert.Equal(beams, Tagged("IPROSteelStairs_SteelLanding"))
+        Assert.Equal({"UPN 100 L=1164.861", "50,3015.139,1950"}, {beams(0).Name, String.Join(",", Pos(beams(0)))})
+
+        dlg.btnOk.PerformClick()
+        Assert.True(dlg.IsDisposed)
+        Assert.Null(Doc.FindByName("StairPreview"))
+        Assert.Single(Doc.TopElements)
+
+        ' Cancel on a new stair not applied takes it away.
+        NewStair(st).btnCancel.PerformClick()
+        Assert.Single(Doc.TopElements)
+    End Sub
+
+    <Fact>
+    Public Sub EditReadsTheStairBackAndApplyRebuildsIt()
+        Dim st As IPROSteelStairs = Nothing
+        Dim dlg As dlgSteelStairs = NewStair(st)
         dlg.btnApply.PerformClick()
         dlg.btnOk.PerformClick()
-        Console.WriteLine("open forms " & Application.OpenForms.Count & " children " & CType(ass, IZElement).GetChildren().Length)
+        Dim ass As ICNode = Doc.TopElements.Single()
         Doc.Select(ass)
-        Dim st2 As New IPROSteelStairs
+
+        Dim st2 As New IPROSteelStairs()
         st2.EditStair(ass, m_cApp)
-        Dim dlg2 As dlgSteelStairs = Application.OpenForms.OfType(Of dlgSteelStairs)().First()
-        dlg2.GetType().GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg2, {EventArgs.Empty})
-        Console.WriteLine(dlg2.txtLength.Text & " " & dlg2.txtHeight.Text & " " & dlg2.txtWidth.Text & " " & dlg2.txtAngle.Text & " steps " & dlg2.txtSteps.Text & " meas " & dlg2.ComboMeasure.Text & " pl " & dlg2.ComboPlacement.SelectedIndex & " landing " & dlg2.ToggleLanding.Checked & " tri " & dlg2.btnTriBall.Visible)
-        dlg2.txtHeight.Text = "2000"
-        dlg2.GetType().GetMethod("txtHeight_Validating", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg2, {Nothing, New System.ComponentModel.CancelEventArgs()})
-        dlg2.btnApply.PerformClick()
+        Dim dlg2 As dlgSteelStairs = Focused(Application.OpenForms.OfType(Of dlgSteelStairs)().Single())
+        Assert.Equal({"3000.00", "2800.00", "1000.00", "UPN 100"}, {dlg2.txtLength.Text, dlg2.txtHeight.Text, dlg2.txtWidth.Text, dlg2.ComboMeasure.Text})
+        Assert.True(dlg2.ToggleLanding.Checked)
+        Assert.False(dlg2.btnTriBall.Visible)
+
+        ' The user drags the new preview's height handle down to 2000 and comes back to the dialog.
+        Dim preview As ICNode = Doc.FindByName("StairPreview")
+        Assert.Same(ass, preview.ParentShape)
+        CType(preview, IZSizeBox).Width = 2.0
+        Focused(dlg2).btnApply.PerformClick()
+        ' 2000 / 170 gives 11 risers of 181.82; the edit keeps the step at the landing's level (the _Last model).
+        Dim steps As List(Of ICNode) = Tagged("IPROSteelStairsStep")
+        Assert.Equal(11, steps.Count)
+        Assert.Equal("Step_Grating_Last", steps.Last().Name)
+        Assert.Equal(2000.0, Pos(steps.Last())(2))
+        Assert.Equal(2000.0, CDbl(StairAttr("StairsHeight")))
+        Assert.Equal(3250.0, Pos(Tagged("IPROSteelStairs_LandingElement").Single())(1))
         dlg2.btnCancel.PerformClick()
-        Console.WriteLine(Doc.ListText())
+        Assert.Null(Doc.FindByName("StairPreview"))
+        Assert.Single(Doc.TopElements)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAndLibraryFolderDialogsWriteTheRegistryAndTheStairUsesThem()
+        Dim ds As New dlgSteelStairsSettings With {.SteelType = 3}
+        ds.Show()
+        Assert.Equal({"UPN", "EN", "EN 10279", "S235"}, {ds.ComboSteelType.Text, ds.ComboNorma.Text, ds.ComboNormative.Text, ds.ComboMaterial.Text})
+        ds.ComboSteelType.SelectedIndex = 1
+        ds.btnOk.PerformClick()
+        Assert.Equal({"19", "UPE.dat"}, {GetSetting("IronPROXT-SteelStairs", "LateralSteel", "SteelType"), GetSetting("IronPROXT-SteelStairs", "LateralSteel", "DataFile")})
+
+        ' A steps folder of the user's, with one model of another name.
+        Dim strSteps As String = IO.Path.Combine(IO.Path.GetTempPath(), "StairsTests.Steps")
+        IO.Directory.CreateDirectory(strSteps)
+        IO.File.WriteAllText(IO.Path.Combine(strSteps, "Step_Plate.ics"), IO.File.ReadAllText(IO.Path.Combine(TestEnv.DataDir, "Library", "SteelStairs", "Steps", "Step_Grating.ics")).Replace("Step_Grating", "Step_Plate"))
+        Try
+            Dim dd As New dlgSteelStairsDir
+            dd.Show()
+            Assert.True(dd.btnApply.Enabled)
+            dd.txtStepsFolder.Text = strSteps
+            dd.btnApply.PerformClick()
+            Assert.Equal(DialogResult.OK, dd.DialogResult)
+            Assert.Equal(strSteps & "\", Utils.GetStairsStepsFolder())
+
+            Dim st As IPROSteelStairs = Nothing
+            Dim dlg As dlgSteelStairs = NewStair(st)
+            Assert.Equal("UPE 120", dlg.ComboMeasure.Text)
+            Assert.Equal("Step_Plate", dlg.dropBtnStepElement.Text)
+            dlg.btnApply.PerformClick()
+            Assert.StartsWith("UPE 120", Tagged("IPROSteelStairs_SteelDX").Single().Name)
+            Assert.All(Tagged("IPROSteelStairsStep"), Sub(n) Assert.Equal("Step_Plate", n.Name))
+        Finally
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Prirevo\IronPROXT", True)
+                For Each v In key.GetValueNames().Where(Function(s) s.StartsWith("IPROSteel") AndAlso s.EndsWith("Dir"))
+                    key.DeleteValue(v)
+                Next
+            End Using
+            IO.Directory.Delete(strSteps, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub StepCountClimbAngleAndTheSizeSetters()
+        Dim st As IPROSteelStairs = Nothing
+        NewStair(st)
+        Dim box As IZSizeBox = CType(st.PreviewPart, IZSizeBox)
+        ' Whole risers of at least the climb fill the height; without a landing its level has no step.
+        Assert.Equal(16, st.GetNumberOfSteps())
+        Assert.Equal(175.0, st.GetRealClimb(), 6)
+        st.PlaceLanding = False
+        Assert.Equal(15, st.GetNumberOfSteps())
+        st.StepNumberSetByUser = True
+        st.StepNumber = 13
+        Assert.Equal(200.0, st.GetRealClimb(), 6)
+        st.StepNumberSetByUser = False
+        Assert.Equal(Math.Atan(2800 / 3000.0) * 180 / Math.PI, st.GetStairAngle(), 9)
+
+        ' A height with fewer than three risers is refused, in the box as well.
+        st.SetStairHeight(500)
+        Assert.Equal(2.8, box.Width, 9)
+        st.SetStairHeight(2000)
+        Assert.Equal(2.0, box.Width, 9)
+        ' A box dragged below two risers is pushed back to the last height.
+        box.Width = 0.3
+        Assert.Equal(2000.0, st.GetStairHeight())
+        Assert.Equal(2.0, box.Width, 9)
+        ' The angle keeps the sloped length and gives the height; length and width go to the box.
+        st.SetStairAngle(30)
+        Assert.Equal(Math.Sqrt(3000 ^ 2 + 2000 ^ 2) / 2, st.GetStairHeight(), 6)
+        st.SetStairLength(4000)
+        Assert.Equal(4.0, box.Length, 9)
+        st.SetStairWidth(1200)
+        Assert.Equal(1.2, box.Height, 9)
+        Assert.Equal(1200.0, st.GetStairWidth(), 6)
     End Sub
 End Class

@@ -1,6 +1,7 @@
 Imports Microsoft.Win32
 
-' The tests share the registry, the settings and the open forms: they run one at a time.
+' The tests share the registry (Mono keeps it in files, which concurrent writes corrupt), the settings and the
+' open forms: the test classes run one after another.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>

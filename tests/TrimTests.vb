@@ -128,12 +128,16 @@ Public Class TrimTests
         Dim r1 As ICNode = NewSteel(2000, 0, 0, 0, 1, 0, 0, 90)
         Dim r2 As ICNode = NewSteel(2000, 1000, 0, 0, 1, 0, 0, 90)
         Dim m As ICNode = AlongX(1500, -200, -1000)
+        ' Attached by an expression: the trim detaches it first (DetachSteel, 1 by default).
+        Dim pc As Object = m.Components(EyeShapeComponentTypes.triPosition).Item(1)
+        pc.Variable(EyePositionAndAnchorComponentVariables.triX).Expression = "FRAME(Parent\" & r1.SystemName & "\Attachpt1;0)"
         SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", "5")
         SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", "10")
         Doc.Select(r1, r2, m)
         m_cmd.TrimSteels(m_cApp, Doc, Sel(), True, False)
         ' 55 to 940, and the section width (50) beyond each end, which the end cuts on the faces take off.
         Assert.Equal({55.0, -1000, 0, -50, 885 + 100}, Placing(m))
+        Assert.Equal("", CStr(pc.Variable(EyePositionAndAnchorComponentVariables.triX).Expression))
         Assert.Equal({"EndTaperCut 0@0", "EndTaperCut 1@885"}, EndCuts(m))
         Assert.Equal({-1.0, 0, 0}, CutSide(CType(History(m)(1), ICNode)))
         Assert.Equal({1.0, 0, 0}, CutSide(CType(History(m)(2), ICNode)))

@@ -332,6 +332,8 @@ Namespace ICStandIn
             If target Is Nothing Then LastMessage = why : Return False
             Dim mi As MethodInfo = FindMethod(target.GetType(), "DblClick", New Integer() {3, 1})
             If mi Is Nothing Then LastMessage = target.GetType().FullName & " has no DblClick." : Return False
+            ' A double click picks the element first, as a click in the scene does.
+            [Select](elem)
             CallMethod(target, mi, New Object() {elem, 0, 0})
             LastMessage = "Called " & target.GetType().FullName & ".DblClick."
             Return True
