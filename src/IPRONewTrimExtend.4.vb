@@ -273,17 +273,15 @@ Partial Public Class IPRONewTrimExtend
                                     If dist < startdist Then
 
 
-                                        ' startdist shrinks before the terminal check. A nearer
-                                        ' hit that is too far from the terminal still hides every
-                                        ' farther hit behind it.
-                                        startdist = dist
                                         Dim distanceClosedTerminal As Double = Utils.CalcPointDistance(pointres.X, pointres.Y, pointres.Z, pPointEndTerm.X, pPointEndTerm.Y, pPointEndTerm.Z)
 
                                         ' A hit is accepted only if it lies closer to the terminal
-                                        ' than minDist. Each accepted hit then lowers minDist, so
-                                        ' the last accepted hit is both the nearest to the ray
-                                        ' origin and within range of the terminal.
+                                        ' than minDist. Each accepted hit then lowers startdist and
+                                        ' minDist, so the last accepted hit is both the nearest to
+                                        ' the ray origin and within range of the terminal; a nearer
+                                        ' hit out of range does not hide it.
                                         If distanceClosedTerminal < minDist Then
+                                            startdist = dist
                                             minDist = distanceClosedTerminal
                                             hitnew = True
                                             pointres1 = pointres.Copy

@@ -93,6 +93,8 @@ Partial Public Class IPROSteels
             Case SteelTypes.PROF_TYPE_UPE
                 CreateUPE(m_objShapePart, Val(strValues(1)), Val(strValues(3)), Val(strValues(4)), Val(strValues(5)), Val(strValues(6)), Val(strValues(7)), dblL)
         End Select
+        ' The section's parameters, which the trim cuts and the library caps and ribs read.
+        UpdateParams()
 
     End Sub
     '----------------------------------------------------------------------------

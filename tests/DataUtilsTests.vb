@@ -23,7 +23,7 @@ Public Class DataUtilsTests
         Assert.True(DataUtils.populateComboNorme(combo))
         Assert.Equal(New Object() {"EN", "DIN"}, combo.Items.Cast(Of Object).ToArray())
         Assert.True(DataUtils.verifyComponentIsAvailable(m_strIni, 1))
-        Assert.False(DataUtils.verifyComponentIsAvailable(m_strIni, 2))
+        Assert.False(DataUtils.verifyComponentIsAvailable(m_strIni, 9))
         DataUtils.populateComboNormative(m_strIni, 8, combo)
         Assert.Equal("EN 10219-2", combo.Items(0).Name)
         Dim strNorm As String = "", strDescr As String = ""
@@ -65,7 +65,7 @@ Public Class DataUtilsTests
         Assert.True(DataUtils.GetPartNumberAndDescription(m_strNorm, "Profilati.ini", 8, strPN, strDescr))
         Assert.Equal("<C>x<S> L=<L>@<C>x<S>", strPN)
         Assert.Equal("<ND> <C>x<S> <Md>", strDescr)
-        Assert.False(DataUtils.GetPartNumberAndDescription(m_strNorm, "Profilati.ini", 2, strPN, strDescr))
+        Assert.False(DataUtils.GetPartNumberAndDescription(m_strNorm, "Profilati.ini", 9, strPN, strDescr))
         Dim strCode As String = "", strMatDescr As String = ""
         Assert.True(DataUtils.GetMaterialInfo(m_strNorm & "Steel.mat", "S355", strCode, strMatDescr))
         Assert.Equal("1.0045", strCode)

@@ -99,6 +99,23 @@ Public Class NewTrimTests
         CType(dlg.Controls.Find(strButton, True)(0), Button).PerformClick()
     End Sub
 
+    ''' <summary>The id of the face of the part whose global normal is (nx, ny, 0).</summary>
+    Private Function FaceId(ByVal part As ICNode, ByVal nx As Double, ByVal ny As Double) As Integer
+        Dim body As IZBody = CType(part, IZPart).GetBody()
+        Return CType(body.GetFaceIds(), Object()).Cast(Of Integer)().First(
+            Function(id)
+                Dim pt As IZMathPoint = Nothing, nv As IZMathVector = Nothing
+                CType(body, IZBodyFace).GetFaceMidInfo(id, pt, nv)
+                nv.TransformBy(CType(part, IZSceneElement).GetTransformToGlobal())
+                Return Math.Abs(nv.X - nx) < 0.000001 AndAlso Math.Abs(nv.Y - ny) < 0.000001 AndAlso Math.Abs(nv.Z) < 0.000001
+            End Function)
+    End Function
+
+    Private Function Connectors(ByVal part As ICNode) As String()
+        Dim cMgr As IZConnectorMgr = part
+        Return Enumerable.Range(0, cMgr.GetConnectorsCount()).Select(Function(i) cMgr.GetConnectorNameByIndex(i)).ToArray()
+    End Function
+
     Private Function Color(ByVal part As ICNode) As Integer
         Return CType(part, IZPart).SurfaceFinish.SurfaceColor
     End Function
@@ -135,6 +152,29 @@ Public Class NewTrimTests
     End Sub
 
     <Fact>
+    Public Sub NewTrimWizardTrimsTheSteelsToAPickedFace()
+        ' Two steels along X at z = 0 and z = 300; the plate P's face toward them lies at x = 1175.
+        Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
+        Dim a2 As ICNode = NewSteel(1000, 0, 0, 300, 0, 1, 0, 90)
+        Dim p As ICNode = NewSteel(2000, 1200, 0, -500, 0, 0, 1, 90)
+        RunCommand("NewTrimSteels", False, False)
+        Dim dlg As dlgSteelsNewTrimExtend = Wizard()
+        Assert.Equal("Trim0", dlg.TabSelection.SelectedTab.Name)
+        Doc.Select(a, a2)
+        Click(dlg, "btnSelTrim")
+        Assert.Equal("Trim1", dlg.TabSelection.SelectedTab.Name)
+        dlg.ToggleOnlyFaces.Checked = True
+        Assert.Equal(eZSelectionType.Z_SEL_FACE, Doc.SelectionMgr.SelectionFilterType)
+        Doc.SelectFace(p, FaceId(p, -1, 0))
+        Click(dlg, "BtnSelRefTrim")
+        Click(dlg, "BtnConfirmTrim")
+        Assert.Null(Wizard())
+        Assert.Equal(eZSelectionType.Z_SEL_ANY, Doc.SelectionMgr.SelectionFilterType)
+        Assert.Equal(1175.0, Height(a), 3)
+        Assert.Equal(1175.0, Height(a2), 3)
+    End Sub
+
+    <Fact>
     Public Sub NewTrimWithoutTheWizard()
         Dim r As ICNode = NewSteel(2000, 1200, 0, -500)
         Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
@@ -163,7 +203,7 @@ Public Class NewTrimTests
         Assert.Equal(1400.0, Height(a), 3)
         Assert.Equal(1200.0, Height(b), 3)
         AssertPoint({1200, -200, 0}, Ends(b))
-        Assert.Equal("1400", CType(a, IZElement).CustomPropMgr_.Item("Length"))
+        Assert.Equal("1400", CType(a, IZElement).CustomPropMgr_.GetValueByName("Length"))
         ' One cut plane for both, through the crossing and the outer and inner corners (1250, -25) and (1150, 25).
         Dim pa As Double() = CutPlane(Cuts(a).Single())
         Dim pb As Double() = CutPlane(Cuts(b).Single())
@@ -175,10 +215,8 @@ Public Class NewTrimTests
         AssertPoint({-pa(3), -pa(4), -pa(5)}, pb, 3)
         Assert.Equal({1, 0}, {CutEnd(Cuts(a)(0)), CutEnd(Cuts(b)(0))})
         ' The connectors of the cut ends are gone.
-        Assert.DoesNotContain(a.Connectors, Function(c) c.Name.StartsWith("IPROSteels_N (T"))
-        Assert.Equal(5, a.Connectors.Count)
-        Assert.DoesNotContain(b.Connectors, Function(c) c.Name.StartsWith("IPROSteels_N (B"))
-        Assert.Equal(5, b.Connectors.Count)
+        Assert.Equal({"IPROSteels_N", "IPROSteels_N (B1)", "IPROSteels_N (B2)", "IPROSteels_N (B3)", "IPROSteels_N (B4)"}, Connectors(a))
+        Assert.Equal({"IPROSteels_N", "IPROSteels_N (T1)", "IPROSteels_N (T2)", "IPROSteels_N (T3)", "IPROSteels_N (T4)"}, Connectors(b))
     End Sub
 
     <Fact>
@@ -218,15 +256,7 @@ Public Class NewTrimTests
         Doc.Select(b)
         Click(dlg, "BtnNextToExtend")
         Assert.Equal("Extend1", dlg.TabSelection.SelectedTab.Name)
-        Dim body As IZBody = CType(f, IZPart).GetBody()
-        Dim iFace As Integer = CType(body.GetFaceIds(), Object()).Cast(Of Integer)().First(
-            Function(id)
-                Dim pt As IZMathPoint = Nothing, nv As IZMathVector = Nothing
-                CType(body, IZBodyFace).GetFaceMidInfo(id, pt, nv)
-                nv.TransformBy(CType(f, IZSceneElement).GetTransformToGlobal())
-                Return Math.Abs(nv.X + Math.Cos(Math.PI / 6)) < 0.000001 AndAlso Math.Abs(nv.Y + 0.5) < 0.000001
-            End Function)
-        Doc.SelectFace(f, iFace)
+        Doc.SelectFace(f, FaceId(f, -Math.Cos(Math.PI / 6), -0.5))
         Click(dlg, "BtnNextExtType")
         Assert.Equal("Extend3", dlg.TabSelection.SelectedTab.Name)
         Click(dlg, "BtnConfirmExtendToFace")
@@ -240,34 +270,117 @@ Public Class NewTrimTests
     End Sub
 
     <Fact>
-    Public Sub Scratch()
-        Dim he As ICNode = NewSteel(2000, 1200, 0, -500, strCode:="HE 100 A")
-        Dim ipn As ICNode = NewSteel(2000, 1200, 1000, -500, strCode:="IPN 100")
-        Dim upe As ICNode = NewSteel(2000, 1200, 2000, -500, strCode:="UPE 120")
-        Dim a As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
-        Dim b As ICNode = NewSteel(1000, 0, 1000, 0, 0, 1, 0, 90)
-        Dim c As ICNode = NewSteel(1000, 0, 2000, 0, 0, 1, 0, 90)
-        For Each st In {he, ipn, upe}
-            Call New IPROSteels(st).UpdateParams()
+    Public Sub MitreOfThreeSteelsCutsEachPair()
+        ' Three steels along X, Y and Z whose axes meet at the origin.
+        Dim s1 As ICNode = NewSteel(1000, 200, 0, 0, 0, 1, 0, 90)
+        Dim s2 As ICNode = NewSteel(1000, 0, 200, 0, 1, 0, 0, -90)
+        Dim s3 As ICNode = NewSteel(1000, 0, 0, 200)
+        Dim strMessage As String = ""
+        Dim tmr As New Timer With {.Interval = 50}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name.Contains("MessageBox")).ToList()
+                                     strMessage = String.Join("|", f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                                                              Where(Function(fi) fi.FieldType Is GetType(String)).Select(Function(fi) fi.GetValue(f)))
+                                     f.Close()
+                                 Next
+                             End Sub
+        tmr.Start()
+        RunCommand("MiterExtendSteels", False, False, s1, s2)
+        tmr.Dispose()
+        Assert.Contains(Profilati.My.Resources.SN_SELECTION3MITER, strMessage)
+        Assert.Empty(Cuts(s1))
+        RunCommand("MiterExtendSteels", False, False, s1, s2, s3)
+        For Each s In {s1, s2, s3}
+            Dim colCuts As List(Of ICNode) = Cuts(s)
+            Assert.Equal(2, colCuts.Count)
+            Assert.All(colCuts, Sub(c) Assert.Equal(0, CutEnd(c)))
+            Assert.All(colCuts, Sub(c) AssertPoint({0, 0, 0}, CutPlane(c)))
+            ' Each starts 200 before the corner, as long as the steel is wide.
+            Assert.Equal(1400.0, Height(s), 3)
         Next
-        Dim log As String = String.Join(" ", Ends(upe)) & vbLf & String.Join(" ", Ends(c)) & vbLf
-        Dim ctx As New ZRayTestContext With {.RayPoint = m_cApp.CreateMathPoint(New Double() {0, 2, 0}), .RayDirection = m_cApp.CreateMathVector(New Double() {1, 0, 0}), .RayRadius = 0.0000001, .RayTestRequestTypes = 22}
-        Dim arr As IZArray = Doc.RayTest(ctx)
-        Dim cnt As Long
-        arr.Count(cnt)
-        For i As Integer = 0 To CInt(cnt) - 1
-            Dim h As IZRayTestResult = Nothing
-            arr.Get(i, h)
-            Dim pt As ZMathPoint = h.HitPoint
-            pt.TransformBy(CType(h.HitElement, IZSceneElement).GetTransformToGlobal())
-            Dim nv As ZMathVector = h.NormalDirection
-            nv.TransformBy(CType(h.HitElement, IZSceneElement).GetTransformToGlobal())
-            log &= "hit #" & h.HitElement.Id & " " & pt.ToString() & " n " & nv.ToString() & vbLf
+    End Sub
+
+    <Fact>
+    Public Sub QuickTrimReachesTheNearestSteelInReachAtEachEnd()
+        ' Q runs along X from 0 to 1000; columns stand with faces at x = -150 and x = 1250, and a tube crosses Q at x = 600.
+        Dim q As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
+        Dim colLeft As ICNode = NewSteel(2000, -200, 0, -1000)
+        Dim colRight As ICNode = NewSteel(2000, 1300, 0, -1000)
+        Dim m As ICNode = NewSteel(1000, 600, -500, 0, 1, 0, 0, -90, "CHS 48.3")
+        ' The right button asks for the settings first; they are saved and used: a reach of 300 from each end.
+        Dim tmr As New Timer With {.Interval = 50}
+        AddHandler tmr.Tick, Sub()
+                                 Dim dlg As dlgQuickTrimSetting = Application.OpenForms.OfType(Of dlgQuickTrimSetting)().SingleOrDefault()
+                                 If dlg Is Nothing OrElse Not dlg.Visible Then Exit Sub
+                                 tmr.Stop()
+                                 dlg.txtMinLen.Text = "300"
+                                 dlg.txtStartToll.Text = "5"
+                                 Click(dlg, "BtnConfirmTrim")
+                             End Sub
+        tmr.Start()
+        RunCommand("QuickTrimSteels", True, False, q)
+        tmr.Dispose()
+        IO.File.WriteAllText("/tmp/issue9/out/after.txt", String.Join(" ", Ends(q)) & vbLf & Doc.ListText())
+        Assert.Equal("300", GetSetting("IronPROXT-Steels", "Dialog", "MinDistance"))
+        ' The crossing tube lies 376 from the end, out of reach; the start stops 5 short of its column.
+        AssertPoint({-145, 0, 0}, Ends(q))
+        AssertPoint({1250, 0, 0}, Ends(q), 3)
+        Assert.Equal(1395.0, Height(q), 3)
+        ' Out of reach of both columns, a steel stays as it is.
+        SaveSetting("IronPROXT-Steels", "Dialog", "MinDistance", "100")
+        Dim q2 As ICNode = NewSteel(1000, 0, 0, 500, 0, 1, 0, 90)
+        RunCommand("QuickTrimElement", False, False, q2)
+        AssertPoint({0, 0, 500}, Ends(q2))
+        AssertPoint({1000, 0, 500}, Ends(q2), 3)
+    End Sub
+
+    <Fact>
+    Public Sub TrimmingTheStartMovesThePartAndKeepsTheEndCut()
+        Dim q As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
+        Dim colLeft As ICNode = NewSteel(2000, -200, 0, -1000)
+        ' Turned by 30 degrees, the right column shows Q a face at x = 1250 whose normal is 120 degrees off Q's axis.
+        Dim colRight As ICNode = NewSteel(2000, 1300, 0, -1000, 0, 0, 1, 30)
+        RunCommand("NewTrimSteels", True, False, q, colRight)
+        Assert.Equal(1250.0 + 150.0, Height(q), 3)
+        Dim pEnd As Double() = CutPlane(Cuts(q).Single())
+        AssertPoint({1250, 0, 0}, pEnd)
+        AssertPoint({-0.5, Math.Sqrt(3) / 2, 0}, pEnd, 3)
+        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", "5")
+        RunCommand("NewTrimSteels", True, False, q, colLeft)
+        ' The start stops 5 short of the face at x = -150: the part moves there and grows; the end and its cut stay.
+        Dim x As Double, y As Double, z As Double
+        Utils.GetShapePosition(q, x, y, z)
+        Assert.Equal({-145.0, 0.0, 0.0}, {Math.Round(x, 6), Math.Round(y, 6), Math.Round(z, 6)})
+        Assert.Equal(1400.0 + 145.0, Height(q), 3)
+        AssertPoint({-145, 0, 0}, Ends(q))
+        AssertPoint({1400, 0, 0}, Ends(q), 3)
+        Assert.Equal(pEnd.Select(Function(d) Math.Round(d, 6)), CutPlane(Cuts(q).Single()).Select(Function(d) Math.Round(d, 6)))
+    End Sub
+
+    <Fact>
+    Public Sub TrimToAnHEIPNOrUPEShapesTheEndToItsSection()
+        ' The columns carry their section parameters from when the steel was built.
+        Dim cols As ICNode() = {NewSteel(2000, 1200, 0, -500, strCode:="HE 100 A"), NewSteel(2000, 1200, 1000, -500, strCode:="IPN 100"),
+                                NewSteel(2000, 1200, 2000, -500, 0, 0, 1, 180, "UPE 120")}
+        ' B and H of each section: the cut is H + 20 high.
+        Dim dSizes As Double(,) = {{100, 96}, {50, 100}, {60, 120}}
+        For i As Integer = 0 To 2
+            Dim s As ICNode = NewSteel(1000, 0, 1000 * i, 0, 0, 1, 0, 90)
+            RunCommand("NewTrimSteels", True, False, s, cols(i))
+            Dim cut As ICNode = Cuts(s).Single()
+            Assert.Equal(1, CutEnd(cut))
+            Dim sb As Object = cut.Components(EyeShapeComponentTypes.triSizeBox).Item(1)
+            Assert.Equal({dSizes(i, 0), dSizes(i, 1) + 20, 2000.0}, {CDbl(sb.Variable(EyeSizeboxComponentVariables.triLength).Value),
+                         CDbl(sb.Variable(EyeSizeboxComponentVariables.triWidth).Value), CDbl(sb.Variable(EyeSizeboxComponentVariables.triHeight).Value)})
+            Assert.Equal(CInt(EyeShapeOperationTypes.triSubtract), CInt(cut.Components(EyeShapeComponentTypes.triSweep).Item(1).Variable(EyeSolidComponentVariables.triOperationType).Value))
+            ' The cut stands where the column's section stands.
+            Dim mCut As ZMathMatrix = CType(cut, IZSceneElement).GetPositionTransform()
+            mCut.MultiplyBy(CType(s, IZSceneElement).GetTransformToGlobal())
+            Dim mCol As ZMathMatrix = CType(cols(i).Components(EyeShapeComponentTypes.triHistory).Item(1).Shapes.Item(1), IZSceneElement).GetPositionTransform()
+            mCol.MultiplyBy(CType(cols(i), IZSceneElement).GetTransformToGlobal())
+            Assert.True(mCut.IsEqual(mCol, 0.000001), mCut.ToString() & " / " & mCol.ToString())
         Next
-        RunCommand("NewTrimSteels", True, False, a, he)
-        RunCommand("NewTrimSteels", True, False, b, ipn)
-        RunCommand("NewTrimSteels", True, False, c, upe)
-        IO.File.WriteAllText("/tmp/issue9/out/after.txt", log & Doc.ListText())
+        IO.File.WriteAllText("/tmp/issue9/out/after.txt", Doc.ListText())
     End Sub
 
 End Class

@@ -378,6 +378,20 @@ Public Class RailingsTests
     End Sub
 
     <Fact>
+    Public Sub DropThicknessComesFromTheElementUnderTheRun()
+        Dim steel As New IPROSteels With {.IDTypeComponent = 1, .IDNormativa = 0, .UserNormative = "EN", .FileData = "HE.dat",
+            .FileMaterial = "Steel.mat", .Normative = "EN", .NormativeDescription = "EN", .Code = "HE 100 A", .Material = "S235", .Length = 1000}
+        Dim r As New IPRORailings
+        SetF(r, "m_objPage", Doc)
+        ' A "Thickness" parameter, a sheet metal's thickness, a steel's (the HE web), else none.
+        For Each t In {(Plate(), 20.0), (Scene("part Sheet", "kind sheetmetal", "thickness 3", "end"), 3.0),
+                       (CType(steel.Create(New Placement With {.Parent = Doc.shape}), ICNode), 5.0), (Scene("part Block", "size 100 100 100", "end"), 0.0)}
+            CallP(r, "GetThicknessOfElementOnDrop", t.Item1)
+            Assert.Equal(t.Item2, CDbl(r.GetType().GetField("m_dblElmDropThickness", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r)), 6)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub EdgeHitTakesTheUpwardFaceBesideIt()
         Dim landing As ICNode = Plate()
         Dim body As ICBody = CType(CType(landing, IZPart).GetBody(True), ICBody)

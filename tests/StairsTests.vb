@@ -137,6 +137,9 @@ Public Class StairsTests
         dlg.btnOk.PerformClick()
         Dim ass As ICNode = Doc.TopElements.Single()
         Doc.Select(ass)
+        ' The host's double click is refused by the licence check.
+        Assert.True(Doc.DblClick(ass))
+        Assert.Empty(Application.OpenForms.OfType(Of dlgSteelStairs)())
 
         Dim st2 As New IPROSteelStairs()
         st2.EditStair(ass, m_cApp)
@@ -192,7 +195,7 @@ Public Class StairsTests
             Assert.StartsWith("UPE 120", Tagged("IPROSteelStairs_SteelDX").Single().Name)
             Assert.All(Tagged("IPROSteelStairsStep"), Sub(n) Assert.Equal("Step_Plate", n.Name))
         Finally
-            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Prirevo\IronPROXT", True)
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\\Prirevo\\IronPROXT\\", True)
                 For Each v In key.GetValueNames().Where(Function(s) s.StartsWith("IPROSteel") AndAlso s.EndsWith("Dir"))
                     key.DeleteValue(v)
                 Next
