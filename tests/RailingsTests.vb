@@ -14,6 +14,7 @@ Public Class RailingsTests
     Private ReadOnly m_frame As New Form()
     Private ReadOnly m_cApp As ICApplication
     Private ReadOnly m_colForms As New List(Of Form)
+    Private ReadOnly m_keyApp, m_keySettings As Microsoft.Win32.RegistryKey
 
     Public Sub New()
         Dim s As String = TestEnv.DataDir
@@ -22,12 +23,13 @@ Public Class RailingsTests
             DeleteSetting("IronPROXT-Railings")
         Catch ex As Exception
         End Try
-        ' The library folders fall back to the library (data/Library) when the folder dialog has set none.
-        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\Prirevo\\IronPROXT\\")
-            For Each strDir In {"Railing", "Handrail", "InterRails", "KickStrip", "AssRailing"}
-                key.DeleteValue("IPROSteel" & strDir & "Dir", False)
-            Next
-        End Using
+        ' Both keys stay open while the test runs: Mono then keeps their values in memory, whatever another process
+        ' writes to the registry files meanwhile. The library folders fall back to data/Library when none is set.
+        m_keySettings = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\IronPROXT-Railings\Dialog")
+        m_keyApp = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\Prirevo\\IronPROXT\\")
+        For Each strDir In {"Railing", "Handrail", "InterRails", "KickStrip", "AssRailing"}
+            m_keyApp.DeleteValue("IPROSteel" & strDir & "Dir", False)
+        Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -35,6 +37,8 @@ Public Class RailingsTests
             f.Dispose()
         Next
         m_frame.Dispose()
+        m_keySettings.Close()
+        m_keyApp.Close()
     End Sub
 
     Private ReadOnly Property Doc As ICDocument
@@ -277,8 +281,7 @@ Public Class RailingsTests
         Dim strModel As String = IO.Path.Combine(TestEnv.DataDir, "Library", "SteelStairs", "AssRailings", "Railing_A.ics")
         IO.File.Copy(strModel, IO.Path.Combine(dir, "Railing_A.ics"))
         IO.File.WriteAllText(IO.Path.Combine(dir, "Railing_B.ics"), IO.File.ReadAllText(strModel).Replace("assembly Railing_A", "assembly Railing_B"))
-        Dim key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\Prirevo\\IronPROXT\\")
-        key.SetValue("IPROSteelAssRailingDir", dir & "\")
+        m_keyApp.SetValue("IPROSteelAssRailingDir", dir & "\")
         SaveSetting("IronPROXT-Railings", "Dialog", "SelectedRailingAssFile", "Railing_A")
         Try
             AssDialog(Drop("RailingAssembly", Plate(), 1500, 500, 20)).btnOk.PerformClick()
@@ -291,8 +294,7 @@ Public Class RailingsTests
             Assert.Equal({3000.0, 0, 20}, Pos(Doc.FindByName("Railing_B")))
             Assert.Equal("Railing_B", Attr(Doc.FindByName("Railing_B"), "IPROAssRailings", "RailingName"))
         Finally
-            key.DeleteValue("IPROSteelAssRailingDir")
-            key.Close()
+            m_keyApp.DeleteValue("IPROSteelAssRailingDir")
             IO.Directory.Delete(dir, True)
         End Try
     End Sub
