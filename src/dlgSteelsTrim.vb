@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports interop
 ''' <summary>
 ''' The trim wizard: the first Next takes the reference steels (one or two), the second the steels
