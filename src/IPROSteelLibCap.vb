@@ -1492,7 +1492,13 @@ Public Class IPROSteelLibCap
     ''' edit binds, places and attaches the cap as the drop did.
     ''' </summary>
     Private Sub GetSteelElement()
-        Dim cIZParent As IRO.IZElement = m_cIZSteelCapElement.GetParent
+        ' At the top of the scene the parent may be Nothing or the call may throw: the steel is then not known.
+        Dim cIZParent As IRO.IZElement = Nothing
+        Try
+            cIZParent = m_cIZSteelCapElement.GetParent
+        Catch ex As Exception
+        End Try
+        If cIZParent Is Nothing Then Exit Sub
         Dim cIZChild As IRO.IZElement = cIZParent.GetFirstChild
         Do While Not cIZChild Is Nothing
             If cIZChild.SystemName = m_strSysSteelName Then

@@ -1443,7 +1443,13 @@ Imports IronCADCOMInterop
     ''' edit binds, turns and attaches the rib as the drop did.
     ''' </summary>
     Private Sub GetSteelElement()
-        Dim cIZParent As IZElement = m_cIZSteelLibElement.GetParent
+        ' At the top of the scene the parent may be Nothing or the call may throw: the steel is then not known.
+        Dim cIZParent As IZElement = Nothing
+        Try
+            cIZParent = m_cIZSteelLibElement.GetParent
+        Catch ex As Exception
+        End Try
+        If cIZParent Is Nothing Then Exit Sub
         Dim cIZChild As IZElement = cIZParent.GetFirstChild
         Do While Not cIZChild Is Nothing
             If cIZChild.SystemName = m_strSysSteelName Then

@@ -306,7 +306,7 @@ Partial Public Class IPROSteelStairs
         SaveAttributes()
 
         ' Aggiorna la visualizzazione dei fori sulle superfici
-        Dim eshape As Object = Utils.XFormShapeToTreeShape(m_objPage.shape.ChildShapes, m_objShapeAssembly)
+        Dim eshape As Object = Utils.XFormShapeToTreeShape(m_objShapeAssembly)
 
         'refresh holes
         Dim cPlacement As New Fasteners.Placement()

@@ -482,7 +482,11 @@ Partial Class dlgSteels
         Me.TabPageBOM.Controls.Add(Me.ComboPNMode)
         Me.TabPageBOM.Controls.Add(Me.ToggleBOM)
         Me.TabPageBOM.Controls.Add(Me.TogglePNPrefix)
-        ' No error icon alignment for a tab page: Mono's ErrorProvider cannot put its icon in a TabControl.
+        ' Mono's ErrorProvider cannot put its icon in a TabControl and throws for a tab page.
+        Try
+            Me.ErrorProvider.SetIconAlignment(Me.TabPageBOM, CType(resources.GetObject("TabPageBOM.IconAlignment"), System.Windows.Forms.ErrorIconAlignment))
+        Catch ex As Exception
+        End Try
         resources.ApplyResources(Me.TabPageBOM, "TabPageBOM")
         Me.TabPageBOM.Name = "TabPageBOM"
         '
@@ -580,7 +584,11 @@ Partial Class dlgSteels
         Me.TabPageCustom.Controls.Add(Me.ComboCustomTitles)
         Me.TabPageCustom.Controls.Add(Me.ComboCustomValues)
         Me.TabPageCustom.Controls.Add(Me.GridCustom)
-        ' No error icon alignment for a tab page: Mono's ErrorProvider cannot put its icon in a TabControl.
+        ' Mono's ErrorProvider cannot put its icon in a TabControl and throws for a tab page.
+        Try
+            Me.ErrorProvider.SetIconAlignment(Me.TabPageCustom, CType(resources.GetObject("TabPageCustom.IconAlignment"), System.Windows.Forms.ErrorIconAlignment))
+        Catch ex As Exception
+        End Try
         resources.ApplyResources(Me.TabPageCustom, "TabPageCustom")
         Me.TabPageCustom.Name = "TabPageCustom"
         Me.TabPageCustom.UseVisualStyleBackColor = True

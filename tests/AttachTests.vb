@@ -2,7 +2,6 @@ Imports ICStandIn
 Imports interop.ICApiIronCAD
 Imports IronCADCOMInterop
 Imports Profilati
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Issue 10: attach within a tolerance, remove attachments, place along a wire or a 2D profile, replace the steels of a type.

@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports ICStandIn
 Imports interop.ICApiIronCAD
 Imports Profilati

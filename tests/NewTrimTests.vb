@@ -2,7 +2,6 @@ Imports ICStandIn
 Imports interop.ICApiIronCAD
 Imports IronCADCOMInterop
 Imports Profilati
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Issue 9: new trim, new extend, mitre of three steels and quick trim (IPRONewTrimExtend and its dialogs).

@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Windows.Forms
 Imports ICStandIn
 Imports interop.ICApiIronCAD
 Imports Profilati
