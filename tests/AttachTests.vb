@@ -7,29 +7,13 @@ Imports Profilati
 ''' Issue 10: attach within a tolerance, remove attachments, place along a wire or a 2D profile, replace the steels of a type.
 ''' </summary>
 Public Class AttachTests
+    Inherits SceneTest
 
-    Private Shared ReadOnly m_frmHost As New Form
-    Private ReadOnly m_cApp As New ICApplication(m_frmHost.Handle.ToInt32())
-
-    Private ReadOnly Property Doc As ICDocument
-        Get
-            Return m_cApp.Document
-        End Get
-    End Property
+    Public Sub New()
+        m_strSteelCode = "HE 100 A"
+    End Sub
 
 #Region "Helpers"
-    ''' <summary>A steel of the EN library made as the steel dialog makes it, along local Z from (x, y, z).</summary>
-    Private Function NewSteel(ByVal dLen As Double, ByVal x As Double, ByVal y As Double, ByVal z As Double, Optional ByVal parent As ICNode = Nothing, Optional ByVal strCode As String = "HE 100 A") As ICNode
-        Dim strData As String = TestEnv.DataDir
-        Dim bRHS As Boolean = strCode.StartsWith("RHS")
-        Dim cSteel As New IPROSteels With {.IDTypeComponent = If(bRHS, 8, 1), .IDNormativa = 0, .FileData = If(bRHS, "RHS.dat", "HE.dat"), .FileMaterial = "Steel.mat",
-            .Code = strCode, .Thickness = If(bRHS, 4, 0), .Material = "S235", .Normative = "EN", .Length = dLen, .CreateConnectors = True}
-        Dim cPlacement As New Placement With {.Parent = If(parent, Doc.shape)}
-        cPlacement.VecPosition.SetPosition(x, y, z)
-        cPlacement.VecRotation.SetPosition(1, 0, 0)
-        Return CType(cSteel.Create(cPlacement), ICNode)
-    End Function
-
     Private Function Ctl(ByVal frm As Form, ByVal strName As String) As Control
         Return frm.Controls.Find(strName, True)(0)
     End Function
@@ -37,12 +21,6 @@ Public Class AttachTests
     Private Function OpenDialog(ByVal strName As String) As Form
         Return Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Name = strName)
     End Function
-
-    ''' <summary>Runs a command of the commands' start on the selection, as the host's "run" does.</summary>
-    Private Sub RunCommand(ByVal strCommand As String, ByVal ParamArray sel As ICNode())
-        Doc.Select(sel)
-        GetType(IPROCommands).GetMethod(strCommand).Invoke(New IPROCommands, New Object() {m_cApp, Doc, Doc.SelectedItems(EyeSelectedItemsTypes.triShape), False, False})
-    End Sub
 
     ''' <summary>Runs AttachSteels and answers its modal dialog with the distance text, then OK.</summary>
     Private Sub RunAttach(ByVal strDistance As String, ByVal ParamArray sel As ICNode())
@@ -55,7 +33,7 @@ Public Class AttachTests
                                CType(Ctl(dlg, "btnOk"), Button).PerformClick()
                            End Sub
         t.Start()
-        RunCommand("AttachSteels", sel)
+        RunCommand("AttachSteels", False, False, sel)
         t.Dispose()
     End Sub
 
@@ -154,7 +132,7 @@ Public Class AttachTests
         PosVar(b, EyePositionAndAnchorComponentVariables.triZ).Expression = "1000"
         PosVar(c, EyePositionAndAnchorComponentVariables.triX).Expression = "FRAME(Parent\" & d.SystemName & ")"
         PosVar(d, EyePositionAndAnchorComponentVariables.triX).Expression = "FRAME(Parent\" & a.SystemName & ")"
-        RunCommand("RemoveAttachments", a)
+        RunCommand("RemoveAttachments", False, False, a)
         Assert.Equal("", PosVar(a, EyePositionAndAnchorComponentVariables.triY).Expression)
         Assert.Equal("", PosVar(b, EyePositionAndAnchorComponentVariables.triX).Expression)
         Assert.Equal("", PosVar(b, EyePositionAndAnchorComponentVariables.triZ).Expression)
@@ -243,9 +221,9 @@ Public Class AttachTests
     <Fact>
     Public Sub EditModeGivesTheNewMeasureToTheSteelsOfTheTypeInTheAssembly()
         Dim frame As ICNode = IcsLoader.Parse(Doc, {"assembly Frame", "end"}, Nothing).Elements(0)
-        Dim a As ICNode = NewSteel(1000, 0, 0, 0, frame)
-        Dim b As ICNode = NewSteel(500, 500, 0, 0, frame)
-        Dim c As ICNode = NewSteel(700, 1000, 0, 0, frame, "RHS 100x50")
+        Dim a As ICNode = NewSteel(1000, 0, 0, 0, parent:=frame)
+        Dim b As ICNode = NewSteel(500, 500, 0, 0, parent:=frame)
+        Dim c As ICNode = NewSteel(700, 1000, 0, 0, strCode:="RHS 100x50", parent:=frame)
         Dim d As ICNode = NewSteel(800, 3000, 0, 0)
         Assert.True(Doc.DblClick(a))
         Dim dlg As Form = OpenDialog("dlgSteels")

@@ -8,40 +8,20 @@ Imports Profilati
 ''' licence check: the tests call what the drop handlers call once the check has passed.
 ''' </summary>
 Public Class CapsTests
-    Implements IDisposable
-
-    Private ReadOnly m_frame As New Form()
-    Private ReadOnly m_cApp As ICApplication
+    Inherits SceneTest
 
     Public Sub New()
-        Dim strData As String = TestEnv.DataDir
-        m_cApp = New ICApplication(m_frame.Handle.ToInt32())
-        Try
-            DeleteSetting("IronPROXT-SteelCap")
-        Catch ex As Exception
-        End Try
+        MyBase.New("IronPROXT-SteelCap")
         SaveSetting("IronPROXT-Steels", "Steels", "CreateJTAttach", "0")
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.OfType(Of dlgSteelCap)().ToList()
-            f.Dispose()
-        Next
-        m_frame.Dispose()
-    End Sub
-
-    Private ReadOnly Property Doc As ICDocument
-        Get
-            Return m_cApp.Document
-        End Get
-    End Property
-
-    ''' <summary>A 1000 long steel made as the steel dialog makes it.</summary>
-    Private Function NewSteel(ByVal iType As Integer, ByVal strFile As String, ByVal strCode As String, Optional ByVal dS As Double = 0) As ICNode
-        Dim c As New IPROSteels With {.IDTypeComponent = iType, .IDNormativa = 0, .UserNormative = "EN", .FileData = strFile,
-            .FileMaterial = "Steel.mat", .Normative = "EN", .NormativeDescription = "EN", .Code = strCode, .Material = "S235",
-            .Length = 1000, .Thickness = dS, .CreateConnectors = True, .AddToBOM = True}
-        Return CType(c.Create(New Placement With {.Parent = Doc.shape}), ICNode)
+    ''' <summary>A 1000 long steel made as the steel dialog makes it, with the BOM data the caps take theirs from.</summary>
+    Private Function SteelOf(ByVal strCode As String, Optional ByVal dS As Double = 0) As ICNode
+        Return NewSteel(1000, strCode:=strCode, dThickness:=dS, setUp:=Sub(c)
+                                                                           c.UserNormative = "EN"
+                                                                           c.NormativeDescription = "EN"
+                                                                           c.AddToBOM = True
+                                                                       End Sub)
     End Function
 
     ''' <summary>What the cap (or rib) drop at local Z dZ does after the licence check; the dialog it opened.</summary>
@@ -84,7 +64,7 @@ Public Class CapsTests
 
     <Fact>
     Public Sub DropCapAndRibOnASteelBehindTheLicence()
-        Dim steel As ICNode = NewSteel(1, "HE.dat", "HE 100 A")
+        Dim steel As ICNode = SteelOf("HE 100 A")
         ' The real handlers stop at the licence check: nothing is made.
         Doc.Drop(IO.Path.Combine(TestEnv.DataDir, "Catalog", "SteelEndCap.ics"), steel, 0, 0, 900)
         Doc.Drop(IO.Path.Combine(TestEnv.DataDir, "Catalog", "SteelRib.ics"), steel, 0, 0, 100)
@@ -124,7 +104,7 @@ Public Class CapsTests
 
     <Fact>
     Public Sub EditAppliesByUpdateModeAndCancelDeletesANewCap()
-        Dim steel As ICNode = NewSteel(1, "HE.dat", "HE 100 A")
+        Dim steel As ICNode = SteelOf("HE 100 A")
         DropOn(steel, 900).btnCancel.PerformClick()
         Assert.Equal(1, Doc.TopElements.Count)
 
@@ -151,7 +131,7 @@ Public Class CapsTests
         Assert.Equal(15.0, Box(cap)(5))
 
         ' A rib on an angle has no holes: a thickness change is applied alone, the offset waits for a rebuild.
-        DropOn(NewSteel(4, "L.dat", "L 50x5"), 900, True).btnOk.PerformClick()
+        DropOn(SteelOf("L 50x5"), 900, True).btnOk.PerformClick()
         Dim rib As ICNode = LastPart()
         Dim bBefore As Double() = Box(rib)
         Doc.Select(rib)
@@ -171,21 +151,20 @@ Public Class CapsTests
     <Fact>
     Public Sub EachFamilyGetsThePlateOfItsOutline()
         SaveSetting("IronPROXT-SteelCap", "Dialog", "EnforcementL", "0")
-        For Each f In {Tuple.Create(1, "HE.dat", "HE 100 A", 0.0), Tuple.Create(2, "IPN.dat", "IPN 100", 0.0), Tuple.Create(3, "UPN.dat", "UPN 100", 0.0),
-                       Tuple.Create(19, "UPE.dat", "UPE 120", 0.0), Tuple.Create(4, "L.dat", "L 50x5", 0.0), Tuple.Create(5, "T.dat", "T 50", 0.0),
-                       Tuple.Create(6, "TArr.dat", "TR 50", 0.0), Tuple.Create(7, "CHS.dat", "CHS 48.3", 3.2), Tuple.Create(8, "RHS.dat", "RHS 100x50", 4.0)}
-            Dim steel As ICNode = NewSteel(f.Item1, f.Item2, f.Item3, f.Item4)
+        For Each f In {Tuple.Create("HE 100 A", 0.0), Tuple.Create("IPN 100", 0.0), Tuple.Create("UPN 100", 0.0), Tuple.Create("UPE 120", 0.0), Tuple.Create("L 50x5", 0.0),
+                       Tuple.Create("T 50", 0.0), Tuple.Create("TR 50", 0.0), Tuple.Create("CHS 48.3", 3.2), Tuple.Create("RHS 100x50", 4.0)}
+            Dim steel As ICNode = SteelOf(f.Item1, f.Item2)
             Dim s As Double() = Box(steel)
             DropOn(steel, 900).btnOk.PerformClick()
             Dim c As Double() = Box(LastPart())
             Assert.Equal({s(0), s(1), s(3), s(4), 10.0}, {c(0), c(1), c(3), c(4), c(5)})
             DropOn(steel, 900, True).btnOk.PerformClick()
             Dim r As Double() = Box(LastPart())
-            Assert.True(r(0) >= s(0) AndAlso r(3) <= s(3) AndAlso r(3) - r(0) < s(3) - s(0), f.Item3)
+            Assert.True(r(0) >= s(0) AndAlso r(3) <= s(3) AndAlso r(3) - r(0) < s(3) - s(0), f.Item1)
         Next
 
         ' Offset, chamfer and holes as set on a cap.
-        Dim he As ICNode = NewSteel(1, "HE.dat", "HE 100 A")
+        Dim he As ICNode = SteelOf("HE 100 A")
         Dim dlg As dlgSteelCap = DropOn(he, 900)
         dlg.TxtOffsetCap.Text = "10"
         dlg.ValidateChildren()
@@ -199,7 +178,7 @@ Public Class CapsTests
         Assert.Equal(3, PathCount(Feature(cap, 2)))
 
         ' A triangular rib on an angle: one side less than the plain rib, and no holes.
-        Dim angle As ICNode = NewSteel(4, "L.dat", "L 50x5")
+        Dim angle As ICNode = SteelOf("L 50x5")
         DropOn(angle, 900, True).btnOk.PerformClick()
         Dim iFaces As Integer = CType(CType(LastPart(), IZPart).GetBody().GetFaceIds(), Array).Length
         dlg = DropOn(angle, 900, True)
@@ -210,14 +189,14 @@ Public Class CapsTests
 
         ' In an inch document the cap still takes the section's size.
         Doc.LengthUnit = eZLengthUnit.Z_INCH
-        Dim steelIn As ICNode = NewSteel(1, "HE.dat", "HE 100 A")
+        Dim steelIn As ICNode = SteelOf("HE 100 A")
         DropOn(steelIn, 900).btnOk.PerformClick()
         Assert.Equal(Box(steelIn).Take(2), Box(LastPart()).Take(2))
     End Sub
 
     <Fact>
     Public Sub NearerEndTakesThePartAndOtherTypesAreRejected()
-        Dim steel As ICNode = NewSteel(1, "HE.dat", "HE 100 A")
+        Dim steel As ICNode = SteelOf("HE 100 A")
         DropOn(steel, 100).btnOk.PerformClick()
         ' At the start the plate is turned to lie outside the steel.
         Assert.Equal(0.0, PositionZ(LastPart()))
@@ -229,7 +208,7 @@ Public Class CapsTests
         Assert.Equal(1000.0, PositionZ(LastPart()))
 
         ' Round bars (like flats, square bars, omegas and Z) get no cap.
-        Dim bar As ICNode = NewSteel(11, "RD.dat", "RD 20")
+        Dim bar As ICNode = SteelOf("RD 20")
         Dim iCount As Integer = Doc.TopElements.Count
         Assert.Null(DropOn(bar, 900))
         Assert.Equal(iCount, Doc.TopElements.Count)
@@ -237,7 +216,7 @@ Public Class CapsTests
 
     <Fact>
     Public Sub StoredDataComesBackOnEdit()
-        Dim steel As ICNode = NewSteel(1, "HE.dat", "HE 100 A")
+        Dim steel As ICNode = SteelOf("HE 100 A")
         Dim dlg As dlgSteelCap = DropOn(steel, 900)
         dlg.ComboThickness.Text = "12"
         dlg.ComboType.SelectedIndex = 3

@@ -9,41 +9,11 @@ Imports Profilati
 ''' </summary>
 <Collection("IronPROXT-SteelCap settings")>
 Public Class LibCapsTests
-    Implements IDisposable
-
-    Private ReadOnly m_frmHost As New Form()
-    Private ReadOnly m_cApp As ICApplication
+    Inherits SceneTest
 
     Public Sub New()
-        Dim s As String = TestEnv.DataDir
-        m_cApp = New ICApplication(m_frmHost.Handle.ToInt32())
-        For Each strApp In {"IronPROXT-SteelCap", "IronPROXT-SteelRib", "IronPROXT-SteelLib"}
-            Try
-                DeleteSetting(strApp)
-            Catch ex As Exception
-            End Try
-        Next
+        MyBase.New("IronPROXT-SteelCap", "IronPROXT-SteelRib", "IronPROXT-SteelLib")
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x Is dlgSteelLibCap OrElse TypeOf x Is dlgSteelLibRib).ToList()
-            f.Dispose()
-        Next
-        m_frmHost.Dispose()
-    End Sub
-
-    Private ReadOnly Property Doc As ICDocument
-        Get
-            Return m_cApp.Document
-        End Get
-    End Property
-
-    ''' <summary>A steel 1000 long made as the steel dialog makes it.</summary>
-    Private Function NewSteel(ByVal strFile As String, ByVal strCode As String, Optional ByVal iType As Integer = 1, Optional ByVal dblS As Double = 0) As ICNode
-        Dim cSteel As New IPROSteels With {.IDTypeComponent = iType, .IDNormativa = 0, .FileData = strFile, .FileMaterial = "Steel.mat", .Normative = "EN",
-            .Code = strCode, .Thickness = dblS, .Material = "S235", .Length = 1000, .CreateConnectors = True}
-        Return CType(cSteel.Create(New Placement With {.Parent = Doc.shape}), ICNode)
-    End Function
 
     Private Function DropCap(ByVal steel As ICNode, ByVal dblZ As Double) As dlgSteelLibCap
         Call New IPROSteelLibCap().PlaceDroppedCap(Doc.MakeHook(steel, 0, 0, dblZ), m_cApp)
@@ -58,15 +28,6 @@ Public Class LibCapsTests
     ''' <summary>The library element the add-in put beside the steel (the last top element).</summary>
     Private Function Element() As ICNode
         Return Doc.TopElements.Last()
-    End Function
-
-    Private Shared Function Param(ByVal n As ICNode, ByVal strName As String) As IZParameter
-        Return CType(n, IZSceneElement).ParameterMgr.GetParameterByName(strName)
-    End Function
-
-    Private Shared Function PageValue(ByVal n As ICNode, ByVal strName As String) As Double
-        Dim p As IZParameter = Param(n, strName)
-        Return Math.Round(CDbl(p.Value) * If(p.Type = eZParamType.Z_PARAMETER_TYPE_LENGTH, 1000, 1), 6)
     End Function
 
     ''' <summary>A parameter of the steel (Params\...), in page units.</summary>
@@ -113,7 +74,7 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub CapDropInsertsTheModelAtTheNearerEndBoundToTheSteel()
-        Dim steel As ICNode = NewSteel("HE.dat", "HE 100 A")
+        Dim steel As ICNode = NewSteel(1000, strCode:="HE 100 A")
         ' From the host the licence check refuses: nothing is placed and no dialog opens.
         Doc.Drop(IO.Path.Combine(TestEnv.DataDir, "Catalog", "LibCap.ics"), steel, 0, 0, 900)
         Assert.Equal(1, Doc.TopElements.Count)
@@ -147,7 +108,7 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub RibDropInsertsTheModelBesideTheWebOfTheISection()
-        Dim steel As ICNode = NewSteel("HE.dat", "HE 100 A")
+        Dim steel As ICNode = NewSteel(1000, strCode:="HE 100 A")
         Doc.Drop(IO.Path.Combine(TestEnv.DataDir, "Catalog", "LibRib.ics"), steel, 0, 0, 100)
         Assert.Equal(1, Doc.TopElements.Count)
         Assert.Empty(Application.OpenForms.OfType(Of dlgSteelLibRib)())
@@ -175,7 +136,7 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub CapDoubleClickOpensTheStoredValuesAndApplyUpdatesTheCap()
-        Dim steel As ICNode = NewSteel("HE.dat", "HE 100 A")
+        Dim steel As ICNode = NewSteel(1000, strCode:="HE 100 A")
         SaveSetting("IronPROXT-SteelCap", "Dialog", "SelectedCapFile", "FlatCap")
         Dim dlg As dlgSteelLibCap = DropCap(steel, 900)
         dlg.ComboType.SelectedIndex = 2
@@ -224,7 +185,7 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub RibPlacementTurnsTheRibToTheOtherSideOfTheWeb()
-        Dim steel As ICNode = NewSteel("HE.dat", "HE 100 A")
+        Dim steel As ICNode = NewSteel(1000, strCode:="HE 100 A")
         SaveSetting("IronPROXT-SteelRib", "Dialog", "SelectedRibFile", "PlateRib")
         Dim dlg As dlgSteelLibRib = DropRib(steel, 900)
         Assert.True(dlg.ComboPlacement.Enabled)
@@ -261,7 +222,7 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub CancelRemovesANewCapThatWasNeverApplied()
-        Dim steel As ICNode = NewSteel("HE.dat", "HE 100 A")
+        Dim steel As ICNode = NewSteel(1000, strCode:="HE 100 A")
         DropCap(steel, 900).btnCancel.PerformClick()
         Assert.Equal(1, Doc.TopElements.Count)
         Dim dlg As dlgSteelLibCap = DropCap(steel, 900)
@@ -272,7 +233,7 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub UpdateModesReplaceTheModelSetTheParametersOrOnlyTheBOM()
-        Dim steel As ICNode = NewSteel("HE.dat", "HE 100 A")
+        Dim steel As ICNode = NewSteel(1000, strCode:="HE 100 A")
         SaveSetting("IronPROXT-SteelCap", "Dialog", "SelectedCapFile", "FlatCap")
         Dim dlg As dlgSteelLibCap = DropCap(steel, 900)
         Dim cap As ICNode = Element()
@@ -301,7 +262,7 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub OffsetLocksKeepTheLockedOffsetsEqual()
-        Dim dlg As dlgSteelLibRib = DropRib(NewSteel("HE.dat", "HE 100 A"), 900)
+        Dim dlg As dlgSteelLibRib = DropRib(NewSteel(1000, strCode:="HE 100 A"), 900)
         dlg.ToggleLockW.Checked = True
         dlg.txtOffsetW1.Text = "4"
         Assert.Equal({"4", "10", "10"}, {dlg.txtOffsetW2.Text, dlg.txtOffsetL1.Text, dlg.txtOffsetL2.Text})
@@ -314,7 +275,7 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub InternalCapOfAHollowSectionTakesItsOffsetsFromTheWall()
-        Dim rhs As ICNode = NewSteel("RHS.dat", "RHS 100x50", 8, 4)
+        Dim rhs As ICNode = NewSteel(1000, strCode:="RHS 100x50")
         Dim dlg As dlgSteelLibCap = DropCap(rhs, 900)
         Dim cap As ICNode = Element()
         Assert.True(dlg.ComboPlacement.Enabled)
@@ -339,23 +300,13 @@ Public Class LibCapsTests
         Assert.Equal(0.0, z)
         ' An I section has no inside: no placement.
         dlg.Close()
-        Assert.False(DropCap(NewSteel("HE.dat", "HE 100 A"), 900).ComboPlacement.Enabled)
+        Assert.False(DropCap(NewSteel(1000, strCode:="HE 100 A"), 900).ComboPlacement.Enabled)
     End Sub
 
     <Fact>
     Public Sub RibIsRefusedOnAnAngle()
-        Dim strMessage As String = ""
-        Dim tmr As New Timer With {.Interval = 100}
-        AddHandler tmr.Tick, Sub()
-                                 For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name.Contains("MessageBox")).ToList()
-                                     strMessage = String.Join("|", f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                                                              Where(Function(fi) fi.FieldType Is GetType(String)).Select(Function(fi) fi.GetValue(f)))
-                                     f.Close()
-                                 Next
-                             End Sub
-        tmr.Start()
-        Dim dlg As dlgSteelLibRib = DropRib(NewSteel("L.dat", "L 50x5", 4), 900)
-        tmr.Dispose()
+        Dim dlg As dlgSteelLibRib = Nothing
+        Dim strMessage As String = MessageOf(Sub() dlg = DropRib(NewSteel(1000, strCode:="L 50x5"), 900), 100)
         Assert.Null(dlg)
         Assert.Equal(1, Doc.TopElements.Count)
         Assert.Contains(Profilati.My.Resources.No_SteelRib, strMessage)

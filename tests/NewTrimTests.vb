@@ -7,47 +7,16 @@ Imports Profilati
 ''' Issue 9: new trim, new extend, mitre of three steels and quick trim (IPRONewTrimExtend and its dialogs).
 ''' </summary>
 Public Class NewTrimTests
-    Implements IDisposable
-
-    Private Shared ReadOnly m_frmHost As New Form
-    Private ReadOnly m_cApp As New ICApplication(m_frmHost.Handle.ToInt32())
+    Inherits SceneTest
 
     Public Sub New()
-        Dim strData As String = TestEnv.DataDir
         For Each strKey In {"StartToll", "EndToll"}
             SaveSetting("IronPROXT-Steels", "Dialog", strKey, "0")
         Next
         SaveSetting("IronPROXT-Steels", "Dialog", "MinDistance", "3000")
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot m_frmHost).ToList()
-            f.Dispose()
-        Next
-    End Sub
-
-    Private ReadOnly Property Doc As ICDocument
-        Get
-            Return m_cApp.Document
-        End Get
-    End Property
-
 #Region "Helpers"
-    ''' <summary>A steel of the EN library made as the steel dialog makes it: from (x, y, z) along local Z turned by
-    ''' dAngle about (rx, ry, rz). RHS 100x50 by default (100 along local X).</summary>
-    Private Function NewSteel(ByVal dLen As Double, ByVal x As Double, ByVal y As Double, ByVal z As Double, Optional ByVal rx As Double = 0, Optional ByVal ry As Double = 0,
-                              Optional ByVal rz As Double = 1, Optional ByVal dAngle As Double = 0, Optional ByVal strCode As String = "RHS 100x50") As ICNode
-        Dim strFile As String = strCode.Split(" "c)(0)
-        Dim iType As Integer = Array.IndexOf({"", "HE", "IPN", "", "", "", "", "CHS", "RHS"}, strFile)
-        If strFile = "UPE" Then iType = 19
-        Dim cSteel As New IPROSteels With {.IDTypeComponent = iType, .IDNormativa = 0, .FileData = strFile & ".dat", .FileMaterial = "Steel.mat", .Code = strCode,
-            .Thickness = If(iType >= 7, 4, 0), .Material = "S235", .Normative = "EN", .Length = dLen, .CreateConnectors = True}
-        Dim cPlacement As New Placement With {.Parent = Doc.shape, .AngleRotation = dAngle}
-        cPlacement.VecPosition.SetPosition(x, y, z)
-        cPlacement.VecRotation.SetPosition(rx, ry, rz)
-        Return CType(cSteel.Create(cPlacement), ICNode)
-    End Function
-
     ''' <summary>Start and end of the steel's axis (page units, global), as the commands read them.</summary>
     Private Function Ends(ByVal part As ICNode) As Double()
         Dim cFaces As New IPROSteelSizeboxFaces(part)
@@ -84,12 +53,6 @@ Public Class NewTrimTests
         Return {o.X * 1000, o.Y * 1000, o.Z * 1000, n.X, n.Y, n.Z}
     End Function
 
-    ''' <summary>Runs a command of the commands' start on the selection, as the host's "run" does.</summary>
-    Private Sub RunCommand(ByVal strCommand As String, ByVal bRight As Boolean, ByVal bShift As Boolean, ByVal ParamArray sel As ICNode())
-        Doc.Select(sel)
-        GetType(IPROCommands).GetMethod(strCommand).Invoke(New IPROCommands, New Object() {m_cApp, Doc, Doc.SelectedItems(EyeSelectedItemsTypes.triShape), bRight, bShift})
-    End Sub
-
     Private Function Wizard() As dlgSteelsNewTrimExtend
         Return Application.OpenForms.OfType(Of dlgSteelsNewTrimExtend)().SingleOrDefault()
     End Function
@@ -108,11 +71,6 @@ Public Class NewTrimTests
                 nv.TransformBy(CType(part, IZSceneElement).GetTransformToGlobal())
                 Return Math.Abs(nv.X - nx) < 0.000001 AndAlso Math.Abs(nv.Y - ny) < 0.000001 AndAlso Math.Abs(nv.Z) < 0.000001
             End Function)
-    End Function
-
-    Private Function Connectors(ByVal part As ICNode) As String()
-        Dim cMgr As IZConnectorMgr = part
-        Return Enumerable.Range(0, cMgr.GetConnectorsCount()).Select(Function(i) cMgr.GetConnectorNameByIndex(i)).ToArray()
     End Function
 
     Private Function Color(ByVal part As ICNode) As Integer
@@ -274,18 +232,7 @@ Public Class NewTrimTests
         Dim s1 As ICNode = NewSteel(1000, 200, 0, 0, 0, 1, 0, 90)
         Dim s2 As ICNode = NewSteel(1000, 0, 200, 0, 1, 0, 0, -90)
         Dim s3 As ICNode = NewSteel(1000, 0, 0, 200)
-        Dim strMessage As String = ""
-        Dim tmr As New Timer With {.Interval = 50}
-        AddHandler tmr.Tick, Sub()
-                                 For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name.Contains("MessageBox")).ToList()
-                                     strMessage = String.Join("|", f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                                                              Where(Function(fi) fi.FieldType Is GetType(String)).Select(Function(fi) fi.GetValue(f)))
-                                     f.Close()
-                                 Next
-                             End Sub
-        tmr.Start()
-        RunCommand("MiterExtendSteels", False, False, s1, s2)
-        tmr.Dispose()
+        Dim strMessage As String = MessageOf(Sub() RunCommand("MiterExtendSteels", False, False, s1, s2))
         Assert.Contains(Profilati.My.Resources.SN_SELECTION3MITER, strMessage)
         Assert.Empty(Cuts(s1))
         RunCommand("MiterExtendSteels", False, False, s1, s2, s3)

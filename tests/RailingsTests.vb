@@ -8,20 +8,13 @@ Imports Profilati
 ''' by a double click. DropHook and DblClick refuse at their licence check, so the jobs start behind it.
 ''' </summary>
 Public Class RailingsTests
-    Implements IDisposable
+    Inherits SceneTest
 
-    Private ReadOnly m_frame As New Form()
-    Private ReadOnly m_cApp As ICApplication
     Private ReadOnly m_colForms As New List(Of Form)
     Private ReadOnly m_keyApp, m_keySettings As Microsoft.Win32.RegistryKey
 
     Public Sub New()
-        Dim s As String = TestEnv.DataDir
-        m_cApp = New ICApplication(m_frame.Handle.ToInt32())
-        Try
-            DeleteSetting("IronPROXT-Railings")
-        Catch ex As Exception
-        End Try
+        MyBase.New("IronPROXT-Railings")
         ' Both keys stay open while the test runs: Mono then keeps their values in memory, whatever another process
         ' writes to the registry files meanwhile. The library folders fall back to data/Library when none is set.
         m_keySettings = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\IronPROXT-Railings\Dialog")
@@ -31,20 +24,14 @@ Public Class RailingsTests
         Next
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In m_colForms.Concat(Application.OpenForms.OfType(Of dlgRailingAss)()).ToList()
+    Public Overrides Sub Dispose()
+        For Each f In m_colForms
             f.Dispose()
         Next
-        m_frame.Dispose()
+        MyBase.Dispose()
         m_keySettings.Close()
         m_keyApp.Close()
     End Sub
-
-    Private ReadOnly Property Doc As ICDocument
-        Get
-            Return m_cApp.Document
-        End Get
-    End Property
 
 #Region "Helpers"
     Private Shared Sub SetF(ByVal o As Object, ByVal strName As String, ByVal v As Object)
@@ -54,11 +41,6 @@ Public Class RailingsTests
     Private Shared Function CallP(ByVal o As Object, ByVal strName As String, ParamArray args As Object()) As Object
         Return o.GetType().GetMethod(strName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(o, args)
     End Function
-
-    ''' <summary>The host window gives the dialog the focus (Xvfb has no window manager to raise Activated).</summary>
-    Private Shared Sub Activated(ByVal dlg As Form)
-        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dlg, New Object() {EventArgs.Empty})
-    End Sub
 
     Private Function Scene(ParamArray lines As String()) As ICNode
         Return IcsLoader.Parse(Doc, lines, Nothing).Elements(0)
@@ -78,12 +60,6 @@ Public Class RailingsTests
         Dim k As Integer = If(iAxis < 0, 12, iAxis * 4)
         Dim s As Double = If(iAxis < 0, 1000, 1)
         Return {Math.Round(m(k) * s, 2), Math.Round(m(k + 1) * s, 2), Math.Round(m(k + 2) * s, 2)}
-    End Function
-
-    ''' <summary>A parameter in mm (lengths) or as it is (scalars, angles in radians).</summary>
-    Private Shared Function Prm(ByVal n As ICNode, ByVal strName As String) As Double
-        Dim p As IZParameter = CType(n, IZSceneElement).ParameterMgr.GetParameterByName(strName)
-        Return Math.Round(CDbl(p.Value) * If(p.Type = eZParamType.Z_PARAMETER_TYPE_LENGTH, 1000, 1), 3)
     End Function
 
     Private Shared Function Attr(ByVal n As ICNode, ByVal strSet As String, ByVal strName As String) As Object
@@ -112,8 +88,8 @@ Public Class RailingsTests
 
     Private Function Show(Of T As Form)(ByVal dlg As T) As T
         m_colForms.Add(dlg)
-        dlg.Show(m_frame)
-        Activated(dlg)
+        dlg.Show(m_frmHost)
+        Focused(dlg)
         Return dlg
     End Function
 
@@ -145,7 +121,7 @@ Public Class RailingsTests
             SetF(r, "m_strPreviousRailing", r.RailingAssModelName)
             CallP(r, "StartEditAssRailing")
             Dim dlgA As dlgRailingAss = Application.OpenForms.OfType(Of dlgRailingAss)().Last()
-            Activated(dlgA)
+            Focused(dlgA)
             Return dlgA
         End If
         Dim tagged = Function(strSet As String) Kids(elem).Where(Function(k) k.AttributeMgr.GetAttributeSet(strSet) IsNot Nothing).Cast(Of IZElement)().ToArray()
@@ -199,21 +175,21 @@ Public Class RailingsTests
         Assert.Equal({-1.0, 0, 0}, Pos(Kids(run, "RailingsPreview")(0), 0))
         Dim posts As ICNode() = Kids(run, "Post_40x40")
         Assert.Equal({2980.0, 1993.33, 1006.67, 20}, posts.Select(Function(p) Pos(p)(0)))
-        Assert.All(posts, Sub(p) Assert.Equal({800.0, 20}, {Prm(p, "Height"), Prm(p, "ScrewOffset")}))
+        Assert.All(posts, Sub(p) Assert.Equal({800.0, 20}, {PageValue(p, "Height", 3), PageValue(p, "ScrewOffset", 3)}))
         Dim rails As ICNode() = Kids(run, "Bar_20x20")
         Assert.Equal({2960.0, 1973.33, 986.67}, rails.Select(Function(p) Pos(p)(0)))
-        Assert.All(rails, Sub(p) Assert.Equal({946.667, 420}, {Prm(p, "Length"), Pos(p)(2)}))
+        Assert.All(rails, Sub(p) Assert.Equal({946.667, 420}, {PageValue(p, "Length", 3), Pos(p)(2)}))
         Dim handrail As ICNode = Kids(run, "Handrail_40x40")(0)
         Assert.Equal({2980.0, 0, 820}, Pos(handrail))
-        Assert.Equal(3000.0, Prm(handrail, "Length"))
+        Assert.Equal(3000.0, PageValue(handrail, "Length", 3))
         Dim strip As ICNode = Kids(run, "Flat_100x5")(0)
-        Assert.Equal({3000.0, 20}, {Prm(strip, "Length"), Pos(strip)(1)})
+        Assert.Equal({3000.0, 20}, {PageValue(strip, "Length", 3), Pos(strip)(1)})
         Assert.Equal("Post_40x40", Attr(run, "IPRORailings", "RailingName"))
         Assert.Equal("4", GetSetting("IronPROXT-Railings", "Dialog", "RailingsNumber"))
         ' Mirrored, the run keeps to the edge and turns to the other side of it.
         dlg.ToggleMirror.Checked = True
         dlg.btnApply.PerformClick()
-        Assert.Equal({3000.0, -20}, {Prm(strip, "Length"), Pos(strip)(1)})
+        Assert.Equal({3000.0, -20}, {PageValue(strip, "Length", 3), Pos(strip)(1)})
         Assert.Equal(2980.0, Pos(posts(0))(0))
         dlg.btnOk.PerformClick()
         Assert.True(dlg.IsDisposed)
@@ -229,16 +205,16 @@ Public Class RailingsTests
         ' The drop container goes, the assembly stands where the preview was.
         Assert.Equal({"Landing", "Railing_A"}, Doc.TopElements.Select(Function(n) n.Name).ToArray())
         Assert.Equal({3000.0, 0, 20}, Pos(asm))
-        Assert.Equal({3000.0, 800}, {Prm(asm, "Length"), Prm(asm, "Height")})
+        Assert.Equal({3000.0, 800}, {PageValue(asm, "Length", 3), PageValue(asm, "Height", 3)})
         Assert.Equal({"Profile", "Rails"}, dlg.GridParams.Rows.Cast(Of DataGridViewRow)().Select(Function(rw) CStr(rw.Cells(0).Value)))
         dlg.txtLength.Text = "2500"
         dlg.txtHeight.Text = "1100"
         dlg.ValidateChildren()
         dlg.GridParams.Rows(0).Cells(1).Value = "50"
         CallP(dlg, "GridParams_CellEndEdit", dlg.GridParams, New DataGridViewCellEventArgs(1, 0))
-        Assert.Equal({2500.0, 1100, 50}, {Prm(asm, "Length"), Prm(asm, "Height"), Prm(asm, "Profile")})
+        Assert.Equal({2500.0, 1100, 50}, {PageValue(asm, "Length", 3), PageValue(asm, "Height", 3), PageValue(asm, "Profile", 3)})
         dlg.ToggleMirror.Checked = True
-        Activated(dlg)
+        Focused(dlg)
         Assert.Equal({0.0, 1, 0}, Pos(asm, 1))
         dlg.btnApply.PerformClick()
         Assert.Equal(True, Attr(asm, "IPROAssRailings", "IsMirrored"))
@@ -264,7 +240,7 @@ Public Class RailingsTests
         dlg.ValidateChildren()
         dlg.btnApply.PerformClick()
         Assert.Equal({2980.0, 1020}, Kids(run, "Post_40x40").Select(Function(p) Pos(p)(0)))
-        Assert.All(Kids(run, "Post_40x40"), Sub(p) Assert.Equal(1000.0, Prm(p, "Height")))
+        Assert.All(Kids(run, "Post_40x40"), Sub(p) Assert.Equal(1000.0, PageValue(p, "Height", 3)))
         Assert.Single(Kids(run, "Bar_20x20"))
         Assert.Equal({2980.0, 0, 1020}, Pos(Kids(run, "Handrail_40x40")(0)))
         ' Cancel in edit mode keeps the run and takes the preview away.
@@ -311,7 +287,7 @@ Public Class RailingsTests
         r.PlaceRailings()
         Dim run As ICNode = Doc.FindByName("Railings")
         Assert.Equal({2880.0, 2215, 1550, 885, 220}, Kids(run, "Post_40x40").Select(Function(p) Pos(p)(0)))
-        Assert.All(Kids(run, "Bar_20x20"), Sub(p) Assert.Equal(625.0, Prm(p, "Length")))
+        Assert.All(Kids(run, "Bar_20x20"), Sub(p) Assert.Equal(625.0, PageValue(p, "Length", 3)))
         ' Fewer posts: the last ones go; one post has no gap for a rail.
         r.RailingsNumber = 1
         r.PlaceRailings()
@@ -333,12 +309,12 @@ Public Class RailingsTests
         Dim post As ICNode = Kids(run, "Post_40x40")(0)
         ' Plumb: the post stands upright, longer by W tan 30 and cut at 30 degrees.
         Assert.Equal({0.0, 0, 1}, Pos(post, 2))
-        Assert.Equal({823.094, 0.524}, {Prm(post, "Height"), Math.Round(Prm(post, "Angle"), 3)})
+        Assert.Equal({823.094, 0.524}, {PageValue(post, "Height", 3), Math.Round(PageValue(post, "Angle", 3), 3)})
         Assert.Equal({10.0, 0, 28.87}, Pos(post))
         dlg.ComboPlacement.SelectedIndex = 1
         dlg.btnApply.PerformClick()
         Assert.Equal({-0.5, 0, 0.87}, Pos(post, 2))
-        Assert.Equal({800.0, 0}, {Prm(post, "Height"), Prm(post, "Angle")})
+        Assert.Equal({800.0, 0}, {PageValue(post, "Height", 3), PageValue(post, "Angle", 3)})
     End Sub
 
     <Fact>

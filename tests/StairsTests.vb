@@ -7,37 +7,18 @@ Imports Profilati
 ''' the settings and library-folder dialogs, and the size rules the stair rests on.
 ''' </summary>
 Public Class StairsTests
-    Implements IDisposable
+    Inherits SceneTest
 
-    Private ReadOnly m_frame As New Form()
-    Private ReadOnly m_cApp As ICApplication
     Private ReadOnly m_strItem As String
 
     Public Sub New()
+        MyBase.New("IronPROXT-SteelStairs")
         m_strItem = IO.Path.Combine(TestEnv.DataDir, "Catalog", "SteelStairs.ics")
-        m_cApp = New ICApplication(m_frame.Handle.ToInt32())
-        Try
-            DeleteSetting("IronPROXT-SteelStairs")
-        Catch ex As ArgumentException
-        End Try
         ' What the settings dialog writes for the EN U channels (UPN).
         For Each kv In {"SteelType|3", "IDNorma|0", "Normative|EN 10279", "DataFile|UPN.dat", "UserLibFolder|", "Material|S235"}
             SaveSetting("IronPROXT-SteelStairs", "LateralSteel", kv.Split("|"c)(0), kv.Split("|"c)(1))
         Next
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-            If f IsNot m_frame Then f.Dispose()
-        Next
-        m_frame.Dispose()
-    End Sub
-
-    Private ReadOnly Property Doc As ICDocument
-        Get
-            Return m_cApp.Document
-        End Get
-    End Property
 
     ''' <summary>The catalogue item dropped and selected, the drop handler's work after its licence check, and the
     ''' dialog it opens given the focus (which reads the preview's box).</summary>
@@ -47,11 +28,6 @@ Public Class StairsTests
         stair = New IPROSteelStairs()
         stair.PlaceDroppedStair(ass, Doc.MakeHook(Nothing, 0, 0, 0), m_cApp, True)
         Return Focused(Application.OpenForms.OfType(Of dlgSteelStairs)().Single())
-    End Function
-
-    Private Shared Function Focused(ByVal dlg As dlgSteelStairs) As dlgSteelStairs
-        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, {EventArgs.Empty})
-        Return dlg
     End Function
 
     ''' <summary>The stair's children carrying the attribute set, in child order.</summary>
@@ -64,14 +40,6 @@ Public Class StairsTests
         Dim x, y, z As Double
         CType(n, IZSceneElement).GetPositionTransform().GetTranslation(x, y, z)
         Return {Math.Round(x * 1000, 3), Math.Round(y * 1000, 3), Math.Round(z * 1000, 3)}
-    End Function
-
-    Private Shared Function Param(ByVal n As ICNode, ByVal strName As String) As Double
-        Return Math.Round(CDbl(CType(n, IZSceneElement).ParameterMgr.GetParameterByName(strName).Value) * 1000, 3)
-    End Function
-
-    Private Shared Function Custom(ByVal n As ICNode, ByVal strTitle As String) As String
-        Return CStr(CType(n, IZElement).CustomProps(False).GetValueByName(strTitle))
     End Function
 
     Private Function StairAttr(ByVal strName As String) As Object
@@ -103,12 +71,12 @@ Public Class StairsTests
         Assert.Equal(15, steps.Count)
         Assert.Equal({50.0, 187.5, 175.0}, Pos(steps(0)))
         Assert.Equal({50.0, 2812.5, 2625.0}, Pos(steps(14)))
-        Assert.Equal({900.0, 6.0}, {Param(steps(0), "Width"), Param(steps(0), "ScrewOffset")})
+        Assert.Equal({900.0, 6.0}, {PageValue(steps(0), "Width", 3), PageValue(steps(0), "ScrewOffset", 3)})
         ' Landing of the stair's width: three channels and a plate grown by the step left out.
         Assert.Equal(3, Tagged("IPROSteelStairs_SteelLanding").Count)
         Dim land As ICNode = Tagged("IPROSteelStairs_LandingElement").Single()
         Assert.Equal({50.0, 3000.0, 2800.0}, Pos(land))
-        Assert.Equal({1000.0, 900.0}, {Param(land, "Depth"), Param(land, "Width")})
+        Assert.Equal({1000.0, 900.0}, {PageValue(land, "Depth", 3), PageValue(land, "Width", 3)})
         Assert.Equal({2800.0, 16.0, 0.0}, {CDbl(StairAttr("StairsHeight")), CDbl(StairAttr("StepNumber")), CDbl(StairAttr("SteelPlacement"))})
         Assert.Equal("UPN 100", StairAttr("SteelMeasure"))
         ' Lowering the preview and applying again resets the same landing channels and joins them anew.

@@ -10,32 +10,11 @@ Imports Profilati
 ''' </summary>
 <Collection("IronPROXT-Steels settings")>
 Public Class SteelsTests
-    Implements IDisposable
-
-    Private ReadOnly m_frame As New Form()
-    Private ReadOnly m_cApp As ICApplication
+    Inherits SceneTest
 
     Public Sub New()
-        Dim s As String = TestEnv.DataDir
-        m_cApp = New ICApplication(m_frame.Handle.ToInt32())
-        Try
-            DeleteSetting("IronPROXT-Steels")
-        Catch ex As Exception
-        End Try
+        MyBase.New("IronPROXT-Steels")
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-            If f IsNot m_frame Then f.Dispose()
-        Next
-        m_frame.Dispose()
-    End Sub
-
-    Private ReadOnly Property Doc As ICDocument
-        Get
-            Return m_cApp.Document
-        End Get
-    End Property
 
     Private Function Dlg() As dlgSteels
         Return Application.OpenForms.OfType(Of dlgSteels)().Last()
@@ -48,13 +27,19 @@ Public Class SteelsTests
         Return Dlg()
     End Function
 
-    Private Function NewSteel(ByVal strCode As String, ByVal dLen As Double, Optional ByVal dStartTaper As Double = 0, Optional ByVal iStartOrient As Integer = 0,
-                              Optional ByVal dEndTaper As Double = 0, Optional ByVal iEndOrient As Integer = 0) As ICNode
-        Dim c As New IPROSteels With {.IDTypeComponent = 1, .UserNormative = "EN", .FileData = "HE.dat", .FileMaterial = "Steel.mat",
-            .Normative = "EN 10365", .NormativeDescription = "HE wide flange beams", .Code = strCode, .Material = "S235", .Length = dLen,
-            .NumOfDecimalInLen = 3, .CreateConnectors = True, .AddToBOM = True, .StartTaperAngle = dStartTaper,
-            .StartTaperOrientation = iStartOrient, .EndTaperAngle = dEndTaper, .EndTaperOrientation = iEndOrient}
-        Return CType(c.Create(New Placement With {.Parent = Doc.shape}), ICNode)
+    ''' <summary>An HE of EN 10365 made as the steel dialog makes it, with its BOM data and the end tapers given.</summary>
+    Private Function NewHE(ByVal strCode As String, ByVal dLen As Double, Optional ByVal dStartTaper As Double = 0, Optional ByVal iStartOrient As Integer = 0,
+                           Optional ByVal dEndTaper As Double = 0, Optional ByVal iEndOrient As Integer = 0) As ICNode
+        Return NewSteel(dLen, strCode:=strCode, strNormative:="EN 10365", setUp:=Sub(c)
+                                                                                     c.UserNormative = "EN"
+                                                                                     c.NormativeDescription = "HE wide flange beams"
+                                                                                     c.NumOfDecimalInLen = 3
+                                                                                     c.AddToBOM = True
+                                                                                     c.StartTaperAngle = dStartTaper
+                                                                                     c.StartTaperOrientation = iStartOrient
+                                                                                     c.EndTaperAngle = dEndTaper
+                                                                                     c.EndTaperOrientation = iEndOrient
+                                                                                 End Sub)
     End Function
 
     Private Shared Function Extrude(ByVal part As ICNode) As Object
@@ -65,15 +50,6 @@ Public Class SteelsTests
         Dim sb As Object = Extrude(part).Components(EyeShapeComponentTypes.triSizeBox).Item(1)
         Return {CDbl(sb.Variable(EyeSizeboxComponentVariables.triLength).Value), CDbl(sb.Variable(EyeSizeboxComponentVariables.triWidth).Value),
                 CDbl(sb.Variable(EyeSizeboxComponentVariables.triHeight).Value)}
-    End Function
-
-    Private Shared Function Custom(ByVal part As ICNode, ByVal strTitle As String) As String
-        Return CStr(part.CustomPropMgr_.GetValueByName(strTitle))
-    End Function
-
-    Private Shared Function Connectors(ByVal part As ICNode) As String()
-        Dim c As IZConnectorMgr = part
-        Return Enumerable.Range(0, c.GetConnectorsCount()).Select(Function(i) c.GetConnectorNameByIndex(i)).ToArray()
     End Function
 
     Private Shared Function GlobalOrigin(ByVal part As ICNode) As Double()
@@ -117,7 +93,7 @@ Public Class SteelsTests
 
     <Fact>
     Public Sub DropNearTheEndOfASteelAttachesTheNewOneThere()
-        Dim first As ICNode = NewSteel("HE 140 A", 1500)
+        Dim first As ICNode = NewHE("HE 140 A", 1500)
         ' Dropped in the middle: the settings are copied, nothing is attached.
         Dim d As dlgSteels = Insert(first, 750)
         Assert.Equal("HE 140 A", d.ComboMeasure.Text)
@@ -137,7 +113,7 @@ Public Class SteelsTests
 
     <Fact>
     Public Sub DoubleClickEditsTheSteelAndApplyRebuildsIt()
-        Dim part As ICNode = NewSteel("HE 100 A", 1000)
+        Dim part As ICNode = NewHE("HE 100 A", 1000)
         Assert.True(Doc.DblClick(part))
         Dim d As dlgSteels = Dlg()
         Assert.Equal("HE 100 A", d.ComboMeasure.Text)
@@ -153,7 +129,7 @@ Public Class SteelsTests
 
     <Fact>
     Public Sub UpdateFollowsTheSizeBoxBehindTheLicenceCheck()
-        Dim part As ICNode = NewSteel("HE 100 A", 1000)
+        Dim part As ICNode = NewHE("HE 100 A", 1000)
         Extrude(part).Components(EyeShapeComponentTypes.triSizeBox).Item(1).Variable(EyeSizeboxComponentVariables.triHeight).Value = 1200
         ' The host's update: PreUpdate's licence check refuses, so the part keeps its data.
         Assert.Equal(2, Doc.UpdateElement(part))
@@ -170,7 +146,7 @@ Public Class SteelsTests
 
     <Fact>
     Public Sub LegacyProfilPartsBecomeSteels()
-        Dim part As ICNode = NewSteel("HE 100 A", 800)
+        Dim part As ICNode = NewHE("HE 100 A", 800)
         Dim var As Object = part.Components(EyeShapeComponentTypes.triVariable).Item(1)
         var.Variable(EyeVariableComponentVariables.triName, 1).Value = "ProfilHE"
         var.Variable(EyeVariableComponentVariables.triName, 22).Value = "Profilati.ProfilHE"
@@ -271,14 +247,14 @@ Public Class SteelsTests
         Assert.True(Dlg().ToggleEndSection.Checked)
         Assert.Equal({"45", "3"}, {Dlg().txtAngleEnd.Text, CStr(Dlg().ComboOrientEnd.SelectedIndex)})
         ' Other cut types.
-        Assert.Equal("F, a=30", Custom(NewSteel("HE 100 A", 500, 30, 1), "Cut Type"))
-        Assert.Equal("B, a=45", Custom(NewSteel("HE 100 A", 500, 0, 0, 45, 2), "Cut Type"))
-        Assert.Equal("K, a=30, b=45", Custom(NewSteel("HE 100 A", 500, 30, 0, 45, 2), "Cut Type"))
+        Assert.Equal("F, a=30", Custom(NewHE("HE 100 A", 500, 30, 1), "Cut Type"))
+        Assert.Equal("B, a=45", Custom(NewHE("HE 100 A", 500, 0, 0, 45, 2), "Cut Type"))
+        Assert.Equal("K, a=30, b=45", Custom(NewHE("HE 100 A", 500, 30, 0, 45, 2), "Cut Type"))
     End Sub
 
     <Fact>
     Public Sub DataRoundTripsThroughTheVariableComponent()
-        Dim part As ICNode = NewSteel("HE 120 A", 1234.5)
+        Dim part As ICNode = NewHE("HE 120 A", 1234.5)
         Dim c As New IPROSteels(part)
         Assert.Equal({"1", "EN 10365", "HE 120 A", "HE.dat", "S235", "Steel.mat", "HE wide flange beams", "EN", "3"},
                      {CStr(c.IDTypeComponent), c.Normative, c.Code, c.FileData, c.Material, c.FileMaterial, c.NormativeDescription, c.UserNormative, CStr(c.NumOfDecimalInLen)})
@@ -298,7 +274,7 @@ Public Class SteelsTests
     <Fact>
     Public Sub LengthsAreInPageUnitsAndProfilesInTheirDataUnit()
         Doc.LengthUnit = eZLengthUnit.Z_INCH
-        Dim part As ICNode = NewSteel("HE 100 A", 40)
+        Dim part As ICNode = NewHE("HE 100 A", 40)
         Dim s As Double() = Size(part)
         Assert.Equal(100 / 25.4, s(0), 6)
         Assert.Equal(40.0, s(2))

@@ -1,3 +1,5 @@
+Imports ICStandIn
+Imports interop.ICApiIronCAD
 Imports Microsoft.Win32
 
 ' The tests share the registry (Mono keeps it in files, which concurrent writes corrupt), the settings and the
@@ -5,7 +7,8 @@ Imports Microsoft.Win32
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Test helper: points the registry values that an installer would write at the repository's data/ folder.
+''' Test helpers: points the registry values that an installer would write at the repository's data/ folder, and the
+''' readers and dialog handling that the test classes share.
 ''' </summary>
 Friend Module TestEnv
     Private m_strDataDir As String
@@ -43,4 +46,48 @@ Friend Module TestEnv
         profKey.SetValue("File INI#0", "Profilati.ini")
         profKey.Close()
     End Sub
+
+    ''' <summary>Runs act, closing the message box it shows; returns the box's text ("" when none shows).</summary>
+    Public Function MessageOf(ByVal act As Action, Optional ByVal iInterval As Integer = 50) As String
+        Dim strText As String = ""
+        Dim t As New Timer With {.Interval = iInterval}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+                                   strText = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                                   f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        act()
+        t.Dispose()
+        Return strText
+    End Function
+
+    ''' <summary>The host window gives the dialog the focus (Xvfb has no window manager to raise Activated); returns the dialog.</summary>
+    Public Function Focused(Of T As Form)(ByVal dlg As T) As T
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, New Object() {EventArgs.Empty})
+        Return dlg
+    End Function
+
+    ''' <summary>The names of the part's connectors, in their order.</summary>
+    Public Function Connectors(ByVal part As ICNode) As String()
+        Dim cMgr As IZConnectorMgr = part
+        Return Enumerable.Range(0, cMgr.GetConnectorsCount()).Select(Function(i) cMgr.GetConnectorNameByIndex(i)).ToArray()
+    End Function
+
+    ''' <summary>The value of a custom property of the element.</summary>
+    Public Function Custom(ByVal n As ICNode, ByVal strTitle As String) As String
+        Return CStr(CType(n, IZElement).CustomPropMgr_.GetValueByName(strTitle))
+    End Function
+
+    ''' <summary>A parameter of the element, by name.</summary>
+    Public Function Param(ByVal n As ICNode, ByVal strName As String) As IZParameter
+        Return CType(n, IZSceneElement).ParameterMgr.GetParameterByName(strName)
+    End Function
+
+    ''' <summary>A parameter's value in mm (lengths) or as it is (scalars, angles in radians), rounded to iDigits.</summary>
+    Public Function PageValue(ByVal n As ICNode, ByVal strName As String, Optional ByVal iDigits As Integer = 6) As Double
+        Dim p As IZParameter = Param(n, strName)
+        Return Math.Round(CDbl(p.Value) * If(p.Type = eZParamType.Z_PARAMETER_TYPE_LENGTH, 1000, 1), iDigits)
+    End Function
 End Module

@@ -10,55 +10,34 @@ Imports Profilati
 ''' </summary>
 <Collection("IronPROXT-Steels settings")>
 Public Class TrimTests
-    Implements IDisposable
+    Inherits SceneTest
 
-    Private ReadOnly m_frame As New Form()
-    Private ReadOnly m_cApp As ICApplication
     Private ReadOnly m_cmd As New IPROCommands
 
     Public Sub New()
-        Dim s As String = TestEnv.DataDir
-        m_cApp = New ICApplication(m_frame.Handle.ToInt32())
         SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", "0")
         SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", "0")
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x Is dlgSteelsTrim OrElse TypeOf x Is dlgSteelsCutAndTrim OrElse TypeOf x Is dlgSteelsExtend).ToList()
-            f.Dispose()
-        Next
-        m_frame.Dispose()
-    End Sub
-
-    Private ReadOnly Property Doc As ICDocument
-        Get
-            Return m_cApp.Document
-        End Get
-    End Property
 
     ''' <summary>The page's selection of shapes, as the toolbar hands it to a command.</summary>
     Private Function Sel() As Object
         Return Doc.SelectedItems(EyeSelectedItemsTypes.triShape)
     End Function
 
-    ''' <summary>An RHS 100x50x4 made as the steel dialog makes it (axis along its Z, section centred on it), placed and turned.</summary>
-    Private Function NewSteel(ByVal dLen As Double, ByVal x As Double, ByVal y As Double, ByVal z As Double, Optional ByVal rx As Double = 0, Optional ByVal ry As Double = 0, Optional ByVal rz As Double = 1, Optional ByVal dAngle As Double = 0) As ICNode
-        Dim c As New IPROSteels With {.IDTypeComponent = 8, .FileData = "RHS.dat", .FileMaterial = "Steel.mat", .Code = "RHS 100x50", .Thickness = 4, .Material = "S235", .Length = dLen}
-        Dim p As New Placement With {.Parent = Doc.shape}
-        p.VecPosition.SetPosition(x, y, z)
-        p.VecRotation.SetPosition(rx, ry, rz)
-        p.AngleRotation = dAngle
-        Return CType(c.Create(p), ICNode)
+    ''' <summary>An RHS 100x50x4 made as the steel dialog makes it, without connectors or norm (axis along its Z, section
+    ''' centred on it), placed and turned.</summary>
+    Private Function Rhs(ByVal dLen As Double, ByVal x As Double, ByVal y As Double, ByVal z As Double, Optional ByVal rx As Double = 0, Optional ByVal ry As Double = 0, Optional ByVal rz As Double = 1, Optional ByVal dAngle As Double = 0) As ICNode
+        Return NewSteel(dLen, x, y, z, rx, ry, rz, dAngle, "RHS 100x50", bConnectors:=False, strNormative:=Nothing)
     End Function
 
     ''' <summary>A steel along +X from x0 (at y, z).</summary>
     Private Function AlongX(ByVal dLen As Double, ByVal x0 As Double, ByVal y As Double, Optional ByVal z As Double = 0) As ICNode
-        Return NewSteel(dLen, x0, y, z, 0, 1, 0, 90)
+        Return Rhs(dLen, x0, y, z, 0, 1, 0, 90)
     End Function
 
     ''' <summary>A steel along +Y from y0 (at x).</summary>
     Private Function AlongY(ByVal dLen As Double, ByVal x As Double, ByVal y0 As Double) As ICNode
-        Return NewSteel(dLen, x, y0, 0, 1, 0, 0, -90)
+        Return Rhs(dLen, x, y0, 0, 1, 0, 0, -90)
     End Function
 
     Private Shared Function History(ByVal part As ICNode) As List(Of Object)
@@ -97,22 +76,6 @@ Public Class TrimTests
         Return Application.OpenForms.OfType(Of T)().Single()
     End Function
 
-    ''' <summary>Runs act, closing the message box it shows; returns the box's text ("" when none shows).</summary>
-    Private Shared Function MessageOf(ByVal act As Action) As String
-        Dim strText As String = ""
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
-                                   strText = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
-                                   f.Close()
-                               Next
-                           End Sub
-        t.Start()
-        act()
-        t.Dispose()
-        Return strText
-    End Function
-
     ''' <summary>Selects, enables Next as the dialog does when it sees a selection, and presses it.</summary>
     Private Sub PickAndNext(ByVal btnNext As Button, ByVal ParamArray elems As ICNode())
         Doc.Select(elems)
@@ -124,8 +87,8 @@ Public Class TrimTests
     <Fact>
     Public Sub TrimQuickPathCutsTheSteelBetweenTwoReferencesLessTheTolerances()
         ' References across x = 0 and x = 1000 (faces at 50 and 950), the steel from -200 to 1300.
-        Dim r1 As ICNode = NewSteel(2000, 0, 0, 0, 1, 0, 0, 90)
-        Dim r2 As ICNode = NewSteel(2000, 1000, 0, 0, 1, 0, 0, 90)
+        Dim r1 As ICNode = Rhs(2000, 0, 0, 0, 1, 0, 0, 90)
+        Dim r2 As ICNode = Rhs(2000, 1000, 0, 0, 1, 0, 0, 90)
         Dim m As ICNode = AlongX(1500, -200, -1000)
         ' Attached by an expression: the trim detaches it first (DetachSteel, 1 by default).
         Dim pc As Object = m.Components(EyeShapeComponentTypes.triPosition).Item(1)
@@ -147,7 +110,7 @@ Public Class TrimTests
 
     <Fact>
     Public Sub TrimWithTooFewSteelsOpensTheWizardWhichExtendsToOneReference()
-        Dim r1 As ICNode = NewSteel(2000, 0, 0, 0, 1, 0, 0, 90)
+        Dim r1 As ICNode = Rhs(2000, 0, 0, 0, 1, 0, 0, 90)
         ' The steel's end is the one near the reference; its axis passes 20 above the reference's (skew lines).
         Dim m As ICNode = AlongX(500, -800, -1000, 20)
         Dim finish As Object = m.Components(EyeShapeComponentTypes.triShapeFinish).Item(1).SurfaceFinish
@@ -171,7 +134,7 @@ Public Class TrimTests
 
     <Fact>
     Public Sub CutAndTrimQuickPathSplitsTheSteelAtTheReference()
-        Dim r1 As ICNode = NewSteel(2000, 0, 0, 0, 1, 0, 0, 90)
+        Dim r1 As ICNode = Rhs(2000, 0, 0, 0, 1, 0, 0, 90)
         Dim m As ICNode = AlongX(1500, -500, -1000)
         ' This one stops short of the reference: it is only extended to it.
         Dim m2 As ICNode = AlongX(300, 200, -1500)
@@ -190,7 +153,7 @@ Public Class TrimTests
 
     <Fact>
     Public Sub CutAndTrimWizardSplitsThePickedSteels()
-        Dim r1 As ICNode = NewSteel(2000, 0, 0, 0, 1, 0, 0, 90)
+        Dim r1 As ICNode = Rhs(2000, 0, 0, 0, 1, 0, 0, 90)
         Dim m As ICNode = AlongX(1000, -300, -1000)
         Doc.Select()
         m_cmd.CutAndTrimSteels(m_cApp, Doc, Sel(), False, False)
@@ -222,8 +185,8 @@ Public Class TrimTests
 
     <Fact>
     Public Sub ExtendWizardExtendsSteelsToAPickedFace()
-        Dim s1 As ICNode = NewSteel(1000, 0, 0, 0)
-        Dim s2 As ICNode = NewSteel(1000, 500, 0, 0)
+        Dim s1 As ICNode = Rhs(1000, 0, 0, 0)
+        Dim s2 As ICNode = Rhs(1000, 500, 0, 0)
         ' Parallel to the face: it has no crossing with its plane and stays as it is.
         Dim s3 As ICNode = AlongX(300, 0, 300, 1200)
         Dim plate As ICNode = CType(Doc.CreatePart(), ICNode)
@@ -270,7 +233,7 @@ Public Class TrimTests
     Public Sub CutCatalogueItemSplitsTheSteelAndMovesTheNeighbourToItsPiece()
         Dim s1 As ICNode = AlongX(1000, 0, 500)
         ' A post at the steel's end, placed by an expression on the steel's end attach point.
-        Dim post As ICNode = NewSteel(1000, 1050, 500, -500)
+        Dim post As ICNode = Rhs(1000, 1050, 500, -500)
         Dim pc As Object = post.Components(EyeShapeComponentTypes.triPosition).Item(1)
         pc.Variable(EyePositionAndAnchorComponentVariables.triX).Expression = "FRAME(Parent\" & s1.SystemName & "\Attachpt2;0)"
         Doc.Drop(IO.Path.Combine(TestEnv.DataDir, "Catalog", "Cut.ics"), s1, 400, 500, 0)
