@@ -323,44 +323,15 @@ Namespace Infragistics.Win.UltraWinListView
         End Property
     End Class
 
-    ''' <summary>Icons view settings; ImageSize (0, 0) means the default 32 x 32.</summary>
+    ''' <summary>Icons view settings: those of the thumbnails plus the item size; ImageSize (0, 0) means the default 32 x 32.</summary>
     Public Class UltraListViewIconsSettings
-        Private ReadOnly m_Owner As UltraListView
-        Private m_ImageSize As Size = Size.Empty
-        Private m_Spacing As Size = Size.Empty
-        Private m_ItemSize As Size = Size.Empty
+        Inherits UltraListViewThumbnailSettings
 
         Friend Sub New(owner As UltraListView)
-            m_Owner = owner
+            MyBase.New(owner)
         End Sub
 
-        Public Property ImageSize As Size
-            Get
-                Return m_ImageSize
-            End Get
-            Set(value As Size)
-                m_ImageSize = value
-                m_Owner.RefreshImages()
-            End Set
-        End Property
-
-        Public Property Spacing As Size
-            Get
-                Return m_Spacing
-            End Get
-            Set(value As Size)
-                m_Spacing = value
-            End Set
-        End Property
-
-        Public Property ItemSize As Size
-            Get
-                Return m_ItemSize
-            End Get
-            Set(value As Size)
-                m_ItemSize = value
-            End Set
-        End Property
+        Public Property ItemSize As Size = Size.Empty
     End Class
 
     ''' <summary>Thumbnails (and Tiles) view settings; ImageSize (0, 0) means the default 96 x 96.</summary>

@@ -86,132 +86,86 @@ Namespace interop.ICApiIronCAD
     Public Class ZMathPoint
         Implements IZMathPoint
 
-        Private m_dX, m_dY, m_dZ As Double
-
         Public Sub New()
         End Sub
 
         Friend Sub New(ByVal x As Double, ByVal y As Double, ByVal z As Double)
-            m_dX = x : m_dY = y : m_dZ = z
+            Me.X = x : Me.Y = y : Me.Z = z
         End Sub
 
         Public Property X As Double Implements IZMathPoint.X
-            Get
-                Return m_dX
-            End Get
-            Set(ByVal value As Double)
-                m_dX = value
-            End Set
-        End Property
         Public Property Y As Double Implements IZMathPoint.Y
-            Get
-                Return m_dY
-            End Get
-            Set(ByVal value As Double)
-                m_dY = value
-            End Set
-        End Property
         Public Property Z As Double Implements IZMathPoint.Z
-            Get
-                Return m_dZ
-            End Get
-            Set(ByVal value As Double)
-                m_dZ = value
-            End Set
-        End Property
 
         Public Sub TransformBy(ByVal mtx As IZMathMatrix) Implements IZMathPoint.TransformBy
-            Dim p As Double() = ICStandIn.MathUtil.TransformPoint(ICStandIn.MathUtil.ToArray(mtx), m_dX, m_dY, m_dZ)
-            m_dX = p(0) : m_dY = p(1) : m_dZ = p(2)
+            Dim p As Double() = ICStandIn.MathUtil.TransformPoint(ICStandIn.MathUtil.ToArray(mtx), Me.X, Me.Y, Me.Z)
+            Me.X = p(0) : Me.Y = p(1) : Me.Z = p(2)
         End Sub
 
         Public Function Copy() As ZMathPoint Implements IZMathPoint.Copy
-            Return New ZMathPoint(m_dX, m_dY, m_dZ)
+            Return New ZMathPoint(Me.X, Me.Y, Me.Z)
         End Function
 
         Public Overrides Function ToString() As String
-            Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0:0.######}, {1:0.######}, {2:0.######})", m_dX, m_dY, m_dZ)
+            Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0:0.######}, {1:0.######}, {2:0.######})", Me.X, Me.Y, Me.Z)
         End Function
     End Class
 
     Public Class ZMathVector
         Implements IZMathVector
 
-        Private m_dX, m_dY, m_dZ As Double
-
         Public Sub New()
         End Sub
 
         Friend Sub New(ByVal x As Double, ByVal y As Double, ByVal z As Double)
-            m_dX = x : m_dY = y : m_dZ = z
+            Me.X = x : Me.Y = y : Me.Z = z
         End Sub
 
         Public Property X As Double Implements IZMathVector.X
-            Get
-                Return m_dX
-            End Get
-            Set(ByVal value As Double)
-                m_dX = value
-            End Set
-        End Property
         Public Property Y As Double Implements IZMathVector.Y
-            Get
-                Return m_dY
-            End Get
-            Set(ByVal value As Double)
-                m_dY = value
-            End Set
-        End Property
         Public Property Z As Double Implements IZMathVector.Z
-            Get
-                Return m_dZ
-            End Get
-            Set(ByVal value As Double)
-                m_dZ = value
-            End Set
-        End Property
 
         ''' <summary>Rotates (and scales) the vector; the translation part is ignored.</summary>
         Public Sub TransformBy(ByVal mtx As IZMathMatrix) Implements IZMathVector.TransformBy
-            Dim v As Double() = ICStandIn.MathUtil.TransformVector(ICStandIn.MathUtil.ToArray(mtx), m_dX, m_dY, m_dZ)
-            m_dX = v(0) : m_dY = v(1) : m_dZ = v(2)
+            Dim v As Double() = ICStandIn.MathUtil.TransformVector(ICStandIn.MathUtil.ToArray(mtx), Me.X, Me.Y, Me.Z)
+            Me.X = v(0) : Me.Y = v(1) : Me.Z = v(2)
         End Sub
 
         Public Function Copy() As ZMathVector Implements IZMathVector.Copy
-            Return New ZMathVector(m_dX, m_dY, m_dZ)
+            Return New ZMathVector(Me.X, Me.Y, Me.Z)
         End Function
 
         Public ReadOnly Property Length As Double Implements IZMathVector.Length
             Get
-                Return Math.Sqrt(m_dX * m_dX + m_dY * m_dY + m_dZ * m_dZ)
+                Return Math.Sqrt(Me.X * Me.X + Me.Y * Me.Y + Me.Z * Me.Z)
             End Get
         End Property
 
         Public Function Dot(ByVal v As IZMathVector) As Double Implements IZMathVector.Dot
-            Return m_dX * v.X + m_dY * v.Y + m_dZ * v.Z
+            Return Me.X * v.X + Me.Y * v.Y + Me.Z * v.Z
         End Function
 
         Public Function Cross(ByVal v As IZMathVector) As ZMathVector Implements IZMathVector.Cross
-            Return New ZMathVector(m_dY * v.Z - m_dZ * v.Y, m_dZ * v.X - m_dX * v.Z, m_dX * v.Y - m_dY * v.X)
+            Return New ZMathVector(Me.Y * v.Z - Me.Z * v.Y, Me.Z * v.X - Me.X * v.Z, Me.X * v.Y - Me.Y * v.X)
         End Function
 
         ''' <summary>Makes the vector unit length; a zero vector stays zero.</summary>
         Public Sub NormalizeSelf() Implements IZMathVector.NormalizeSelf
             Dim l As Double = Length
-            If l > 0 Then m_dX /= l : m_dY /= l : m_dZ /= l
+            If l > 0 Then Me.X /= l : Me.Y /= l : Me.Z /= l
         End Sub
 
         Public Sub SetPosition(ByVal x As Double, ByVal y As Double, ByVal z As Double)
-            m_dX = x : m_dY = y : m_dZ = z
+            Me.X = x : Me.Y = y : Me.Z = z
         End Sub
 
         ''' <summary>Sets the vector to P2 − P1; note the interleaved argument order.</summary>
         Public Sub SetPositionFromPoints(ByVal x1 As Double, ByVal x2 As Double, ByVal y1 As Double, ByVal y2 As Double, ByVal z1 As Double, ByVal z2 As Double)
-            m_dX = x2 - x1 : m_dY = y2 - y1 : m_dZ = z2 - z1
+            Me.X = x2 - x1 : Me.Y = y2 - y1 : Me.Z = z2 - z1
         End Sub
 
         Public Overrides Function ToString() As String
-            Return String.Format(Globalization.CultureInfo.InvariantCulture, "<{0:0.######}, {1:0.######}, {2:0.######}>", m_dX, m_dY, m_dZ)
+            Return String.Format(Globalization.CultureInfo.InvariantCulture, "<{0:0.######}, {1:0.######}, {2:0.######}>", Me.X, Me.Y, Me.Z)
         End Function
     End Class
 
