@@ -41,7 +41,7 @@ Public Class dlgSteelsCutAndTrim
         bTrimSteelsAccepted = False
         btnOk.Visible = False
         btnNext.Enabled = False
-        lblInfo.Text = My.Resources.SN_SELECTION_TOCUT
+        lblInfo.Text = My.Resources.SN_SELECTION_CUTTING
         Try
             Dim doc As ICApiIronCAD.IZSceneDoc = cIPROTrimSteel.IZBaseApp.ActiveDoc
             Dim selMgr As ICApiIronCAD.IZSelectionMgr = doc.SelectionMgr
@@ -73,8 +73,8 @@ Public Class dlgSteelsCutAndTrim
     End Sub
     Private Sub btnNext_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles btnNext.Click
         Dim sels
-        ' The two flags select the step. Neither set means pick the steel to cut; the first set
-        ' means pick the cutting steels.
+        ' The two flags select the step. Neither set means pick the cutting steel; the first set
+        ' means pick the steels to cut.
         If Not bSteelToCutAccepted Then
             Try
                 Dim doc As ICApiIronCAD.IZSceneDoc = cIPROTrimSteel.IZBaseApp.ActiveDoc
@@ -103,11 +103,11 @@ Public Class dlgSteelsCutAndTrim
             ' The old preview bitmap is disposed before the next step's picture replaces it.
             If PicturePreview.Image IsNot Nothing Then PicturePreview.Image.Dispose()
             PicturePreview.Image = My.Resources.CutBySteels1
-            lblInfo.Text = My.Resources.SN_SELECTION_CUTTING
+            lblInfo.Text = My.Resources.SN_SELECTION_TOCUT
             Try
                 Dim doc As ICApiIronCAD.IZSceneDoc = cIPROTrimSteel.IZBaseApp.ActiveDoc
                 Dim selMgr As ICApiIronCAD.IZSelectionMgr = doc.SelectionMgr
-                ' The selection is cleared so the cutting steels are picked from an empty
+                ' The selection is cleared so the steels to cut are picked from an empty
                 ' selection.
                 selMgr.RemoveAllFromSelection()
             Catch ex As Exception
@@ -122,8 +122,8 @@ Public Class dlgSteelsCutAndTrim
                 Dim vSteels() As Object = Nothing
                 sels = selMgr.GetSelectedElements()
                 Dim intIdx As Integer = 0
-                ' Keeps only IronPRO steels other than the steel to cut, growing the array one
-                ' slot at a time. For example, three picks including the steel to cut give two
+                ' Keeps only IronPRO steels other than the cutting steel, growing the array one
+                ' slot at a time. For example, three picks including the cutting steel give two
                 ' entries.
                 For intI As Integer = 0 To sels.length - 1
                     Dim shape As Object = Utils.XformIZElementToTShape(cIPROTrimSteel.ICPage, sels(intI))

@@ -266,7 +266,6 @@ Public Class NewTrimTests
         tmr.Start()
         RunCommand("QuickTrimSteels", True, False, q)
         tmr.Dispose()
-        IO.File.WriteAllText("/tmp/issue9/out/after.txt", String.Join(" ", Ends(q)) & vbLf & Doc.ListText())
         Assert.Equal("300", GetSetting("IronPROXT-Steels", "Dialog", "MinDistance"))
         ' The crossing tube lies 376 from the end, out of reach; the start stops 5 short of its column.
         AssertPoint({-145, 0, 0}, Ends(q))
@@ -326,7 +325,6 @@ Public Class NewTrimTests
             mCol.MultiplyBy(CType(cols(i), IZSceneElement).GetTransformToGlobal())
             Assert.True(mCut.IsEqual(mCol, 0.000001), mCut.ToString() & " / " & mCol.ToString())
         Next
-        IO.File.WriteAllText("/tmp/issue9/out/after.txt", Doc.ListText())
     End Sub
 
 End Class

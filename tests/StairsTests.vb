@@ -142,7 +142,7 @@ Public Class StairsTests
         Assert.Equal({"19", "UPE.dat"}, {GetSetting("IronPROXT-SteelStairs", "LateralSteel", "SteelType"), GetSetting("IronPROXT-SteelStairs", "LateralSteel", "DataFile")})
 
         ' A steps folder of the user's, with one model of another name.
-        Dim strSteps As String = IO.Path.Combine(IO.Path.GetTempPath(), "StairsTests.Steps")
+        Dim strSteps As String = IO.Path.Combine(IO.Path.GetTempPath(), "StairsTests.Steps" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(strSteps)
         IO.File.WriteAllText(IO.Path.Combine(strSteps, "Step_Plate.ics"), IO.File.ReadAllText(IO.Path.Combine(TestEnv.DataDir, "Library", "SteelStairs", "Steps", "Step_Grating.ics")).Replace("Step_Grating", "Step_Plate"))
         Try

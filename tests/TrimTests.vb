@@ -158,7 +158,10 @@ Public Class TrimTests
         Doc.Select()
         m_cmd.CutAndTrimSteels(m_cApp, Doc, Sel(), False, False)
         Dim d As dlgSteelsCutAndTrim = Dlg(Of dlgSteelsCutAndTrim)()
+        ' Step one asks for the cutting steel and keeps it as the reference; step two for the steels to cut.
+        Assert.Equal(Profilati.My.Resources.SN_SELECTION_CUTTING, d.lblInfo.Text)
         PickAndNext(d.btnNext, r1)
+        Assert.Equal(Profilati.My.Resources.SN_SELECTION_TOCUT, d.lblInfo.Text)
         PickAndNext(d.btnNext, m, r1)
         d.btnOk.PerformClick()
         Dim parts As ICNode() = Doc.TopElements.ToArray()
