@@ -48,6 +48,19 @@ Public Class StairsTests
 
     <Fact>
     Public Sub PlaceIsRefusedAndBehindItsCheckApplyBuildsTheStair()
+        ' Without stored settings the drop asks for them first; cancelled, the stair dialog closes and takes its stair away.
+        DeleteSetting("IronPROXT-SteelStairs", "LateralSteel", "Normative")
+        Dim ass As ICNode = Doc.LoadFile(m_strItem)(0)
+        Doc.Select(ass)
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub() Application.OpenForms.OfType(Of dlgSteelStairsSettings)().ToList().ForEach(Sub(f) f.btnCancel.PerformClick())
+            t.Start()
+            Assert.StartsWith("Settings are not valid", MessageOf(Sub() Call New IPROSteelStairs().PlaceDroppedStair(ass, Doc.MakeHook(Nothing, 0, 0, 0), m_cApp, True)))
+        End Using
+        Assert.Empty(Application.OpenForms.OfType(Of dlgSteelStairs)())
+        Assert.Empty(Doc.TopElements)
+        SaveSetting("IronPROXT-SteelStairs", "LateralSteel", "Normative", "EN 10279")
+        ' With no dialog left open the next drop goes on to the licence check, which refuses it.
         Doc.Drop(m_strItem)
         Assert.Empty(Doc.TopElements)
         Assert.Empty(Application.OpenForms.OfType(Of dlgSteelStairs)())
