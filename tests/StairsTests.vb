@@ -110,6 +110,26 @@ Public Class StairsTests
     End Sub
 
     <Fact>
+    Public Sub PlateSizesTypedInTheirDropDownAreValidated()
+        Dim st As IPROSteelStairs = Nothing
+        Dim dlg As dlgSteelStairs = NewStair(st)
+        dlg.ToggleLatLibrary.Checked = True
+        ' A plate height under 60 is reset when the focus leaves its box, and when the drop-down closes.
+        dlg.dropBtnLatDim.DropDown()
+        dlg.txtLatHeight.Focus()
+        dlg.txtLatHeight.Text = "20"
+        dlg.txtLatWidth.Focus()
+        Assert.Equal("60", dlg.txtLatHeight.Text)
+        dlg.txtLatHeight.Focus()
+        dlg.txtLatHeight.Text = "30"
+        dlg.dropBtnLatDim.CloseUp()
+        Assert.Equal("60", dlg.txtLatHeight.Text)
+        dlg.btnApply.PerformClick()
+        Dim plates As List(Of ICNode) = CType(CType(Doc.TopElements.Last(), IZElement).GetChildren(), Object()).Cast(Of ICNode)().Where(Function(n) n.Name = "Lateral_C").ToList()
+        Assert.Equal({60.0, 60.0}, plates.Select(Function(n) PageValue(n, "Height")))
+    End Sub
+
+    <Fact>
     Public Sub EditReadsTheStairBackAndApplyRebuildsIt()
         Dim st As IPROSteelStairs = Nothing
         Dim dlg As dlgSteelStairs = NewStair(st)

@@ -21,6 +21,7 @@ Namespace Infragistics.Win.Misc
         Private m_ResizeStyle As DropDownResizeHandleStyle = DropDownResizeHandleStyle.Default
         Private m_Drop As ToolStripDropDown
         Private m_Host As ToolStripControlHost
+        Private m_Panel As ContainerControl
         Private m_bHosting As Boolean
         Private m_OrigParent As Control
         Private m_OrigLocation As Point
@@ -92,18 +93,22 @@ Namespace Infragistics.Win.Misc
             m_Drop.Padding = New Padding(1, 1, 1, If(CanResize, GRIP, 1))
             Dim sz As Size = m_PopupControl.Size
             m_bHosting = True
-            If m_PopupControl.Parent IsNot m_Drop Then
+            If m_PopupControl.Parent IsNot m_Panel Then
                 m_OrigParent = m_PopupControl.Parent
                 m_OrigLocation = m_PopupControl.Location
             End If
             If m_Host Is Nothing Then
-                m_Host = New ToolStripControlHost(m_PopupControl)
+                ' The control sits in a container control, as on a form, so that its boxes validate when the focus leaves them.
+                m_Panel = New ContainerControl()
+                m_Host = New ToolStripControlHost(m_Panel)
                 m_Host.AutoSize = False
                 m_Host.Margin = Padding.Empty
                 m_Host.Padding = Padding.Empty
                 GC.SuppressFinalize(m_Host) ' the host never disposes the popup control; the form does
             End If
             If Not m_Drop.Items.Contains(m_Host) Then m_Drop.Items.Add(m_Host)
+            m_Panel.Controls.Add(m_PopupControl)
+            m_PopupControl.Location = Point.Empty
             m_Host.Size = sz
             m_PopupControl.Size = sz
             m_PopupControl.Visible = True
@@ -124,6 +129,8 @@ Namespace Infragistics.Win.Misc
             If m_Host Is Nothing Then Return
             Dim c As Control = m_PopupControl
             Dim sz As Size = c.Size
+            ' Closing takes the focus from the popup's box: its boxes validate, as on a form.
+            m_Panel.ValidateChildren()
             m_Drop.Items.Remove(m_Host)
             m_bHosting = False
             If m_OrigParent IsNot Nothing AndAlso Not m_OrigParent.IsDisposed Then
