@@ -305,10 +305,15 @@ Public Class LibCapsTests
 
     <Fact>
     Public Sub RibIsRefusedOnAnAngle()
+        ' A library cap dialog whose picker was used, then closed; the refusal's message box then gets a key press.
+        Dim dlgCap As dlgSteelLibCap = DropCap(NewSteel(1000, strCode:="HE 100 A"), 900)
+        dlgCap.dropBtnLibElement.PerformClick()
+        dlgCap.UltraListViewLib.ActiveItem = LibItem(dlgCap.UltraListViewLib, "HoleCap")
+        dlgCap.btnCancel.PerformClick()
         Dim dlg As dlgSteelLibRib = Nothing
-        Dim strMessage As String = MessageOf(Sub() dlg = DropRib(NewSteel(1000, strCode:="L 50x5"), 900), 100)
+        Dim strMessage As String = MessageOf(Sub() dlg = DropRib(NewSteel(1000, strCode:="L 50x5"), 900), 100, True)
         Assert.Null(dlg)
-        Assert.Equal(1, Doc.TopElements.Count)
+        Assert.Equal(2, Doc.TopElements.Count)
         Assert.Contains(Profilati.My.Resources.No_SteelRib, strMessage)
     End Sub
 

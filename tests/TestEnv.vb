@@ -47,14 +47,22 @@ Friend Module TestEnv
         profKey.Close()
     End Sub
 
-    ''' <summary>Runs act, closing the message box it shows; returns the box's text ("" when none shows).</summary>
-    Public Function MessageOf(ByVal act As Action, Optional ByVal iInterval As Integer = 50) As String
+    ''' <summary>Runs act, closing the message box it shows (when bKey, after a key pressed on it has gone through its
+    ''' message loop); returns the box's text ("" when none shows).</summary>
+    Public Function MessageOf(ByVal act As Action, Optional ByVal iInterval As Integer = 50, Optional ByVal bKey As Boolean = False) As String
         Dim strText As String = ""
         Dim t As New Timer With {.Interval = iInterval}
         AddHandler t.Tick, Sub()
                                For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
                                    strText = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
-                                   f.Close()
+                                   If bKey Then
+                                       ' Mono's message queue (XplatUI.PostMessage): WM_KEYDOWN of the Enter key.
+                                       Dim post As Reflection.MethodInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethods(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).First(Function(m) m.Name = "PostMessage" AndAlso m.GetParameters().Length = 4)
+                                       post.Invoke(Nothing, {f.Handle, [Enum].ToObject(post.GetParameters()(1).ParameterType, &H100), New IntPtr(13), IntPtr.Zero})
+                                       bKey = False
+                                   Else
+                                       f.Close()
+                                   End If
                                Next
                            End Sub
         t.Start()

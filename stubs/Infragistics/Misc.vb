@@ -82,7 +82,7 @@ Namespace Infragistics.Win.Misc
         Public Sub Show(owner As Control)
             If m_PopupControl Is Nothing OrElse IsDisplayed Then Return
             If m_Drop Is Nothing Then
-                m_Drop = New ToolStripDropDown()
+                m_Drop = New PopupDropDown()
                 m_Drop.AutoSize = True
                 AddHandler m_Drop.Closed, AddressOf Drop_Closed
                 AddHandler m_Drop.MouseDown, AddressOf Drop_MouseDown
@@ -196,6 +196,20 @@ Namespace Infragistics.Win.Misc
             End If
             MyBase.Dispose(disposing)
         End Sub
+
+        ''' <summary>
+        ''' The drop-down. Mono makes a shown drop-down the application's keyboard capture and gives it back only when
+        ''' the drop-down is dismissed (a click elsewhere, Escape), not when it is closed by code: closed here, it gives
+        ''' it back as Escape does, so that a closed popup (disposed with its dialog) takes no part in later dialogs.
+        ''' </summary>
+        Private Class PopupDropDown
+            Inherits ToolStripDropDown
+
+            Protected Overrides Sub OnClosed(e As ToolStripDropDownClosedEventArgs)
+                MyBase.OnClosed(e)
+                ProcessDialogKey(Keys.Escape)
+            End Sub
+        End Class
     End Class
 
     ''' <summary>
