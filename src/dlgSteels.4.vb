@@ -580,7 +580,8 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' Writes the keys getSettings reads, and the dialog position Load reads.
+    ''' Writes the keys getSettings reads, and the dialog position Load reads; a length
+    ''' updateComponent refused is not kept.
     ''' </summary>
     Private Sub saveSettings()
         SaveSetting("IronPROXT-Steels", "Steels", "Norme", ComboNorma.SelectedIndex)
@@ -595,7 +596,7 @@ ErrorHandler:
         SaveSetting("IronPROXT-Steels", "Steels", "AddUserNamePrefix", CInt(ToggleUserNamePrefix.Checked))
         SaveSetting("IronPROXT-Steels", "Steels", "UserNamePrefix", txtUserNamePrefix.Text)
         SaveSetting("IronPROXT-Steels", "Steels", "IDThickness", ComboThickness.SelectedIndex)
-        SaveSetting("IronPROXT-Steels", "Steels", "Length", txtLength.Text.Replace(",", "."))
+        If ErrorProvider.GetError(txtLength) = "" Then SaveSetting("IronPROXT-Steels", "Steels", "Length", txtLength.Text.Replace(",", "."))
         SaveSetting("IronPROXT-Steels", "Steels", "Decimals", ComboRound.SelectedIndex)
         SaveSetting("IronPROXT-Steels", "Steels", "StartTaperOn", CInt(ToggleStartSection.Checked))
         SaveSetting("IronPROXT-Steels", "Steels", "EndTaperOn", CInt(ToggleEndSection.Checked))

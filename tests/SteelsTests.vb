@@ -298,15 +298,19 @@ Public Class SteelsTests
     Public Sub ABadLengthIsRefused()
         Dim d As dlgSteels = Insert()
         Dim part As ICNode = Doc.TopElements(0)
-        For Each strLen In {"abc", "0", "-5"}
-            d.txtLength.Text = strLen
-            d.btnApply.PerformClick()
-            Assert.NotEqual("", d.ErrorProvider.GetError(d.txtLength))
-            Assert.Equal(100.0, Size(part)(2))
-        Next
         d.txtLength.Text = "300"
         d.btnApply.PerformClick()
         Assert.Equal("", d.ErrorProvider.GetError(d.txtLength))
         Assert.Equal(300.0, Size(part)(2))
+        For Each strLen In {"abc", "0", "-5"}
+            d.txtLength.Text = strLen
+            d.btnApply.PerformClick()
+            Assert.NotEqual("", d.ErrorProvider.GetError(d.txtLength))
+            Assert.Equal(300.0, Size(part)(2))
+        Next
+        ' The next drop builds its preview with the last length taken.
+        d.btnCancel.PerformClick()
+        Assert.Equal("", MessageOf(Sub() Insert()))
+        Assert.Equal(300.0, Size(Doc.TopElements(1))(2))
     End Sub
 End Class
