@@ -141,9 +141,6 @@ Partial Public Class IPROSteels
                 Dim dAngle As Double = 90
                 objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
 
-                ' Ruota matrice
-                objMatrix.SetRotationAboutArbitraryAxis(vtAxisRot, dAngle)
-
                 Dim dX1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, dx, ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 Dim dY1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (dy + y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                 Dim dZ1 As Double = ConvertFromPageUnitToUnit(m_objShapePart.page, (zc + z - y / 2.0), ICAOCommon.UnitUtils.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)

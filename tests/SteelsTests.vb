@@ -79,6 +79,9 @@ Public Class SteelsTests
         Assert.Equal({120.0, 114.0, 1500.0}, Size(part))
         Assert.Equal(2, CInt(part.Components(EyeShapeComponentTypes.triHistory).Item(1).Shapes.Count))
         Assert.Equal(10, Connectors(part).Length)
+        ' The top side connectors face as the bottom ones: T2's Z axis is B2's.
+        Dim zOf = Function(i As Integer) CType(CType(part, IZConnectorMgr).GetConnectorTransformByIndex(i).Data, Double()).Skip(8).Take(3).Select(Function(v) Math.Round(v, 6)).ToArray()
+        Assert.Equal(zOf(3), zOf(7))
         Dim var As Object = part.Components(EyeShapeComponentTypes.triVariable).Item(1)
         Assert.Equal("HE 120 A", var.Variable(EyeVariableComponentVariables.triName, 14).Value)
         Assert.Equal(1500.0, CDbl(part.AttributeMgr.GetAttributeSet("IPROSteel")("Length").AttributeValue))
