@@ -198,8 +198,16 @@ Public Class AttachTests
         Assert.Equal({-0.780869, -0.624695, 0.0}, Vec(s(2), 0, 0, 1))
         For Each n In s
             Assert.Equal(1.0, Math.Abs(Vec(n, 1, 0, 0)(2)), 6)
-            ' Joined at both ends by the new extend: history shapes past the profile extrude.
-            Assert.True(CInt(n.Components(EyeShapeComponentTypes.triHistory).Item(1).Shapes.Count) > 1)
+            ' Joined at both ends by the new extend: an end cut at each, by a surface four times the section's larger side.
+            Dim h As Object = n.Components(EyeShapeComponentTypes.triHistory).Item(1).Shapes
+            Dim cuts As Object() = Enumerable.Range(1, CInt(h.Count)).Select(Function(i) h.Item(i)).Where(Function(c) c.Name = "EndCut").ToArray()
+            Dim dSide As Double = 4 * Math.Max(Extrude(n)(0), Extrude(n)(1))
+            Assert.Equal(2, cuts.Length)
+            For Each c In cuts
+                Dim sb As Object = c.Components(EyeShapeComponentTypes.triSizeBox).Item(1)
+                Assert.Equal({dSide, dSide, 0.0}, {Math.Round(CDbl(sb.Variable(EyeSizeboxComponentVariables.triLength).Value), 3), Math.Round(CDbl(sb.Variable(EyeSizeboxComponentVariables.triWidth).Value), 3),
+                             CDbl(sb.Variable(EyeSizeboxComponentVariables.triHeight).Value)})
+            Next
         Next
     End Sub
 
