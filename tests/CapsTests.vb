@@ -89,6 +89,8 @@ Public Class CapsTests
         Dim pEnd As ZMathPoint = CType(steel, IZConnectorMgr).GetConnectorPositionByIndex(1)
         pEnd.TransformBy(CType(steel, IZSceneElement).GetTransformToGlobal())
         Assert.Equal({pEnd.X, pEnd.Y, pEnd.Z}, {pCap.X, pCap.Y, pCap.Z})
+        ' So the plate lies on the end face.
+        Assert.Equal({-50.0, -48, 1000, 50, 48, 1010}, GlobalBox(cap))
         dlg.btnOk.PerformClick()
         Assert.Contains(cap, Doc.TopElements)
 

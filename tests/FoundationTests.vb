@@ -45,7 +45,8 @@ Public Class FoundationTests
         Assert.Equal(1000.0, CDbl(sb.Variable(IronCADCOMInterop.EyeSizeboxComponentVariables.triHeight).Value))
         Dim x As Double, y As Double, z As Double
         Utils.GetShapeAnchorPosition(ext, x, y, z)
-        Assert.Equal({96.0, 100.0, 0.0}, {x, y, z})
+        ' The anchor (set at H, B with the sketch) is the section's middle, measured from the size box's corner.
+        Assert.Equal({50.0, 48.0, 0.0}, {x, y, z})
         ' The body is the outline (B wide, H high) times the length, in metres.
         Dim box As Object = CType(part, IZPart).GetBody().GetBoundingBox()
         Assert.Equal(0.1, CDbl(box(3)) - CDbl(box(0)), 6)
@@ -68,12 +69,12 @@ Public Class FoundationTests
         Dim jp As New JPoint(part)
         Dim x As Double, y As Double, z As Double
         jp.LocalStartMatrix.GetTranslation(x, y, z)
-        Assert.Equal({50.0 - 96.0, 48.0 - 100.0, 0.0}, {x, y, z})
+        Assert.Equal({0.0, 0.0, 0.0}, {x, y, z})
         jp.LocalEndMatrix.GetTranslation(x, y, z)
         Assert.Equal(1000.0, z, 6)
         jp.EndMatrix.GetTranslation(x, y, z)
         Assert.Equal(1030.0, z, 3)
-        Assert.Equal(50.0 - 96.0 + 10.0, x, 3)
+        Assert.Equal(10.0, x, 3)
     End Sub
 
     <Fact>

@@ -100,6 +100,7 @@ Public Class LibCapsTests
         Dim capFrame As Double() = ConnectorFrame(cap, 0)
         Assert.Equal(endFrame.Take(3), capFrame.Take(3))
         Assert.Equal(endFrame.Skip(3).Select(Function(d) -d), capFrame.Skip(3))
+        Assert.Equal({-60.0, -58, 1000, 60, 58, 1010}, GlobalBox(cap))
         Assert.Equal(1.0, Number(cap, 10))
         Assert.Equal("PL10-HE 100 A", CType(cap, IZPart).BOMPartNumber)
         Assert.Equal("Cap HE 100 A", cap.Name)
@@ -130,6 +131,7 @@ Public Class LibCapsTests
         Dim ribFrame As Double() = ConnectorFrame(rib, 0)
         Assert.Equal(startFrame.Take(3), ribFrame.Take(3))
         Assert.Equal(startFrame.Skip(3).Select(Function(d) -d), ribFrame.Skip(3))
+        Assert.Equal({-37.5, -30, 0, -7.5, 30, 10}, GlobalBox(rib))
         Assert.Equal({0.0, 1.0}, {Number(rib, 10), Number(rib, 1)})
         Assert.Equal("{BB370B06-F51F-456C-90A3-552080253E86}", Doc.AddOnClassId(rib))
     End Sub
@@ -291,6 +293,7 @@ Public Class LibCapsTests
         Dim x As Double, y As Double, z As Double
         Utils.GetShapePosition(Shape1(cap), x, y, z)
         Assert.Equal(-10.0, z)
+        Assert.Equal({-36.0, -11, 990, 36, 11, 1000}, GlobalBox(cap))
         ' External again: that type goes and the offsets are values.
         dlg.ComboPlacement.SelectedIndex = 0
         Assert.Equal({2, 3}, {dlg.ComboType.SelectedIndex, dlg.ComboType.Items.Count})

@@ -85,6 +85,16 @@ Friend Module TestEnv
         Return CType(n, IZSceneElement).ParameterMgr.GetParameterByName(strName)
     End Function
 
+    ''' <summary>The part's body box in global coordinates (mm, to 0.01): x1 y1 z1 x2 y2 z2.</summary>
+    Public Function GlobalBox(ByVal n As ICNode) As Double()
+        Dim b As Double() = CType(CType(n, IZPart).GetBody().GetBoundingBox(), Array).Cast(Of Object)().Select(Function(v) CDbl(v)).ToArray()
+        Dim p1 As New ZMathPoint With {.X = b(0), .Y = b(1), .Z = b(2)}, p2 As New ZMathPoint With {.X = b(3), .Y = b(4), .Z = b(5)}
+        p1.TransformBy(CType(n, IZSceneElement).GetTransformToGlobal())
+        p2.TransformBy(CType(n, IZSceneElement).GetTransformToGlobal())
+        Dim c1 As Double() = {p1.X, p1.Y, p1.Z}, c2 As Double() = {p2.X, p2.Y, p2.Z}
+        Return c1.Select(Function(d, i) Math.Min(d, c2(i))).Concat(c1.Select(Function(d, i) Math.Max(d, c2(i)))).Select(Function(d) Math.Round(d * 1000, 2) + 0.0).ToArray()
+    End Function
+
     ''' <summary>A parameter's value in mm (lengths) or as it is (scalars, angles in radians), rounded to iDigits.</summary>
     Public Function PageValue(ByVal n As ICNode, ByVal strName As String, Optional ByVal iDigits As Integer = 6) As Double
         Dim p As IZParameter = Param(n, strName)
