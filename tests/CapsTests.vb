@@ -89,10 +89,12 @@ Public Class CapsTests
         Dim pEnd As ZMathPoint = CType(steel, IZConnectorMgr).GetConnectorPositionByIndex(1)
         pEnd.TransformBy(CType(steel, IZSceneElement).GetTransformToGlobal())
         Assert.Equal({pEnd.X, pEnd.Y, pEnd.Z}, {pCap.X, pCap.Y, pCap.Z})
-        ' So the plate lies on the end face.
+        ' So the plate lies on the end face, on an angle's too.
         Assert.Equal({-50.0, -48, 1000, 50, 48, 1010}, GlobalBox(cap))
         dlg.btnOk.PerformClick()
         Assert.Contains(cap, Doc.TopElements)
+        DropOn(SteelOf("L 50x5"), 900).btnOk.PerformClick()
+        Assert.Equal({0.0, 0, 1000, 50, 50, 1010}, GlobalBox(LastPart()))
 
         ' The rib sits inside the section at the start, on one side of the web (A 5), with the default
         ' reinforcement tab (100 x 100) beyond the flange tips.

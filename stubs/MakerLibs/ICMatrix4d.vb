@@ -75,18 +75,20 @@ Namespace ICAOCommon
         ''' <summary>
         ''' Composes a right-handed rotation of dDeg degrees about cAxis after the matrix's own
         ''' rotation (rotation part := rotation part · R). The translation is kept, so calls in
-        ''' sequence add up in their order. A zero axis changes nothing. The flag changes nothing.
+        ''' sequence add up in their order; with the flag it turns too (the whole matrix := matrix · R).
+        ''' A zero axis changes nothing.
         ''' </summary>
         Public Sub SetRotationAboutArbitraryAxis(ByVal cAxis As ICVector4d, ByVal dDeg As Double, Optional ByVal bFlag As Boolean = False)
             Dim dR(,) As Double = RotationPart(cAxis, dDeg)
             If dR Is Nothing Then Exit Sub
-            Dim dRes(2, 2) As Double
-            For r As Integer = 0 To 2
+            Dim iLast As Integer = If(bFlag, 3, 2)
+            Dim dRes(iLast, 2) As Double
+            For r As Integer = 0 To iLast
                 For c As Integer = 0 To 2
                     dRes(r, c) = m_dM(r, 0) * dR(0, c) + m_dM(r, 1) * dR(1, c) + m_dM(r, 2) * dR(2, c)
                 Next
             Next
-            For r As Integer = 0 To 2
+            For r As Integer = 0 To iLast
                 For c As Integer = 0 To 2
                     m_dM(r, c) = dRes(r, c)
                 Next
