@@ -28,16 +28,14 @@ Partial Public Class dlgSteelStairs
 
         ' Without a stored normative the settings dialog opens first, and the key is read again.
         ' If it is still empty, the form closes before any control is filled, so the rest of Load
-        ' never runs. Under Mono a form does not close from inside its Load, and its close validates
-        ' every box, which the boxes left empty refuse: the close waits until the form has been
-        ' shown, and their refusal does not cancel it.
+        ' never runs. Under Mono a form does not close from inside its Load: the close waits until
+        ' the form has been shown.
         If sNorm = "" Then
             BtnSettings_Click(Nothing, Nothing)
             sNorm = GetSetting("IronPROXT-SteelStairs", "LateralSteel", "Normative", "")
 
             If sNorm = "" Then
                 AddHandler Shown, Sub() Close()
-                AddHandler FormClosing, Sub(o, ev) ev.Cancel = False
                 Exit Sub
             End If
         End If

@@ -9,6 +9,14 @@ Imports Infragistics.Shared
 Partial Public Class dlgSteelStairs
     Inherits System.Windows.Forms.Form
 
+    ''' <summary>
+    ''' Mono's close validates every box, even those without the focus; as on .NET, only the box with the focus may
+    ''' refuse, and a click on OK or Cancel has already left it: no refusal cancels the close.
+    ''' </summary>
+    Private Sub dlgSteelStairs_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        e.Cancel = False
+    End Sub
+
     Private Sub dlgSteelStairs_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
 
         ' The position is saved before anything else, so it is stored even if later cleanup steps

@@ -130,6 +130,51 @@ Public Class StairsTests
     End Sub
 
     <Fact>
+    Public Sub KeysInADropDownGoToItsBoxesAndItsCloseGivesTheFocusBack()
+        Dim st As IPROSteelStairs = Nothing
+        Dim dlg As dlgSteelStairs = NewStair(st)
+        dlg.ToggleLatLibrary.Checked = True
+        dlg.dropBtnLatDim.Focus()
+        Press(Keys.Space)
+        dlg.txtLatHeight.Focus()
+        dlg.txtLatHeight.SelectAll()
+        ' Tab leaves the plate height, which resets 25 to 60, for the width; Enter reaches the width's own handler,
+        ' which moves on to the thickness.
+        Press(Keys.D2, Keys.D5, Keys.Tab, Keys.Enter)
+        Assert.Equal("60", dlg.txtLatHeight.Text)
+        Assert.True(dlg.txtLatTh.Focused)
+        Assert.True(dlg.dropBtnLatDim.IsDroppedDown)
+        ' Escape closes it and gives the focus back to its button: no hidden box takes the keys typed then.
+        Press(Keys.Escape, Keys.D2, Keys.D5)
+        Assert.False(dlg.dropBtnLatDim.IsDroppedDown)
+        Assert.True(dlg.dropBtnLatDim.Focused)
+        Assert.Equal({"60", "5.00"}, {dlg.txtLatHeight.Text, dlg.txtLatTh.Text})
+    End Sub
+
+    <Fact>
+    Public Sub OkAndCancelCloseTheDialogWhenOnlyABoxWithoutTheFocusRefuses()
+        Dim st As IPROSteelStairs = Nothing
+        Dim dlg As dlgSteelStairs = NewStair(st)
+        ' A landing 500 deep, then steps 600 deep: the landing's box, left as it is, no longer takes its value.
+        dlg.txtLandingDepth.Focus()
+        dlg.txtLandingDepth.Text = "500"
+        dlg.txtDepth.Focus()
+        dlg.txtDepth.Text = "600"
+        Click(dlg.btnOk)
+        Assert.True(dlg.IsDisposed)
+        Assert.Single(Doc.TopElements)
+        ' The next dialog opens with that pair. The landing's box with the focus keeps Cancel from running; corrected, it lets it.
+        dlg = NewStair(st)
+        dlg.txtLandingDepth.Focus()
+        Click(dlg.btnCancel)
+        Assert.False(dlg.IsDisposed)
+        dlg.txtLandingDepth.Text = "700"
+        Click(dlg.btnCancel)
+        Assert.True(dlg.IsDisposed)
+        Assert.Single(Doc.TopElements)
+    End Sub
+
+    <Fact>
     Public Sub EditReadsTheStairBackAndApplyRebuildsIt()
         Dim st As IPROSteelStairs = Nothing
         Dim dlg As dlgSteelStairs = NewStair(st)

@@ -56,9 +56,7 @@ Friend Module TestEnv
                                For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
                                    strText = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
                                    If bKey Then
-                                       ' Mono's message queue (XplatUI.PostMessage): WM_KEYDOWN of the Enter key.
-                                       Dim post As Reflection.MethodInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethods(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).First(Function(m) m.Name = "PostMessage" AndAlso m.GetParameters().Length = 4)
-                                       post.Invoke(Nothing, {f.Handle, [Enum].ToObject(post.GetParameters()(1).ParameterType, &H100), New IntPtr(13), IntPtr.Zero})
+                                       Post(f.Handle, &H100, Keys.Enter)
                                        bKey = False
                                    Else
                                        f.Close()
@@ -70,6 +68,45 @@ Friend Module TestEnv
         t.Dispose()
         Return strText
     End Function
+
+    ''' <summary>Posts a message to the window on Mono's message queue (XplatUI.PostMessage), as the keyboard and mouse do.</summary>
+    Private Sub Post(ByVal hWnd As IntPtr, ByVal iMsg As Integer, ByVal iWParam As Integer, Optional ByVal iLParam As Integer = 0)
+        Dim post As Reflection.MethodInfo = XplatUI.GetMethods(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).First(Function(m) m.Name = "PostMessage" AndAlso m.GetParameters().Length = 4)
+        post.Invoke(Nothing, {hWnd, [Enum].ToObject(post.GetParameters()(1).ParameterType, iMsg), New IntPtr(iWParam), New IntPtr(iLParam)})
+    End Sub
+
+    Private ReadOnly Property XplatUI As Type
+        Get
+            Return GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI")
+        End Get
+    End Property
+
+    ''' <summary>Runs the application's message loop (DoEvents skips its routing of keys to a shown drop-down) until it is idle.</summary>
+    Private Sub RunLoop()
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub() XplatUI.GetMethod("PostQuitMessage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {0})
+            t.Start()
+            Application.Run(New ApplicationContext())
+        End Using
+    End Sub
+
+    ''' <summary>Presses the keys one after another on the window that has the keyboard focus.</summary>
+    Public Sub Press(ByVal ParamArray keys As Keys())
+        For Each k In keys
+            Dim hFocus As IntPtr = CType(XplatUI.GetMethod("GetFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing), IntPtr)
+            Post(hFocus, &H100, k)
+            Post(hFocus, &H101, k)
+            RunLoop()
+        Next
+    End Sub
+
+    ''' <summary>Clicks the control in its middle with the left mouse button.</summary>
+    Public Sub Click(ByVal c As Control)
+        Dim iPos As Integer = (c.Height \ 2) << 16 Or c.Width \ 2
+        Post(c.Handle, &H201, 1, iPos)
+        Post(c.Handle, &H202, 0, iPos)
+        RunLoop()
+    End Sub
 
     ''' <summary>The host window gives the dialog the focus (Xvfb has no window manager to raise Activated); returns the dialog.</summary>
     Public Function Focused(Of T As Form)(ByVal dlg As T) As T

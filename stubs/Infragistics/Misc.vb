@@ -24,6 +24,7 @@ Namespace Infragistics.Win.Misc
         Private m_Panel As ContainerControl
         Private m_bHosting As Boolean
         Private m_OrigParent As Control
+        Private m_Owner As Control
         Private m_OrigLocation As Point
         Private m_bResizing As Boolean
         Private m_ResizeStart As Point
@@ -93,6 +94,7 @@ Namespace Infragistics.Win.Misc
             m_Drop.Padding = New Padding(1, 1, 1, If(CanResize, GRIP, 1))
             Dim sz As Size = m_PopupControl.Size
             m_bHosting = True
+            m_Owner = owner
             If m_PopupControl.Parent IsNot m_Panel Then
                 m_OrigParent = m_PopupControl.Parent
                 m_OrigLocation = m_PopupControl.Location
@@ -129,6 +131,7 @@ Namespace Infragistics.Win.Misc
             If m_Host Is Nothing Then Return
             Dim c As Control = m_PopupControl
             Dim sz As Size = c.Size
+            Dim bFocus As Boolean = c.ContainsFocus
             ' Closing takes the focus from the popup's box: its boxes validate, as on a form.
             m_Panel.ValidateChildren()
             m_Drop.Items.Remove(m_Host)
@@ -141,6 +144,8 @@ Namespace Infragistics.Win.Misc
             End If
             c.Size = sz
             c.Visible = False
+            ' The focus goes back to the control that opened the drop-down, so that no hidden box takes keys.
+            If bFocus AndAlso m_Owner IsNot Nothing Then m_Owner.Focus()
         End Sub
 
         Private Sub PopupControl_ParentChanged(sender As Object, e As EventArgs)
@@ -204,6 +209,11 @@ Namespace Infragistics.Win.Misc
         ''' </summary>
         Private Class PopupDropDown
             Inherits ToolStripDropDown
+
+            ''' <summary>Keys but Escape go to the focused box, as on a form: Tab to the next box, Enter to the box itself.</summary>
+            Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
+                Return keyData = Keys.Escape AndAlso MyBase.ProcessDialogKey(keyData)
+            End Function
 
             Protected Overrides Sub OnClosed(e As ToolStripDropDownClosedEventArgs)
                 MyBase.OnClosed(e)
