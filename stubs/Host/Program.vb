@@ -105,29 +105,6 @@ Namespace IronCADHost
             End Try
         End Sub
 
-        Private Function Tokens(ByVal line As String) As List(Of String)
-            Dim res As New List(Of String)
-            Dim i As Integer = 0
-            While i < line.Length
-                If Char.IsWhiteSpace(line(i)) Then
-                    i += 1
-                ElseIf line(i) = """"c Then
-                    Dim j As Integer = line.IndexOf(""""c, i + 1)
-                    If j < 0 Then j = line.Length
-                    res.Add(line.Substring(i + 1, j - i - 1))
-                    i = j + 1
-                Else
-                    Dim j As Integer = i
-                    While j < line.Length AndAlso Not Char.IsWhiteSpace(line(j))
-                        j += 1
-                    End While
-                    res.Add(line.Substring(i, j - i))
-                    i = j
-                End If
-            End While
-            Return res
-        End Function
-
         Private Function Num(ByVal s As String) As Double
             Return Double.Parse(s, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         End Function
@@ -155,7 +132,7 @@ Namespace IronCADHost
             Dim line As String = strLine.Trim()
             If line = "" OrElse line.StartsWith("#") Then Return
             m_form.WriteLine("> " & line)
-            Dim t As List(Of String) = Tokens(line)
+            Dim t As List(Of String) = IcsLoader.Tokenize(line)
             Dim doc As ICDocument = m_app.Document
             Try
                 Select Case t(0).ToLowerInvariant()

@@ -41,7 +41,7 @@ Namespace ICStandIn
 
     Public Module IcsLoader
 
-        Friend Function Tokenize(ByVal line As String) As List(Of String)
+        Public Function Tokenize(ByVal line As String) As List(Of String)
             Dim res As New List(Of String)
             Dim i As Integer = 0
             While i < line.Length
