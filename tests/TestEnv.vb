@@ -81,12 +81,22 @@ Friend Module TestEnv
         End Get
     End Property
 
-    ''' <summary>Runs the application's message loop (DoEvents skips its routing of keys to a shown drop-down) until it is idle.</summary>
+    ''' <summary>Runs the application's message loop (DoEvents skips its routing of keys to a shown drop-down) for at
+    ''' least 50 ms and then until its queue is empty.</summary>
     Private Sub RunLoop()
+        Dim bTicked As Boolean = False
+        Dim quit As EventHandler = Sub()
+                                       If bTicked Then XplatUI.GetMethod("PostQuitMessage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {0})
+                                   End Sub
         Using t As New Timer With {.Interval = 50}
-            AddHandler t.Tick, Sub() XplatUI.GetMethod("PostQuitMessage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {0})
+            AddHandler t.Tick, Sub()
+                                   t.Stop()
+                                   bTicked = True
+                               End Sub
+            AddHandler Application.Idle, quit
             t.Start()
             Application.Run(New ApplicationContext())
+            RemoveHandler Application.Idle, quit
         End Using
     End Sub
 
