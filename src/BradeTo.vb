@@ -19,9 +19,10 @@ Partial Public Class IPROSteels
                     Dim dHeight As Double = objSizeBox.Variable(IronCADCOMInterop.EyeSizeboxComponentVariables.triHeight).Value
                     If dHeight > 1 Then Exit For
                 End If
+                objTaperShape = Nothing
             Next
 
-            ' objTaperShape stays Nothing only when the history holds no shapes.
+            ' objTaperShape stays Nothing when no shape in the history matches.
             If objTaperShape Is Nothing Then Exit Sub
 
             Dim objTaperSweep As Object = objTaperShape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triSweep).Item(1)
@@ -73,6 +74,7 @@ Partial Public Class IPROSteels
                     Dim dHeight As Double = objSizeBox.Variable(IronCADCOMInterop.EyeSizeboxComponentVariables.triHeight).Value
                     If dHeight > 1 Then Exit For
                 End If
+                objTaperShape = Nothing
             Next
 
             If objTaperShape Is Nothing Then Exit Sub
