@@ -29,6 +29,7 @@ Partial Public Class IPROSteelStairs
     ''' True only when no landing is wanted; every other path returns the default value.
     ''' </summary>
     Public Function PlaceLandingSteelElements() As Boolean
+        Dim position As Integer = m_iPosition
         Try
             If Not m_bPlaceLanding Then
                 RemoveLanding()
@@ -65,9 +66,8 @@ Partial Public Class IPROSteelStairs
 
             ' m_iPosition is saved here because the cases below force it to 1 when neither
             ' extension beam exists, and PlaceLandingElement still reads that forced value. It is
-            ' restored only after the plate is placed, so an exception caught below leaves the
-            ' forced value in place.
-            Dim position As Integer = m_iPosition
+            ' restored after the plate is placed, or when an exception is caught below.
+            position = m_iPosition
 
             Select Case m_iLandingType
                 Case 0
@@ -517,7 +517,7 @@ Partial Public Class IPROSteelStairs
             m_iPosition = position
 
         Catch ex As Exception
-
+            m_iPosition = position
         End Try
     End Function
 
