@@ -66,7 +66,7 @@ Partial Public Class IPROSteelStairs
                         ' Int floors the count. With climbing 170, a height of 300 gives 1, so the
                         ' box is pushed back to the last accepted height.
                         Dim iStep As Integer = Int(dH / m_dblClimbing)
-                        If iStep < 2 Then
+                        If iStep <= 2 Then
                             Dim rW = cGARSAVIKUnits.ConvertUnits(Nothing, m_dblStairsHeight, IPROUnits.ICUnit.UNIT_PAGEUNITS, IPROUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS)
                             cIZSizeBox.Width = rW
                         Else
