@@ -85,7 +85,7 @@ Friend Module DataUtils
                                     Exit Do
                                 Else
                                     'Leggi variabile
-                                    test.Replace(Chr(9), "")
+                                    test = test.Replace(Chr(9), "")
                                     fields = test.Split(separators, StringSplitOptions.None)
                                     ' Only lines with exactly four "|" fields become entries.
                                     ' Blank lines and lines with other counts are passed over, and
@@ -118,7 +118,8 @@ Friend Module DataUtils
                 Dim r As New System.IO.StreamReader(strPathFileINI, System.Text.Encoding.Default)
                 Dim separators() As Char = {"|"c}
                 Do
-                    test = r.ReadLine.Trim
+                    test = r.ReadLine
+                    If Not test Is Nothing Then test = test.Trim
                     If test Is Nothing Then
                         Exit Do
                     Else
@@ -169,7 +170,8 @@ Friend Module DataUtils
                 If secOK Then
                     Do
                         'Verifica se si trova nella sezione dell'oggetto desiderato
-                        test = r.ReadLine.Trim
+                        test = r.ReadLine
+                        If Not test Is Nothing Then test = test.Trim
                         If test Is Nothing Then
                             Exit Do
                         Else
@@ -489,7 +491,7 @@ Friend Module DataUtils
                             ' This is a prefix match, so a label that is a prefix of an earlier
                             ' label ("@T1" before "@T10") picks the wrong row.
                             If strTest.StartsWith(strRiga) Then
-                                strTest = strTest.Replace(Chr(9), 0)
+                                strTest = strTest.Replace(Chr(9), "")
                                 fields = strTest.Split(separators, StringSplitOptions.RemoveEmptyEntries)
                                 For i As Integer = 1 To fields.Length - 1
                                     ' Column 0 is the label itself. Zero and non-numeric entries
