@@ -716,11 +716,11 @@ Partial Public Class dlgSteels
         If TogglePlaceAlongWire.Visible Then
             If TogglePlaceAlongWire.Checked Then
                 Try
-                    ' A failed sweep is ignored. The applied profile stays, and the dialog still
-                    ' closes.
+                    ' A failed sweep is reported to the user. The applied profile stays, and the
+                    ' dialog still closes.
                     m_cPlacement.PlaceSteelsOnWire(m_cCompToEdit)
                 Catch ex As Exception
-
+                    MessageBox.Show(ex.Message, "IPROSteels", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
             End If
         End If
