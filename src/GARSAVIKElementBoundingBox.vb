@@ -160,9 +160,15 @@ Public Class GARSAVIKElementBoundingBox
                 End If
 
                 ' This call must follow the matrix set-up above, because every part corner is
-                ' mapped through m_cICTransMtrx. On a new instance, if no part below
-                ' contributes a corner, the extremes stay Nothing. Reading them below then
+                ' mapped through m_cICTransMtrx. The extremes are cleared first, so if no part
+                ' below contributes a corner, they stay Nothing. Reading them below then
                 ' throws, and the Catch returns False.
+                m_cPXMin = Nothing
+                m_cPXMax = Nothing
+                m_cPYMin = Nothing
+                m_cPYMax = Nothing
+                m_cPZMin = Nothing
+                m_cPZMax = Nothing
                 calcAssemblyBoundingBox(m_cIZElement)
 
                 ' Get Units of measure object
@@ -278,8 +284,7 @@ Public Class GARSAVIKElementBoundingBox
                         ' coordinates as GetBoundingBox gave them. The to-global matrix is
                         ' fetched either way but used only here.
                         If m_bUseGlobalCoordinates Then
-                            cPnt1.TransformBy(m_MathMtrx)
-                            cPnt2.TransformBy(m_MathMtrx)
+                            transformBoxCorners(cIZMathUtility, m_MathMtrx, cPnt1, cPnt2)
                         End If
 
                         Dim Bbx1 As Double = oGARSAVIKUnits.ConvertUnits(Nothing, cPnt1.X, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS)
@@ -306,11 +311,11 @@ Public Class GARSAVIKElementBoundingBox
                         m_cPBound1 = New ICAOCommon.ICVector4d
                         m_cPBound2 = New ICAOCommon.ICVector4d
 
-                        ' After a transform with rotation, cPnt1 need not be the smaller point
-                        ' on each axis. Take a box (0,0,0)-(10,20,5) turned 180 degrees about
-                        ' the Z axis through the origin, with page units equal to system
-                        ' units: BoundPoint2 comes out at (-10,-20,5), and DistX is still |-10
-                        ' - 0| = 10 because of Abs.
+                        ' After a transform with rotation, all eight corners are mapped, so
+                        ' cPnt1 holds the smaller and cPnt2 the larger value on each axis. Take
+                        ' a box (0,0,0)-(10,20,5) turned 180 degrees about the Z axis through
+                        ' the origin, with page units equal to system units: BoundPoint1 comes
+                        ' out at (-10,-20,0), BoundPoint2 at (0,0,5), and DistX is 10.
                         m_cPBound1.SetPosition(m_cPXMin.X, m_cPYMin.Y, m_cPZMin.Z)
                         m_cPBound2.SetPosition(m_cPXMax.X, m_cPYMax.Y, m_cPZMax.Z)
                         CalculateBoundingBox = True
@@ -398,8 +403,7 @@ Public Class GARSAVIKElementBoundingBox
                         ' The same rule as for parts applies: the union box is transformed
                         ' only when global coordinates are asked for.
                         If m_bUseGlobalCoordinates Then
-                            cPnt1.TransformBy(m_MathMtrx)
-                            cPnt2.TransformBy(m_MathMtrx)
+                            transformBoxCorners(cIZMathUtility, m_MathMtrx, cPnt1, cPnt2)
                         End If
 
                         Dim Bbx1 As Double = oGARSAVIKUnits.ConvertUnits(Nothing, cPnt1.X, GARSAVIKUnits.ICUnit.UNIT_SYSTEM_LENGTH_UNITS, GARSAVIKUnits.ICUnit.UNIT_PAGEUNITS)
@@ -763,6 +767,48 @@ Public Class GARSAVIKElementBoundingBox
                 Loop
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Maps the eight corners of the box spanned by cPnt1 and cPnt2 through cMtrx, then stores
+    ''' the smallest mapped values in cPnt1 and the largest in cPnt2.
+    ''' </summary>
+    Private Sub transformBoxCorners(ByVal cIZMathUtility As ICADApi.IZMathUtility, _
+        ByVal cMtrx As ICADApi.IZMathMatrix, _
+        ByVal cPnt1 As ICADApi.IZMathPoint, _
+        ByVal cPnt2 As ICADApi.IZMathPoint)
+        Dim adX() As Double = {cPnt1.X, cPnt2.X}
+        Dim adY() As Double = {cPnt1.Y, cPnt2.Y}
+        Dim adZ() As Double = {cPnt1.Z, cPnt2.Z}
+        Dim FPoint(2) As Double
+        Dim bFirst As Boolean = True
+        For ix As Integer = 0 To 1
+            For iy As Integer = 0 To 1
+                For iz As Integer = 0 To 1
+                    Dim cCorner As ICADApi.IZMathPoint = cIZMathUtility.CreateMathPoint(FPoint)
+                    cCorner.X = adX(ix)
+                    cCorner.Y = adY(iy)
+                    cCorner.Z = adZ(iz)
+                    cCorner.TransformBy(cMtrx)
+                    If bFirst Then
+                        cPnt1.X = cCorner.X
+                        cPnt1.Y = cCorner.Y
+                        cPnt1.Z = cCorner.Z
+                        cPnt2.X = cCorner.X
+                        cPnt2.Y = cCorner.Y
+                        cPnt2.Z = cCorner.Z
+                        bFirst = False
+                    Else
+                        cPnt1.X = Min(cPnt1.X, cCorner.X)
+                        cPnt1.Y = Min(cPnt1.Y, cCorner.Y)
+                        cPnt1.Z = Min(cPnt1.Z, cCorner.Z)
+                        cPnt2.X = Max(cPnt2.X, cCorner.X)
+                        cPnt2.Y = Max(cPnt2.Y, cCorner.Y)
+                        cPnt2.Z = Max(cPnt2.Z, cCorner.Z)
+                    End If
+                Next
+            Next
+        Next
     End Sub
 
     ''' <summary>
