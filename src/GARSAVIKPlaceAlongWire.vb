@@ -291,6 +291,7 @@ Public Class GARSAVIKPlaceAlongWire
 
         Catch ex As Exception
 
+            Throw
 
         End Try
 
@@ -1092,8 +1093,7 @@ Public Class GARSAVIKPlaceAlongWire
 
 
         ' Sets the height of the first unsuppressed extrude child with a height above zero, then
-        ' stops. Other children keep their size. If no child matches, nothing changes. Exceptions
-        ' are swallowed.
+        ' stops. Other children keep their size. If no child matches, nothing changes.
         Try
             Dim cIZChildren As Object = cIZElem.GetChildren()
             Dim indexK As Integer
@@ -1112,7 +1112,7 @@ Public Class GARSAVIKPlaceAlongWire
                 End If
             Next
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
