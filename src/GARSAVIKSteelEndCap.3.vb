@@ -174,7 +174,7 @@ Partial Public Class IPROSteelEndCap
                         objNewPath = objTriPath.Components(EyeShapeComponentTypes.triPath).Add
                         objNewPath.SetStartPoint(-dPx3 / 2 - m_dblOffset, dblB - m_dblOffset)
                         objNewPath.AddLineTo(-dPx4 / 2 - m_dblOffset - dP4P3Dx, dPy4 + m_dblOffset + dP4P3Dy) 'Chamfer
-                        objNewPath.AddLineTo(-dPx4 / 2 - m_dblOffset - dP5P4Dx, dPy4 + m_dblOffset + dP5P4Dy)
+                        objNewPath.AddLineTo(-dPx4 / 2 - m_dblOffset - dP5P4Dx, dPy4 + m_dblOffset - dP5P4Dy)
                         objNewPath.AddLineTo(-dblA / 2 + m_dblOffset, dPy5 + m_dblOffset) 'Chamfer
                         objNewPath.AddLineTo(-dPx3 / 2 - m_dblOffset, dblB - m_dblOffset)
                     End If
@@ -217,7 +217,7 @@ Partial Public Class IPROSteelEndCap
                         objNewPath = objTriPath.Components(EyeShapeComponentTypes.triPath).Add
                         objNewPath.SetStartPoint(-dPx3 / 2 - m_dblOffset, dblB - m_dblOffset)
                         objNewPath.AddLineTo(-dPx4 / 2 - m_dblOffset - dP4P3Dx, dPy4 + m_dblOffset + dP4P3Dy) 'Chamfer
-                        objNewPath.AddLineTo(-dPx4 / 2 - m_dblOffset - dP5P4Dx, dPy4 + m_dblOffset + dP5P4Dy)
+                        objNewPath.AddLineTo(-dPx4 / 2 - m_dblOffset - dP5P4Dx, dPy4 + m_dblOffset - dP5P4Dy)
                         objNewPath.AddLineTo(-dblA / 2 + m_dblOffset, dPy5 + m_dblOffset) 'Chamfer
                         objNewPath.AddLineTo(-dblA / 2 + m_dblOffset, dblB - m_dblOffset)
                         objNewPath.AddLineTo(-dPx3 / 2 - m_dblOffset, dblB - m_dblOffset)
