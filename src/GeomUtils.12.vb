@@ -116,7 +116,7 @@ Partial Module GeomUtils
                     'Add Fillet at pathID=10 with the internal radius
                     Path2.AddFilletAt(10, dRadiusInt)
                 End If
-            Else
+            ElseIf dRadiusInt > 0 Then
                 'Add Fillet at pathID=6 with the internal radius
                 Path2.AddFilletAt(6, dRadiusInt)
                 'Add Fillet at pathID=8 with the internal radius
