@@ -117,7 +117,6 @@ Partial Module GeomUtils
 
         'Aggiungo un Path
         objPath = objProfile.Components(IronCADCOMInterop.EyeShapeComponentTypes.triPath).Add
-        objPath = objProfile.Components(IronCADCOMInterop.EyeShapeComponentTypes.triPath).Add
         objPath.SetStartPoint(0, dblA)
         objPath.AddLineTo(dblB, dblA)
         objPath.AddLineTo(dblB, 0)
