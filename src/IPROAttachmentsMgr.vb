@@ -158,6 +158,8 @@ Public Class IPROAttachmentsMgr
         ' An empty array returns 0 without touching any field.
         If (objTShapes.Length > 0 = True) Then
 
+            m_iSuccessCount = 0
+
             ' Application and page come from the first shape, so all shapes are expected to share
             ' that page.
             m_objICApp = objTShapes(0).instanceshape.application
@@ -327,8 +329,8 @@ Public Class IPROAttachmentsMgr
             Try
                 If (Not (objtTS.instanceshape.SystemID = 0)) Then
                     getParentLevel += 1
-                    objtTS = objtTS.parent
                 End If
+                objtTS = objtTS.parent
             Catch ex As Exception
                 Exit Do
             End Try
@@ -342,8 +344,8 @@ Public Class IPROAttachmentsMgr
             Try
                 If (Not (objtTS.instanceshape.SystemID = 0)) Then
                     iLevTSfin += 1
-                    objtTS = objtTS.parent
                 End If
+                objtTS = objtTS.parent
             Catch ex As Exception
                 Exit Do
             End Try
@@ -420,6 +422,8 @@ Public Class IPROAttachmentsMgr
                     Array.Resize(aSystemPath, aSystemPath.Length + 1)
                     aSystemPath(aSystemPath.Length - 1) = objtTS.instanceshape.systemname
                     objtTS = objtTS.parent
+                Else
+                    Exit Do
                 End If
             Catch ex As Exception
                 Exit Do
@@ -506,6 +510,10 @@ Public Class IPROAttachmentsMgr
 
         cPEnd.TransformBy(cMtxFin)
 
+        cPltEnd(0) = cPtInt.X
+        cPltEnd(1) = cPtInt.Y
+        cPltEnd(2) = cPtInt.Z
+        cPtInt = cIZMath.CreateMathPoint(cPltEnd)
         cPtInt.TransformBy(cMtxFin)
 
         If (iDir = 0) Then
@@ -520,7 +528,7 @@ Public Class IPROAttachmentsMgr
 
 
         'verifica che il vettore funzioni da rayTest
-        Dim dbl As Double = (cPltEnd(0) ^ 2 + cPltEnd(1) ^ 2 + (cPltEnd(2) ^ 2) ^ 0.5)
+        Dim dbl As Double = (cPltEnd(0) ^ 2 + cPltEnd(1) ^ 2 + cPltEnd(2) ^ 2) ^ 0.5
         ' The direction is scaled only when its length is not near zero. A zero vector is passed
         ' on unscaled.
         If (dbl > 0.00001) Then
@@ -561,7 +569,7 @@ Public Class IPROAttachmentsMgr
                     Debug.Print(cRayResult.HitElement.Name)
                     If Not cIZElmMain.Id = cRayResult.HitElement.Id Then
                         Dim cPt As ICApiIronCAD.IZMathPoint = GetGlobalCoordinates(cRayResult)
-                        Dim dbf As Double = ((cPt.X - cPtInt.X) ^ 2 + (cPt.Y - cPtInt.Y) ^ 2 + ((cPt.Z - cPtInt.Z) ^ 2) ^ 0.5)
+                        Dim dbf As Double = ((cPt.X - cPtInt.X) ^ 2 + (cPt.Y - cPtInt.Y) ^ 2 + (cPt.Z - cPtInt.Z) ^ 2) ^ 0.5
 
                         If (dbf > 0.00001) Then
                             cPltEnd(0) = (cPtInt.X - cPt.X) * (1 / dbl)
