@@ -111,11 +111,11 @@ Public Class IPROCut
             dCoord(1) = cUnitUtil.ConvertUnits(m_objPage, cPntSel.Y, ICAOCommon.UnitUtils.ICUnit.icuSmallDistance, ICAOCommon.UnitUtils.ICUnit.icuLargeDistance)
             dCoord(2) = cUnitUtil.ConvertUnits(m_objPage, cPntSel.Z, ICAOCommon.UnitUtils.ICUnit.icuSmallDistance, ICAOCommon.UnitUtils.ICUnit.icuLargeDistance)
             Dim ptSearchIni As IC_ICApiIC.IZMathPoint = mathUtil.CreateMathPoint(dCoord)
-            ' Both searches start from ptSearchIni, which GetElementsConnected transforms in
-            ' place, so the second call gets the point as the first call left it. With iDir 0
+            ' Each search gets its own point built from dCoord, because GetElementsConnected
+            ' transforms the point in place. With iDir 0
             ' the ray points away from the profile start; with 1 it points away from the end.
             cElmsIniConnect = GetElementsConnected(m_cIZSelSteelElm, ptSearchIni, dWdt2, dDbl, 0)
-            cElmsEndConnect = GetElementsConnected(m_cIZSelSteelElm, ptSearchIni, dWdt2, dDbl, 1) 'Save them on Collection
+            cElmsEndConnect = GetElementsConnected(m_cIZSelSteelElm, mathUtil.CreateMathPoint(dCoord), dWdt2, dDbl, 1) 'Save them on Collection
             '*******
             '*******
             'Cut and create the new Part
@@ -297,6 +297,8 @@ Public Class IPROCut
                     ReDim Preserve strSystemPathName(strSystemPathName.Length)
                     strSystemPathName(strSystemPathName.Length - 1) = objParentTShape.instanceshape.systemname
                     objParentTShape = objParentTShape.parent
+                Else
+                    Exit Do
                 End If
             Catch ex As Exception
                 Exit Do
