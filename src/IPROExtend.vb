@@ -422,6 +422,7 @@ Public Class IPROExtend
                     Dim iFinalOffset As Integer = CInt(uUtils.ConvertUnits(m_objPage, 2, UnitUtils.ICUnit.icCentimeters, UnitUtils.ICUnit.icMillimeters))
                     AdjustSteelLength(objSteelToCut, iEndToTrim, m_cStartSteel1, m_cEndSteel1, ptIntersect, iFinalOffset)
                     Dim objCuttingIshapeIPRO As Object = GetIShapeSteel(objRefWindSteel)
+                    Call New IPROSteels(objSteelToCut).RemoveEndCut(iEndToTrim)
                     AddFinalCutToWindSteel(objSteelToCut, objCuttingIshapeIPRO, iEndToTrim)
                 End If
 
@@ -1397,9 +1398,6 @@ Public Class IPROExtend
                                     dVerifyAngle = dVerifyAngle + 180.0
                                     If IsSteelAngular(m_objPartSteel1) Then dCutSize = 0
                                 End If
-                                If vecYDirSteel.GetColinearStatus(vecDirFaceInSteel) = ICVector4d.ICColinearStatus.icCVSSame Then
-                                    dVerifyAngle = dVerifyAngle + 180.0
-                                End If
                             Else
                                 If vecYDirSteel.GetColinearStatus(vecDirFaceInSteel) = ICVector4d.ICColinearStatus.icCVSSame Then
                                     dVerifyAngle = dVerifyAngle + 180.0
@@ -1559,7 +1557,7 @@ Public Class IPROExtend
 
     ''' <summary>
     ''' Each group is reset under its own Try. A member that was never highlighted keeps its colour,
-    ''' because its empty saved entry reads as 0.
+    ''' because its saved entry is empty.
     ''' </summary>
     Public Sub ResetColorSteels()
 
@@ -1588,7 +1586,8 @@ Public Class IPROExtend
     ''' <summary>
     ''' Inserts the reference member's shape into objSteelToCut's history as a subtract cutter,
     ''' placed where the reference sits in the scene. It is tagged "EndCut" with number entry 2 set
-    ''' to iType. RemoveEndCut looks for "EndTaperCut", so it does not remove these cuts.
+    ''' to iType. RemoveEndCut looks for "EndTaperCut", so it does not remove these cuts; the
+    ''' caller removes the previous one through IPROSteels, whose end-cut slot they share.
     ''' </summary>
     Private Sub AddFinalCutToWindSteel(ByVal objSteelToCut As Object, ByVal objCuttingIShape As Object, ByVal iType As Object)
 
@@ -2182,8 +2181,8 @@ Public Class IPROExtend
     End Sub
 
     ''' <summary>
-    ''' Restores the colour saved by SetPartColor and empties the entry. Only positive values are
-    ''' written back; an empty or non-numeric entry reads as 0 and leaves the colour as it is.
+    ''' Restores the colour saved by SetPartColor and empties the entry. Any saved numeric value,
+    ''' 0 included, is written back; an empty or non-numeric entry leaves the colour as it is.
     ''' </summary>
     Private Sub ResetPartColor(ByVal objPart As Object)
         '******************************************
@@ -2191,9 +2190,10 @@ Public Class IPROExtend
         Dim icSurface As Object = icfinish.SurfaceFinish
         '******************************************
         Dim objVar As Object = objPart.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).item(1)
-        Dim iColor As Integer = Val(objVar.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 5).Value)
+        Dim sColor As String = CStr(objVar.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 5).Value)
+        Dim iColor As Integer = Val(sColor)
         objVar.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 5).Value = ""
-        If iColor > 0 Then
+        If IsNumeric(sColor) Then
             icSurface.SurfaceColor = iColor
         End If
         objPart.update()

@@ -287,12 +287,13 @@ Partial Public Class IPRONewTrimExtend
             objPartSteelFinishSurf = objPartSteelFinish.SurfaceFinish
             Dim objPartSteelVar As Object
             objPartSteelVar = objPart.Components(IronCAD.EyeShapeComponentTypes.triVariable).Item(1)
-            ' If slot 5 holds no number, Val gives 0 and colours are left unchanged, so a colour
-            ' of 0 can never be restored. The slot is cleared, so a second reset does nothing.
-            Dim OldColor As Integer = Val(objPartSteelVar.Variable(IronCAD.EyeVariableComponentVariables.triName, 5).Value)
+            ' If slot 5 holds no number, colours are left unchanged; any saved number, 0 (black)
+            ' included, is restored. The slot is cleared, so a second reset does nothing.
+            Dim strOldColor As String = CStr(objPartSteelVar.Variable(IronCAD.EyeVariableComponentVariables.triName, 5).Value)
+            Dim OldColor As Integer = Val(strOldColor)
             objPartSteelVar.Variable(IronCAD.EyeVariableComponentVariables.triName, 5).Value = ""
 
-            If OldColor > 0 Then
+            If IsNumeric(strOldColor) Then
                 objPartSteelFinishSurf.SurfaceColor = OldColor
             End If
 
@@ -310,7 +311,7 @@ Partial Public Class IPRONewTrimExtend
                     objPartSteelFinish = objLinkPart.Components(IronCAD.EyeShapeComponentTypes.triShapeFinish).item(1)
                     objPartSteelFinishSurf = objPartSteelFinish.SurfaceFinish
 
-                    If OldColor > 0 Then
+                    If IsNumeric(strOldColor) Then
                         objPartSteelFinishSurf.SurfaceColor = OldColor
                     End If
                     objLinkPart.update

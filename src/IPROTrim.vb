@@ -675,6 +675,7 @@ Public Class IPROTrim
                             Dim objWindSteel As Object
 
                             objWindSteel = GetIShapeSteel(m_objPartSteelRef1)
+                            Call New IPROSteels(objSteelToTrim).RemoveEndCut(iType1)
                             AddFinalCutToWindSteel(objSteelToTrim, objWindSteel, iType1)
 
                         End If
@@ -723,6 +724,7 @@ Public Class IPROTrim
                             Dim objWindSteel As Object
 
                             objWindSteel = GetIShapeSteel(m_objPartSteelRef2)
+                            Call New IPROSteels(objSteelToTrim).RemoveEndCut(iType1)
                             AddFinalCutToWindSteel(objSteelToTrim, objWindSteel, iType1)
 
                         End If
@@ -1965,8 +1967,8 @@ Public Class IPROTrim
     End Sub
     ''' <summary>
     ''' Restores the colour saved by SetPartColor, clears the slot, and applies the colour to every
-    ''' linked shape too. A saved 0 or an empty slot leaves the colour unchanged, so black is never
-    ''' restored. All errors are ignored.
+    ''' linked shape too. An empty or non-numeric slot leaves the colour unchanged; any saved
+    ''' number, 0 (black) included, is restored. All errors are ignored.
     ''' </summary>
     Private Sub ResetPartColor(ByVal objPart As Object)
         Try
@@ -1978,12 +1980,13 @@ Public Class IPROTrim
             surfaceFinishEx = objSurfaceFinish.SurfaceFinish
             Dim objVariable As Object
             objVariable = objPart.Components(IronCADCOMInterop.EyeShapeComponentTypes.triVariable).Item(1)
+            Dim strColor As String = CStr(objVariable.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 5).Value)
             Dim iColor As Integer
-            iColor = CInt(Val(objVariable.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 5).Value))
+            iColor = CInt(Val(strColor))
 
             objVariable.Variable(IronCADCOMInterop.EyeVariableComponentVariables.triName, 5).Value = ""
 
-            If iColor > 0 Then
+            If IsNumeric(strColor) Then
                 'Imposto il colore di selezione
                 surfaceFinishEx.SurfaceColor = iColor
             End If
@@ -1997,7 +2000,7 @@ Public Class IPROTrim
                     obj = objExtrude.Item(i)
                     objSurfaceFinish = obj.Components(IronCADCOMInterop.EyeShapeComponentTypes.triShapeFinish).item(1)
                     surfaceFinishEx = objSurfaceFinish.SurfaceFinish
-                    If iColor > 0 Then
+                    If IsNumeric(strColor) Then
                         'Imposto il colore di selezione
                         surfaceFinishEx.SurfaceColor = iColor
                     End If
