@@ -61,6 +61,9 @@ Partial Public Class IPRONewTrimExtend
 
         ' Only the first selected element is examined for faces. If it returns a face array, even
         ' an empty or non-planar one, the steel branch is skipped and the result stays 0.
+        If ZChildsElements Is Nothing OrElse ZChildsElements.Length = 0 Then
+            Return ans
+        End If
         Dim a As Array = ss1.GetSelectedFaces(ZChildsElements(0))
 
         If Not a Is Nothing Then
