@@ -45,7 +45,7 @@ Partial Public Class IPRONewTrimExtend
             Else
 
 
-                Dim dlgQuickTrimSetting As New dlgQuickTrimSetting
+                Using dlgQuickTrimSetting As New dlgQuickTrimSetting
                 ' The CAD window handle is wrapped so the dialog is owned by that window and
                 ' stays over it.
                 Dim lngHwnd As Integer = m_objPage.application.hwnd
@@ -62,6 +62,7 @@ Partial Public Class IPRONewTrimExtend
                         End If
                     Next
                 End If
+                End Using
             End If
         End If
     End Sub
@@ -72,7 +73,7 @@ Partial Public Class IPRONewTrimExtend
             If bRightButton = False Then
                 QuickTrimSteel(objTShapeSteel)
             Else
-                Dim dlgQuickTrimSetting As New dlgQuickTrimSetting
+                Using dlgQuickTrimSetting As New dlgQuickTrimSetting
                 Dim lngHwnd As Integer = m_objPage.application.hwnd
                 Dim hParentWindow As New Win32HWNDWrapper(CType(lngHwnd, IntPtr))
 
@@ -80,6 +81,7 @@ Partial Public Class IPRONewTrimExtend
                 If dlgQuickTrimSetting.ShowDialog(hParentWindow) = Windows.Forms.DialogResult.OK Then
                     QuickTrimSteel(objTShapeSteel)
                 End If
+                End Using
             End If
         End If
 
