@@ -212,7 +212,7 @@ Public Class IPROPlaceAlongProfile
             SetSteelsExtension(cListElm)
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -410,6 +410,7 @@ Public Class IPROPlaceAlongProfile
                 End If
             Next
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
