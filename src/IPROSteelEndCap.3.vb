@@ -397,9 +397,8 @@ Partial Public Class IPROSteelEndCap
                 Dim cV As Object = Nothing
                 pPropMgr.GetAt(J, strTitle, cV)
                 m_tDCustoms(J).strTitle = strTitle
-                ' If GetAt leaves cV as Nothing, ToString throws, the Catch swallows it and the
-                ' function returns False with m_tDCustoms only partly filled.
-                m_tDCustoms(J).strValue = cV.ToString
+                ' If GetAt leaves cV as Nothing, the value is stored as an empty string.
+                m_tDCustoms(J).strValue = If(cV Is Nothing, "", cV.ToString)
             Next
             Return True
         Catch ex As Exception

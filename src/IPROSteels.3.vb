@@ -182,7 +182,7 @@ Partial Public Class IPROSteels
 
                 cIPropMgr.GetAt(i, strTitle, objValue)
                 m_tDCustoms(i).strTitle = strTitle
-                m_tDCustoms(i).strValue = objValue.ToString
+                m_tDCustoms(i).strValue = If(objValue Is Nothing, "", objValue.ToString)
 
             Next i
 
