@@ -221,6 +221,9 @@ Partial Public Class IPROSteelEndCap
             objPath.Components(triPath).Remove(objPath.Components(triPath).Item(1))
         Next
 
+        'Tolgo eventuali chiampher precedenti
+        ClearBevels(objShap)
+
         If m_iPlacement = 0 Then
             'PLACEMENT ONTOP
             objTriSubPath = objPath.Components(triPath).Add()
