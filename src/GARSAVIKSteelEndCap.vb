@@ -61,7 +61,7 @@ Partial Public Class IPROSteelEndCap
                 ' the part number.
                 If strDBPartNumber.Contains("@") Then
                     Dim strTemp(-1) As String
-                    strTemp = strDBPartNumber.Split(New Char() {"@"c}, StringSplitOptions.RemoveEmptyEntries)
+                    strTemp = strDBPartNumber.Split(New Char() {"@"c}, StringSplitOptions.None)
                     strDBPartNumber = strTemp(0).Trim
                     bNomeNascosto = True
                     strNoDlgName = strTemp(1).Trim

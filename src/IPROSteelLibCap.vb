@@ -551,6 +551,8 @@ Public Class IPROSteelLibCap
             ' BOM values could be read.
             If Me.GetData() Then
                 GetSteelElement()
+                ' The material tokens and the "Material" property are the steel's, as on the drop.
+                If m_objSteelTShape IsNot Nothing Then Me.GetSteelData(m_objSteelTShape.instanceshape)
                 If Me.GetBOMInformation() Then
                     Dim hWnd As Integer = m_objSteelCapShape.application.hwnd
                     Dim oWin32Frame As New Win32HWNDWrapper(hWnd)
@@ -912,7 +914,7 @@ Public Class IPROSteelLibCap
                 If strPN.Contains("@") Then
                     Dim separatingChars() As Char = {"@"c}
 
-                    Dim words As String() = strPN.Split(separatingChars, StringSplitOptions.RemoveEmptyEntries)
+                    Dim words As String() = strPN.Split(separatingChars, StringSplitOptions.None)
 
                     strPN = words(0).Trim
                     bFoundNAME = True
@@ -1185,6 +1187,7 @@ Public Class IPROSteelLibCap
 
     Private Function InsertCapLibElement() As Boolean
         Dim cIZBaseAppSetups As IRO.IZBaseAppSetups = m_cIZBaseApp
+        Dim bPrevSilent As Boolean = cIZBaseAppSetups.SilentMode
         cIZBaseAppSetups.SilentMode = True
 
         Dim cLibFolder As String = Utils.GetSteelCapLibFolder()
@@ -1206,8 +1209,11 @@ Public Class IPROSteelLibCap
                 Return True
             Catch ex As Exception
                 Return False
+            Finally
+                cIZBaseAppSetups.SilentMode = bPrevSilent
             End Try
         End If
+        cIZBaseAppSetups.SilentMode = bPrevSilent
     End Function
 
     Private Sub SetCapPosition()
@@ -1349,7 +1355,7 @@ Public Class IPROSteelLibCap
                 cIZCustomPropMgr.GetAt(ii, strTitle, oValue)
 
                 m_tDCustoms(ii).strTitle = strTitle
-                m_tDCustoms(ii).strValue = oValue.ToString
+                m_tDCustoms(ii).strValue = If(oValue Is Nothing, "", oValue.ToString)
             Next
 
             Return True

@@ -548,6 +548,8 @@ Imports IronCADCOMInterop
         ' other shapes does nothing.
         If Not GetData() Then Exit Sub
         GetSteelElement()
+        ' The material tokens and the "Material" property are the steel's, as on the drop.
+        If m_objSteelTShape IsNot Nothing Then GetSteelData(m_objSteelTShape.instanceshape)
         If Not GetBOMInformation() Then Exit Sub
         ' instantiate and show the dialog
         Dim hwnd As Integer = m_objSteelLibShape.application.hwnd
@@ -894,7 +896,7 @@ Imports IronCADCOMInterop
                 If strPartNumber.Contains("@") Then
                     Dim arrayDescr As String()
                     Dim sep As Char() = {"@"c}
-                    arrayDescr = strPartNumber.Split(sep, StringSplitOptions.RemoveEmptyEntries)
+                    arrayDescr = strPartNumber.Split(sep, StringSplitOptions.None)
                     strPartNumber = arrayDescr(0).Trim
                     bUseNamePart = True
                     strNamePart = arrayDescr(1).Trim
@@ -1145,6 +1147,7 @@ Imports IronCADCOMInterop
     Private Function InsertLibElement() As Boolean
         Dim izExtTools As IZBaseAppSetups
         izExtTools = m_cIZBaseApp
+        Dim bPrevSilent As Boolean = izExtTools.SilentMode
         izExtTools.SilentMode = True
         Dim strSteelRibFolder As String = GetSteelRibLibFolder()
         ' The library model name is used as a file name with the .ics extension in the rib library
@@ -1163,8 +1166,11 @@ Imports IronCADCOMInterop
                 Return True
             Catch ex As Exception
                 Exit Function
+            Finally
+                izExtTools.SilentMode = bPrevSilent
             End Try
         End If
+        izExtTools.SilentMode = bPrevSilent
     End Function
 
     Private Sub SetLibPosition()
@@ -1300,7 +1306,7 @@ Imports IronCADCOMInterop
                     Dim oValue As Object = Nothing
                     oCustomPropMgr.GetAt(i, sTitle, oValue)
                     m_tDCustoms(i).strTitle = sTitle
-                    m_tDCustoms(i).strValue = oValue.ToString
+                    m_tDCustoms(i).strValue = If(oValue Is Nothing, "", oValue.ToString)
                 Next
             End With
             Return True

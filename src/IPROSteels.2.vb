@@ -214,13 +214,12 @@ Partial Public Class IPROSteels
                 'check if custom part name is defined
                 Dim bContainsCustomPartName As Boolean = False
                 ' A '@' splits the template into part number (left) and custom part name (right).
-                ' Both sides must be non-empty, because RemoveEmptyEntries drops an empty side and
-                ' index 1 would then be out of range. Text after a second '@' is ignored.
+                ' Either side may be empty. Text after a second '@' is ignored.
                 If strPartNumber.Contains("@") Then
                     'parse string
                     Dim separator(0) As Char
                     separator(0) = "@"
-                    Dim partNumberCustom As String() = strPartNumber.Split(separator, StringSplitOptions.RemoveEmptyEntries)
+                    Dim partNumberCustom As String() = strPartNumber.Split(separator, StringSplitOptions.None)
                     strPartNumber = partNumberCustom(0).Trim
                     bContainsCustomPartName = True
 
