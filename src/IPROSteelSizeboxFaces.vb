@@ -182,6 +182,7 @@ Public Class IPROSteelSizeboxFaces
       ConvertPointLength(cPt1)
       m_cSteelFaces(3).BoundPoint1.SetPosition(cPt.X, cPt.Y, cPt.Z)
       m_cSteelFaces(3).BoundPoint2.SetPosition(cPt1.X, cPt1.Y, cPt1.Z)
+      Return True
     End If
   End Function
   ''' <summary>
