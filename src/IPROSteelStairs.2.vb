@@ -490,6 +490,7 @@ Partial Public Class IPROSteelStairs
             ' m_objPage is an Object, so this call is late-bound. It sits outside any Try, so an
             ' error here reaches the caller.
             m_objPage.update()
+            bReturn = True
         End If
         Return bReturn
     End Function
