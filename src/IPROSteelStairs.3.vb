@@ -149,15 +149,14 @@ Partial Public Class IPROSteelStairs
 
         If m_bNumStepSetByUser = False Then 'se non voglio specificare il numero precisio dei gradini
             ' Without a user count, the climb is stretched so whole steps fill the height exactly.
-            ' For 2800 usable with a 180 climb, Int gives 15, the Mod leaves 100, and the climb
-            ' becomes 180 + 100/15 ≈ 186.67, so 15 × 186.67 = 2800.
+            ' For 2800 usable with a 180 climb, Int gives 15, and the climb becomes 2800/15 ≈
+            ' 186.67, so 15 × 186.67 = 2800.
             iCalcoSteps = CInt(Int(dblCalcoHeight / m_dblClimbing)) ' Int tronca al numero interopre più piccolo
-            ' A height below one climb still gets two slots, and the remainder spread over them is
-            ' the whole height: 100 high with a 180 climb gives a climb of 230.
+            ' A height below one climb still gets two slots, which split the whole height: 100
+            ' high with a 180 climb gives a climb of 50.
             If iCalcoSteps = 0 Then iCalcoSteps = 2
-            Dim dblStep As Double = dblCalcoHeight Mod m_dblClimbing
             'ritocco del climbing
-            dblCalcoClimb = dblCalcoClimb + (dblStep / iCalcoSteps)
+            dblCalcoClimb = dblCalcoHeight / iCalcoSteps
 
             ' Without a landing the top slot is the arrival level, so no step is placed there.
             If m_bPlaceLanding = False Then
@@ -212,9 +211,11 @@ Partial Public Class IPROSteelStairs
 
         If m_cIZSteps Is Nothing Then
             ' ReDim Preserve on an array that is still Nothing creates it with iCalcoSteps slots;
-            ' slot 0 receives the template.
-            ReDim Preserve m_cIZSteps(iCalcoSteps - 1)
-            m_cIZSteps(0) = m_cIZStepElement
+            ' slot 0 receives the template. With no slots the array stays Nothing.
+            If iCalcoSteps > 0 Then
+                ReDim Preserve m_cIZSteps(iCalcoSteps - 1)
+                m_cIZSteps(0) = m_cIZStepElement
+            End If
         Else
             ' Growing keeps the steps already placed. The new slots are Nothing and are filled by
             ' the copy loop.
@@ -233,6 +234,8 @@ Partial Public Class IPROSteelStairs
                     End If
                     m_cIZSteps(iii) = Nothing
                 Next
+                ' With no steps left the template in slot 0 went too, so the next run creates it anew.
+                If iCalcoSteps = 0 Then m_cIZStepElement = Nothing
             End If
 
             If bExistLastStepModel = True Then
