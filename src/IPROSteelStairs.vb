@@ -695,13 +695,13 @@ Partial Public Class IPROSteelStairs
         GetAttributes()
 
         If m_cIZSteps Is Nothing = False Then
-            ' An unset step number (zero) becomes the step count minus one. For example, 11 tagged
-            ' steps give 10.
+            ' An unset step number (zero) becomes the step count minus one, and at least 1. For
+            ' example, 11 tagged steps give 10.
             If m_cIZSteps.Length > 0 Then
                 ' se gli step hanno dimensioni => nessun attributo valorizzato
                 ' se gli step sono meno del lato => attributo presente
                 ' se gli step sono in numero coerente => attributo presente
-                If (m_iStepNumber = Nothing) Then m_iStepNumber = m_cIZSteps.Length - 1
+                If (m_iStepNumber = Nothing) Then m_iStepNumber = Max(1, m_cIZSteps.Length - 1)
                 ' The climb is derived only when it is not positive. For example, a height of 1700
                 ' over 10 steps gives 170.
                 If (m_dblClimbing <= 0) Then m_dblClimbing = m_dblStairsHeight / m_iStepNumber 'additional protection
