@@ -105,9 +105,9 @@ Partial Public Class IPROSteels
         objPath = objProfile.Profile
 
         ' A zero clearance means the default of 0.002, converted with ConvertFromUnitToUnit from
-        ' unit 1 to unit 7.
+        ' unit 1 to iUnit.
         If m_dblCutToll = 0 Then
-            dblCutToll = ConvertFromUnitToUnit(m_objShapePart.page, 0.002, 1, 7)
+            dblCutToll = ConvertFromUnitToUnit(m_objShapePart.page, 0.002, 1, iUnit)
         Else
             dblCutToll = m_dblCutToll
         End If
@@ -248,22 +248,22 @@ Partial Public Class IPROSteels
                 Case SteelTypes.PROF_TYPE_L
                     ' Val returns 0 for text it cannot parse, so a bad catalogue field gives a
                     ' zero dimension.
-                    GeomUtils.CreateCuttingL(objIShape, Val(CStr(vVett(1))), Val(CStr(vVett(3))))
+                    GeomUtils.CreateCuttingL(objIShape, Val(CStr(vVettConv(1))), Val(CStr(vVettConv(3))))
 
                 Case SteelTypes.PROF_TYPE_T
 
                 Case SteelTypes.PROF_TYPE_TARR
 
                 Case SteelTypes.PROF_TYPE_TUBO
-                    GeomUtils.CreateCuttingTubo(objIShape, Val(CStr(vVett(1))))
+                    GeomUtils.CreateCuttingTubo(objIShape, Val(CStr(vVettConv(1))))
 
                 Case SteelTypes.PROF_TYPE_CAVRETT
-                    GeomUtils.CreateCuttingRettCavo(objIShape, Val(CStr(vVett(1))), Val(CStr(vVett(4))))
+                    GeomUtils.CreateCuttingRettCavo(objIShape, Val(CStr(vVettConv(1))), Val(CStr(vVettConv(4))))
 
                 Case SteelTypes.PROF_TYPE_CAVQUADRO
                     ' A square hollow section has equal sides, so the same field is passed for
                     ' both.
-                    GeomUtils.CreateCuttingRettCavo(objIShape, Val(CStr(vVett(1))), Val(CStr(vVett(1))))
+                    GeomUtils.CreateCuttingRettCavo(objIShape, Val(CStr(vVettConv(1))), Val(CStr(vVettConv(1))))
 
                 Case SteelTypes.PROF_TYPE_PIATTO
 
