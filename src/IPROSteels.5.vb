@@ -379,9 +379,12 @@ Partial Public Class IPROSteels
         ' rimuovo End eventualmente inserito
         Call RemoveEndCut(iCutType)
 
+        ' Without catalog values no cut shape is built.
+        If strValues Is Nothing Then Exit Sub
+
         Dim dblCutDistance As Double = 0
         ' Index 8 is optional and defaults to 0. Indexes 1 and 3 to 7 are read without a
-        ' length check, so strValues must be non-Nothing with at least 8 entries.
+        ' length check, so a non-Nothing strValues must hold at least 8 entries.
         If strValues.Length > 8 Then
             dblCutDistance = Val(strValues(8))
         End If
