@@ -91,8 +91,8 @@ Partial Public Class IPROSteels
         objCurve = objSketch.Profile
 
         dblCutToll = m_dblCutToll
-        ' A zero tolerance falls back to 0.002 inch, expressed in icMilleW.
-        If dblCutToll = 0 Then dblCutToll = Utils.ConvertFromUnitToUnit(m_objShapePart.page, 0.002, UnitUtils.ICUnit.icInch, UnitUtils.ICUnit.icMilleW)
+        ' A zero tolerance falls back to 0.002 inch, expressed in the caller's unit.
+        If dblCutToll = 0 Then dblCutToll = Utils.ConvertFromUnitToUnit(m_objShapePart.page, 0.002, UnitUtils.ICUnit.icInch, iUnit)
 
         dblTempW = Utils.ConvertToSceneUnit(m_objShapePart.page, dblCutToll, iUnit)
 

@@ -97,12 +97,12 @@ Partial Public Class IPROSteels
         objFeature = objShape.Components(IronCADCOMInterop.EyeShapeComponentTypes.triProfile).Item(1)
         objProf = objFeature.Profile
 
-        ' Zero tolerance means unset, so a default of 0.002 m (2 mm) is used; variable number 1
+        ' Zero tolerance means unset, so a default of 0.002 m, in iUnit, is used; variable number 1
         ' above still stores the unset zero.
         dblCutToll = m_dblCutToll
 
         If dblCutToll = 0 Then
-            dblCutToll = Utils.ConvertFromUnitToUnit(m_objShapePart.page, 0.002, ICUnit.Metre, ICUnit.Millimetre)
+            dblCutToll = Utils.ConvertFromUnitToUnit(m_objShapePart.page, 0.002, ICUnit.Metre, iUnit)
         End If
 
         ' The same offset dblBo grows every outer edge of the outline, so the cut reaches past the

@@ -77,10 +77,10 @@ Partial Public Class IPROSteels
 
         'controlla la tolleranza di taglio.
         dblTemp = m_dblCutToll
-        ' A zero tolerance falls back to 0.002 cm expressed in millimetres, so the notch always
+        ' A zero tolerance falls back to 0.002 cm expressed in iUnit, so the notch always
         ' clears the profile by a small amount.
         If dblTemp = 0 Then
-            dblTemp = Utils.ConvertFromUnitToUnit(m_objShapePart.page, 0.002, ICUnit.icCM, ICUnit.icMM)
+            dblTemp = Utils.ConvertFromUnitToUnit(m_objShapePart.page, 0.002, ICUnit.icCM, iUnit)
         End If
 
         ' The tolerance is taken as being in iUnit and converted to scene units, so it matches the
