@@ -130,7 +130,7 @@ Partial Public Class IPROSteels
             ' Example: 100-6+2 = 96.
             dbZn = dblB - dblA + dbTmp
             p1x = dblE - dblB / 2 * 0.08
-            p1y = p1x + (dblB - dblA) * 0.07
+            p1y = p1x + (dblB - dblA) * 0.08
         End If
 		If (m_iSteelType = Profilati.IPROSteels.SteelTypes.PROF_TYPE_IPN) Then
             ' p1y exceeds p1x by a fraction of the overhang, so the inner flange edge runs
