@@ -506,8 +506,11 @@ Partial Public Class IPROSteels
             ' The update event is disabled around Update so the rebuild does not fire this class's
             ' update handling again.
             DisableUpdateEvent(objShape)
-            objShape.Update()
-            EnableUpdateEvent(objShape)
+            Try
+                objShape.Update()
+            Finally
+                EnableUpdateEvent(objShape)
+            End Try
         Catch ex As Exception
         End Try
     End Sub
