@@ -100,8 +100,7 @@ Partial Module ParamUtils
     End Sub
 
     ''' <summary>
-    ''' Same scheme as CreateParamT1, but it writes the H1 type code. It checks against the same
-    ''' literal 17.
+    ''' Same scheme as CreateParamT1, but it writes and checks against the H1 type code.
     ''' </summary>
     Public Sub CreateParamH1(ByVal objPart As Object, _
                              ByVal dblB As Double, _
@@ -123,7 +122,7 @@ Partial Module ParamUtils
             Else
                 objParam = objParamSet.GetParameterAt(1)
                 iType = objParamSet.ParameterValue(objParam)
-                If iType <> 17 Then
+                If iType <> IPROSteels.SteelTypes.PROF_TYPE_H1 Then
                     RemoveParams(objPart)
                     bNewParam = True
                 End If
@@ -180,7 +179,7 @@ Partial Module ParamUtils
             Else
                 objParam = objParamSet.GetParameterAt(1)
                 iType = objParamSet.ParameterValue(objParam)
-                If iType <> 17 Then
+                If iType <> IPROSteels.SteelTypes.PROF_TYPE_I Then
                     RemoveParams(objPart)
                     bNewParam = True
                 End If
@@ -244,7 +243,7 @@ Partial Module ParamUtils
             Else
                 objParam = objParamSet.GetParameterAt(1)
                 iType = objParamSet.ParameterValue(objParam)
-                If iType <> 17 Then
+                If iType <> IPROSteels.SteelTypes.PROF_TYPE_U1 Then
                     RemoveParams(objPart)
                     bNewParam = True
                 End If
