@@ -135,9 +135,9 @@ Partial Module ParamUtils
                 Dim objIndex As Object = objZParamMgr.GetParameterAt(1)
                 Dim eZType As Integer = _
                                 objZParamMgr.ParameterValue(objIndex)
-                ' As in CreateParamL1, any first value other than 17 triggers removal and full
+                ' Any first value other than the Z profile type triggers removal and full
                 ' recreation.
-                If eZType <> 17 Then
+                If eZType <> IPROSteels.SteelTypes.PROF_TYPE_Z1 Then
                     'devono essere eliminati i parametri sebbene il comando
                     ' Modifica parametri non permetta modifiche ai parametri stessi
                     'ma solo ai valori
