@@ -100,6 +100,8 @@ Module SetConnector
     Private Function MatchConnectorPairPosition(ByVal cDropConnMgr As IZConnectorMgr, ByVal cLandConnMgr As IZConnectorMgr, ByVal lDropConnId As Long, ByVal lLandConnId As Long) As Boolean
 
         ' For now, this function does not obey the general rules of "connectors", it is called only for slot (slabs holes) and "dobra blaha" wall (SLM)
+        Dim oMovedDropScl As IZSceneElement = Nothing
+        Dim oSavedPrntSpcDrop As IZMathMatrix = Nothing
         Try
             ' Basically,
             '     we transform (x,y,z) connector UNIT Vectors of both Droping and Landing connectors
@@ -142,6 +144,7 @@ Module SetConnector
             Dim oPrntSpcDrop As IZMathMatrix = Nothing
             oGLblSpcDrop = oDropScl.GetTransformToGlobal
             oPrntSpcDrop = oDropScl.GetTransformToParent
+            oSavedPrntSpcDrop = oPrntSpcDrop.Copy
             Dim oXForm As IZMathMatrix = Nothing
             oXForm = oGLblSpcDrop.Copy
             oXForm.Invert()
@@ -211,6 +214,7 @@ Module SetConnector
                 ' The drop must be updated after its parent transform changes and before it is
                 ' attached.
                 oDropScl.SetTransformToParent(oPrntSpcDrop)
+                oMovedDropScl = oDropScl
 
                 If oDropElem.Type = eZElementType.Z_ELEMENT_ASSEMBLY Then
                     Dim cIZAssemblyDrop As IZAssembly = oDropElem
@@ -335,6 +339,10 @@ Module SetConnector
             ' might have no connectors defined,
             ' means we don't look for anchor transform
             ' we simply apply a different placement reference
+            ' If the drop was already moved, put it back where it was.
+            If oMovedDropScl IsNot Nothing Then
+                oMovedDropScl.SetTransformToParent(oSavedPrntSpcDrop)
+            End If
         End Try
 
     End Function
