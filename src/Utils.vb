@@ -40,7 +40,7 @@ Module Utils
         Dim appKey As Microsoft.Win32.RegistryKey, strPrefsDir As String = ""
         appKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\\Prirevo\\IronPROXT\\")
         If Not appKey Is Nothing Then
-            strPrefsDir = appKey.GetValue("PrefsDir")
+            strPrefsDir = appKey.GetValue("PrefsDir", "")
             ' Only the literal token %APPDATA% is expanded, to the roaming application-data
             ' folder. Other environment tokens stay as written.
             If strPrefsDir.Contains("%APPDATA%") Then
