@@ -98,6 +98,10 @@ Public Class dlgSteelsCutAndTrim
                     Exit Sub
                 End If
             Catch ex As Exception
+                btnNext.Enabled = False
+                MessageBox.Show(My.Resources.SN_NOVALIDSELECTION_2, "IPROSteels", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                cIPROTrimSteel.ResetColorSteels()
+                Exit Sub
             End Try
             bSteelToCutAccepted = True
             ' The old preview bitmap is disposed before the next step's picture replaces it.
@@ -127,7 +131,7 @@ Public Class dlgSteelsCutAndTrim
                 ' entries.
                 For intI As Integer = 0 To sels.length - 1
                     Dim shape As Object = Utils.XformIZElementToTShape(cIPROTrimSteel.ICPage, sels(intI))
-                    If Utils.isAnIronPROSteel(shape.instanceshape) Then
+                    If shape IsNot Nothing AndAlso Utils.isAnIronPROSteel(shape.instanceshape) Then
                         If shape.instanceshape IsNot cIPROTrimSteel.SteelRef1 Then
                             ReDim Preserve vSteels(intIdx)
                             vSteels(intIdx) = shape.instanceshape
@@ -147,6 +151,9 @@ Public Class dlgSteelsCutAndTrim
                     Exit Sub
                 End If
             Catch ex As Exception
+                btnNext.Enabled = False
+                MessageBox.Show(My.Resources.SN_NOVALIDSELECTION_2, "IPROSteels", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
             End Try
             bTrimSteelsAccepted = True
             If PicturePreview.Image IsNot Nothing Then PicturePreview.Image.Dispose()
