@@ -83,11 +83,11 @@ Public Class dlgQuickTrimSetting
 
         ' Val only accepts a period as decimal separator, so "2,5" would read as 2 without the
         ' replace.
-        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")))
-        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")))
+        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
+        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
         ' Saves the typed value first; for inch drawings the next block overwrites it in
         ' millimetres, so the stored MinDistance is always in millimetres.
-        SaveSetting("IronPROXT-Steels", "Dialog", "MinDistance", Val(txtMinLen.Text.Replace(",", ".")))
+        SaveSetting("IronPROXT-Steels", "Dialog", "MinDistance", Val(txtMinLen.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
 
         Dim doc As ICApiIronCAD.IZSceneDoc = CType(m_cIZBaseApp.ActiveDoc, ICApiIronCAD.IZSceneDoc)
         Dim docProp As ICApiIronCAD.IZSceneDocProperty = CType(doc, ICApiIronCAD.IZSceneDocProperty)
