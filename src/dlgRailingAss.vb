@@ -104,9 +104,9 @@ Public Class dlgRailingAss
             Dim iHeight As Double = Val(GetSetting("IronPROXT-Railings", "Dialog", "Height", 800))
             If iHeight = 0 Then
                 If (m_cIPRORailings.LengthUnit = ICApiIronCAD.eZLengthUnit.Z_MILLERMETER) Then
-                    iHeight = Val(GetSetting("IronPROXT-Railings", "Dialog", "Height", 800))
+                    iHeight = 800
                 Else
-                    Dim iHeightValue As Double = Val(GetSetting("IronPROXT-Railings", "Dialog", "Height", 800))
+                    Dim iHeightValue As Double = 800
                     Dim zActiveDoc As ICApiIronCAD.IZSceneDoc = m_cIPRORailings.IZBaseApp.ActiveDoc
                     Dim cUnits As New IPROUnits(zActiveDoc)
                     iHeight = cUnits.ConvertUnits(Nothing, iHeightValue, IPROUnits.ICUnit.UNIT_MILLIMETERS, IPROUnits.ICUnit.UNIT_PAGEUNITS)
@@ -405,7 +405,7 @@ Public Class dlgRailingAss
     End Sub
     Private Sub SaveSettings()
         ' Stored with a period decimal separator, so Load can read it back with Val.
-        SaveSetting("IronPROXT-Railings", "Dialog", "Height", Val(txtHeight.Text.Replace(",", ".")))
+        SaveSetting("IronPROXT-Railings", "Dialog", "Height", Val(txtHeight.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
         ' The button text is the file name without extension, which is the form Load assigns to
         ' RailingAssModelName.
         SaveSetting("IronPROXT-Railings", "Dialog", "SelectedRailingAssFile", dropBtnRailingAss.Text)
@@ -449,15 +449,17 @@ Public Class dlgRailingAss
                         cFile = cDir.GetFiles("*.ics")
                         For i As Integer = 0 To cFile.Length - 1
                             ' The item text becomes the model name when the item is selected.
-                            Dim sFile As String = cFile(i).Name.Replace(".ics", "")
-                            Dim sImageFilename As String = cFile(i).FullName.Replace(".ics", ".jpg")
+                            Dim sFile As String = System.IO.Path.GetFileNameWithoutExtension(cFile(i).Name)
+                            Dim sImageFilename As String = System.IO.Path.ChangeExtension(cFile(i).FullName, ".jpg")
 
                             Dim oItem As New Infragistics.Win.UltraWinListView.UltraListViewItem(sFile)
                             oItem.Value = sFile
                             ' A .jpg with the same name beside the .ics is used as the thumbnail.
-                            ' Image.FromFile keeps that file open while the image is alive.
+                            ' The image is copied so that the file is not kept open.
                             If IO.File.Exists(sImageFilename) = True Then
-                                oItem.Appearance.Image = System.Drawing.Image.FromFile(sImageFilename)
+                                Using oFileImage As System.Drawing.Image = System.Drawing.Image.FromFile(sImageFilename)
+                                    oItem.Appearance.Image = New System.Drawing.Bitmap(oFileImage)
+                                End Using
                             Else
                                 Try
                                     Dim oImage As System.Drawing.Image = Nothing
@@ -570,10 +572,11 @@ Public Class dlgRailingAss
                 Exit Sub
             End If
             If sOldPrmValue <> sPrmValue Then
-                ' If the value is rejected, the typed text stays in the cell and Tag keeps the
-                ' previous value.
+                ' If the value is rejected, the cell is restored to the previous value in Tag.
                 If m_cIPRORailings.SetRailingAssemblyParameter(sPrmName, Val(sPrmValue)) Then
                     GridParams.Rows(e.RowIndex).Tag = Val(sPrmValue)
+                Else
+                    GridParams.Rows(e.RowIndex).Cells(1).Value = sOldPrmValue
                 End If
             End If
         Catch ex As Exception
