@@ -152,9 +152,9 @@ Partial Public Class dlgRailings
             dHeight = Val(GetSetting("IronPROXT-Railings", "Dialog", "Height", 800))
             If dHeight = 0 Then
                 If m_cIPRORailings.LengthUnit = eZLengthUnit.Z_MILLERMETER Then
-                    dHeight = Val(GetSetting("IronPROXT-Railings", "Dialog", "Height", 800))
+                    dHeight = 800
                 Else
-                    Dim dHeightInch As Double = Val(GetSetting("IronPROXT-Railings", "Dialog", "Height", 800))
+                    Dim dHeightInch As Double = 800
                     Dim doc As IZSceneDoc = m_cIPRORailings.IZBaseApp.ActiveDoc
                     Dim iporunit As New IPROUnits(doc)
                     ' The call takes the value as millimetres and returns it in the document's
