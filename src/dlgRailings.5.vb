@@ -36,11 +36,14 @@ Partial Public Class dlgRailings
                     ' reaches the railing object.
                     If strCurrValue <> strNewValue Then
                         ' The row Tag is moved to the new value only when the railing object
-                        ' accepts it. If the call returns False, the cell keeps the typed text
-                        ' while the Tag still holds the last accepted value.
+                        ' accepts it. If the call returns False, the cell is restored to the
+                        ' last accepted value held in the Tag.
                         If m_cIPRORailings.SetRailingAssemblyParameter(strKey, Val(strNewValue)) Then
                             'Update of parameter on Un-managed railing DLL was successfull, change the Grid value
                             GridParams.Rows(e.RowIndex).Tag = Val(strNewValue)
+                        Else
+                            GridParams.Rows(e.RowIndex).Cells(1).Value = strCurrValue
+                            e.Cancel = True
                         End If
                     End If
                 Else
@@ -99,7 +102,7 @@ Partial Public Class dlgRailings
     ''' </summary>
     Private Sub SaveSettings()
         'Save Data
-        SaveSetting("IronPROXT-Railings", "Dialog", "Height", Val(txtHeight.Text.Replace(",", ".")))
+        SaveSetting("IronPROXT-Railings", "Dialog", "Height", Val(txtHeight.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
         SaveSetting("IronPROXT-Railings", "Dialog", "StartOffset", Val(txtStart.Text.Replace(",", ".")))
         SaveSetting("IronPROXT-Railings", "Dialog", "EndOffset", Val(txtEnd.Text.Replace(",", ".")))
         SaveSetting("IronPROXT-Railings", "Dialog", "RailingsNumber", UDNumber.Value)
@@ -172,16 +175,18 @@ Partial Public Class dlgRailings
                     Dim aryFI() As System.IO.FileInfo = oDir.GetFiles("*.ics")
                     For i = 0 To aryFI.Length - 1
                         'Remove The Extension
-                        strName = aryFI(i).Name.Replace(".ics", "")
+                        strName = System.IO.Path.GetFileNameWithoutExtension(aryFI(i).Name)
                         'Jpg file with same name and in the same folder ?
-                        strImgFile = aryFI(i).FullName.Replace(".ics", ".jpg")
+                        strImgFile = System.IO.Path.ChangeExtension(aryFI(i).FullName, ".jpg")
                         Dim oLvI As New Infragistics.Win.UltraWinListView.UltraListViewItem
                         oLvI.Value = strName
                         'Bitmap in .jpg file
                         If System.IO.File.Exists(strImgFile) Then
                             ' Image.FromFile keeps the .jpg file open for as long as the image
-                            ' exists.
-                            oLvI.Appearance.Image = System.Drawing.Image.FromFile(strImgFile)
+                            ' exists, so a copy is kept and the loaded image is disposed.
+                            Using oImg As System.Drawing.Image = System.Drawing.Image.FromFile(strImgFile)
+                                oLvI.Appearance.Image = New System.Drawing.Bitmap(oImg)
+                            End Using
                         Else
                             'No jpg file, use image stored in the railing .ics file ?
                             Try
