@@ -236,7 +236,9 @@ Public Class dlgSteelCap
                     If cData(i).strTitle <> "" And cData(i).strValue <> "" Then
                         ' Grows the grid by five rows when the entry would reach the last row:
                         ' with 25 rows, i = 24 gives 30 rows.
-                        If i >= GridCustom.RowCount - 1 Then GridCustom.Rows.Add(5)
+                        Do While i >= GridCustom.RowCount - 1
+                            GridCustom.Rows.Add(5)
+                        Loop
                         GridCustom.Rows(i).Cells(0).Value = cData(i).strTitle
                         GridCustom.Rows(i).Cells(1).Value = cData(i).strValue
                     End If
@@ -657,7 +659,9 @@ Public Class dlgSteelCap
         End If
 
         ' Overrides the selection populateComboSelectedMaterial made from the cap's material.
-        ComboMaterial.SelectedIndex = Val(GetSetting("IronPROXT-SteelCap", "Dialog", "IDMaterial", 0))
+        If ComboMaterial.Items.Count > 0 Then
+            ComboMaterial.SelectedIndex = Val(GetSetting("IronPROXT-SteelCap", "Dialog", "IDMaterial", 0))
+        End If
 
         ' Booleans are stored as numbers and any nonzero value reads as checked. Val(True) is -1,
         ' so a saved True reads back checked.
@@ -945,6 +949,10 @@ EndSub:
         If Not cData Is Nothing Then
             ' Grid rows are compared by index with cData.
             For i As Integer = 0 To GridCustom.Rows.Count - 1
+                If i >= cData.Length Then
+                    If GridCustom.Rows(i).Cells(0).Value <> "" Or GridCustom.Rows(i).Cells(1).Value <> "" Then Return 2
+                    Continue For
+                End If
                 If GridCustom.Rows(i).Cells(0).Value <> cData(i).strTitle Or GridCustom.Rows(i).Cells(1).Value <> cData(i).strValue Then Return 2
             Next
         End If
@@ -1067,7 +1075,9 @@ EndSub:
         If Not cData Is Nothing Then
             For i As Integer = 0 To cData.Length - 1
                 If cData(i).strTitle <> "" And cData(i).strValue <> "" Then
-                    If i >= GridCustom.RowCount - 1 Then GridCustom.Rows.Add(5)
+                    Do While i >= GridCustom.RowCount - 1
+                        GridCustom.Rows.Add(5)
+                    Loop
                     GridCustom.Rows(i).Cells(0).Value = cData(i).strTitle
                     GridCustom.Rows(i).Cells(1).Value = cData(i).strValue
                 End If

@@ -199,9 +199,9 @@ Public Class dlgSteelLibCap
                         ' rows are added when the data index reaches the last row. Entries with an
                         ' empty title or value are skipped but keep their index, so row i always
                         ' matches entry i.
-                        If i >= Me.GridCustom.RowCount - 1 Then
+                        Do While i >= Me.GridCustom.RowCount - 1
                             Me.GridCustom.Rows.Add(5)
-                        End If
+                        Loop
                         GridCustom.Rows(i).Cells(0).Value = pCustomData(i).strTitle
                         GridCustom.Rows(i).Cells(1).Value = pCustomData(i).strValue
                     End If
@@ -580,7 +580,9 @@ Public Class dlgSteelLibCap
         txtOffsetL1.Text = Val(GetSetting("IronPROXT-SteelCap", "Dialog", "OffsetL1", CStr(10)))
         txtOffsetL2.Text = Val(GetSetting("IronPROXT-SteelCap", "Dialog", "OffsetL2", CStr(10)))
         ' Restoring IDMaterial replaces the material chosen in populateComboSelectedMaterial.
-        Me.ComboMaterial.SelectedIndex = Val(GetSetting("IronPROXT-SteelCap", "Dialog", "IDMaterial", CStr(0)))
+        If ComboMaterial.Items.Count > 0 Then
+            Me.ComboMaterial.SelectedIndex = Val(GetSetting("IronPROXT-SteelCap", "Dialog", "IDMaterial", CStr(0)))
+        End If
         TogglePNPrefix.Checked = Not (Val(GetSetting("IronPROXT-SteelCap", "Dialog", "AddPrefix", CStr(0))) = 0)
         ToggleBOM.Checked = Not (Val(GetSetting("IronPROXT-SteelCap", "Dialog", "AddToBOM", CStr(1))) = 0)
         Me.ComboPNMode.SelectedIndex = Val(GetSetting("IronPROXT-SteelCap", "Dialog", "PNMode", CStr(0)))
@@ -751,13 +753,15 @@ Public Class dlgSteelLibCap
                     Dim sStencilJpegFile As String
                     For i = 0 To aFiles.Length - 1
 
-                        sStencilName = aFiles(i).Name.Replace(".ics", "")
-                        sStencilJpegFile = aFiles(i).FullName.Replace(".ics", ".jpg")
+                        sStencilName = System.IO.Path.GetFileNameWithoutExtension(aFiles(i).Name)
+                        sStencilJpegFile = System.IO.Path.ChangeExtension(aFiles(i).FullName, ".jpg")
                         Dim lviItem = New UltraListViewItem()
                         lviItem.Value = sStencilName
                         If System.IO.File.Exists(sStencilJpegFile) Then
-                            ' Image.FromFile keeps the jpg file locked while the image is alive.
-                            lviItem.Appearance.Image = System.Drawing.Image.FromFile(sStencilJpegFile)
+                            ' A copy is kept, so the jpg file is not locked while the image is alive.
+                            Using oImg As System.Drawing.Image = System.Drawing.Image.FromFile(sStencilJpegFile)
+                                lviItem.Appearance.Image = New System.Drawing.Bitmap(oImg)
+                            End Using
                         Else
                             Try
                                 Dim v_img As System.Drawing.Image = Nothing
@@ -869,6 +873,10 @@ Public Class dlgSteelLibCap
 
             Dim i As Integer
             For i = 0 To GridCustom.Rows.Count - 1
+                If i >= pCustomData.Length Then
+                    If GridCustom.Rows(i).Cells(0).Value <> "" Or GridCustom.Rows(i).Cells(1).Value <> "" Then Return 2
+                    Continue For
+                End If
                 If GridCustom.Rows(i).Cells(0).Value <> pCustomData(i).strTitle _
                     Or GridCustom.Rows(i).Cells(1).Value <> pCustomData(i).strValue Then
                     Return 2
@@ -946,9 +954,9 @@ Public Class dlgSteelLibCap
             Dim i As Integer
             For i = 0 To pCustomData.Length - 1
                 If pCustomData(i).strTitle <> "" And pCustomData(i).strValue <> "" Then
-                    If i >= Me.GridCustom.RowCount - 1 Then
+                    Do While i >= Me.GridCustom.RowCount - 1
                         Me.GridCustom.Rows.Add(5)
-                    End If
+                    Loop
                     GridCustom.Rows(i).Cells(0).Value = pCustomData(i).strTitle
                     GridCustom.Rows(i).Cells(1).Value = pCustomData(i).strValue
                 End If

@@ -203,9 +203,9 @@ Public Class dlgSteelLibRib
                     ' Entries with an empty title or value are skipped but keep their index, so
                     ' the grid can show gaps where the element has blank entries.
                     If iar1(ik).strTitle <> "" And iar1(ik).strValue <> "" Then
-                        If ik >= GridCustom.RowCount - 1 Then
+                        Do While ik >= GridCustom.RowCount - 1
                             GridCustom.Rows.Add(5)
-                        End If
+                        Loop
                         GridCustom.Rows(ik).Cells(0).Value = iar1(ik).strTitle
                         GridCustom.Rows(ik).Cells(1).Value = iar1(ik).strValue
                     End If
@@ -708,7 +708,9 @@ Public Class dlgSteelLibRib
 
 
         ' The material index assumes the material list has the same order as when it was saved.
-        ComboMaterial.SelectedIndex = Val(GetSetting("IronPROXT-SteelRib", "Dialog", "IDMaterial", 0))
+        If ComboMaterial.Items.Count > 0 Then
+            ComboMaterial.SelectedIndex = Val(GetSetting("IronPROXT-SteelRib", "Dialog", "IDMaterial", 0))
+        End If
         '
         'Values cmdButtonCapConf
         '
@@ -934,8 +936,8 @@ Public Class dlgSteelLibRib
                     'popola con tutti gli elementi
                     For i = 0 To diar1.Length - 1
                         Dim strLibElement, strLibElementJpg As String
-                        strLibElement = diar1(i).Name.Replace(".ics", "")
-                        strLibElementJpg = diar1(i).FullName.Replace(".ics", ".jpg")
+                        strLibElement = System.IO.Path.GetFileNameWithoutExtension(diar1(i).Name)
+                        strLibElementJpg = System.IO.Path.ChangeExtension(diar1(i).FullName, ".jpg")
                         ''''''''''''''''''''
                         'Populate ItemList 
                         ''''''''''''''''''''
@@ -945,7 +947,9 @@ Public Class dlgSteelLibRib
                         ' A .jpg with the same name next to the .ics file takes precedence over
                         ' asking the CAD application for a preview.
                         If System.IO.File.Exists(strLibElementJpg) Then
-                            cUltraItem.Appearance.Image = System.Drawing.Image.FromFile(strLibElementJpg)
+                            Using oImg As System.Drawing.Image = System.Drawing.Image.FromFile(strLibElementJpg)
+                                cUltraItem.Appearance.Image = New System.Drawing.Bitmap(oImg)
+                            End Using
                         Else
                             Try
                                 Dim pic As stdole.IPictureDisp
@@ -1099,6 +1103,10 @@ Public Class dlgSteelLibRib
             For i = 0 To GridCustom.Rows.Count - 1
                 ' Grid row i is compared with custom entry i, so reordering rows counts as a
                 ' change and forces mode 2.
+                If i >= iar1.Length Then
+                    If GridCustom.Rows(i).Cells(0).Value <> "" Or GridCustom.Rows(i).Cells(1).Value <> "" Then Return 2
+                    Continue For
+                End If
                 If GridCustom.Rows(i).Cells(0).Value <> iar1(i).strTitle Or GridCustom.Rows(i).Cells(1).Value <> iar1(i).strValue Then
                     GetUpdateMode = 2
                     Exit Function
@@ -1254,9 +1262,9 @@ Public Class dlgSteelLibRib
                 If iar1(ik).strTitle <> "" And iar1(ik).strValue <> "" Then
                     ' The grid grows by 5 rows when the index reaches its last row. Starting from
                     ' 25 rows, index 24 adds rows 25 to 29.
-                    If ik >= GridCustom.RowCount - 1 Then
+                    Do While ik >= GridCustom.RowCount - 1
                         GridCustom.Rows.Add(5)
-                    End If
+                    Loop
                     GridCustom.Rows(ik).Cells(0).Value = iar1(ik).strTitle
                     GridCustom.Rows(ik).Cells(1).Value = iar1(ik).strValue
                 End If
