@@ -433,7 +433,15 @@ Partial Public Class dlgSteelStairs
         populateListView = False
         If cUltraLV.Items.Count > 0 Then
             Try
+                Dim oldImages As New System.Collections.Generic.List(Of Image)
+                For Each oItem As UltraListViewItem In cUltraLV.Items
+                    Dim oImg As Image = TryCast(oItem.Appearance.Image, Image)
+                    If oImg IsNot Nothing Then oldImages.Add(oImg)
+                Next
                 cUltraLV.Items.Clear()
+                For Each oImg As Image In oldImages
+                    oImg.Dispose()
+                Next
             Catch ex As Exception
 
             End Try
@@ -456,15 +464,17 @@ Partial Public Class dlgSteelStairs
                     Dim FileC As FileInfo() = dirinfo.GetFiles("*.ics")
                     Dim i As Integer
                     For i = 0 To FileC.Length - 1
-                        Dim strItemName As String = FileC(i).Name.Replace(".ics", "")
-                        Dim strItemNameJ As String = FileC(i).FullName.Replace(".ics", ".jpg")
+                        Dim strItemName As String = System.IO.Path.GetFileNameWithoutExtension(FileC(i).Name)
+                        Dim strItemNameJ As String = System.IO.Path.ChangeExtension(FileC(i).FullName, ".jpg")
                         Dim I_item As UltraListViewItem = New UltraListViewItem()
                         I_item.Value = strItemName
                         ' A .jpg with the same name is used as thumbnail; otherwise a preview is
                         ' requested from the application, and an item with no image is still
                         ' added.
                         If System.IO.File.Exists(strItemNameJ) Then
-                            I_item.Appearance.Image = Bitmap.FromFile(strItemNameJ)
+                            Using imgFile As Image = Bitmap.FromFile(strItemNameJ)
+                                I_item.Appearance.Image = New Bitmap(imgFile)
+                            End Using
                         Else
                             Try
                                 Dim imgItem As Image = Nothing
