@@ -73,15 +73,16 @@ Partial Public Class dlgSteelStairs
             m_cIPROSteelStairs.StepNumber = iStepsDefault
 
         Else
-            ' Fewer than two steps is not accepted, so the box is reset to "2". StepNumber is not
-            ' written on this path.
+            ' Fewer than two steps is not accepted, so the box is reset to "2". StepNumber is set
+            ' to the same value.
             txtSteps.Text = "2"
+            m_cIPROSteelStairs.StepNumber = 2
         End If
         m_bUpdateNeed = True
     End Sub
 
     Private Sub dlgLibSetting_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dlgLibSetting.Click
-        Dim dlgSetting As New dlgSteelStairsDir
+        Using dlgSetting As New dlgSteelStairsDir
         Dim res As DialogResult = dlgSetting.ShowDialog()
         If res = Windows.Forms.DialogResult.OK Then
             ' The library folders may have changed, so all three lists are rebuilt. The second
@@ -130,6 +131,7 @@ Partial Public Class dlgSteelStairs
             dropBtnStepElement.Text = m_cIPROSteelStairs.StepModelName
             dropBtnLandingElement.Text = m_cIPROSteelStairs.LandingModelName
         End If
+        End Using
 
     End Sub
     Private Sub ComboPlacement_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboPlacement.SelectedIndexChanged
