@@ -38,6 +38,7 @@ Public Class dlgSteelStairsDir
             strSubKey = "Software\\Prirevo\\IronPROXT\\"
 
             regKey = currentUser.OpenSubKey(strSubKey)
+            Using regKey
 
             If Not regKey Is Nothing Then
                 'Leggo valore
@@ -99,6 +100,7 @@ Public Class dlgSteelStairsDir
                 btnApply.Enabled = True
 
             End If
+            End Using
 
         Catch ex As Exception
 
@@ -217,6 +219,7 @@ Public Class dlgSteelStairsDir
             ' fails, the earlier values stay written, the exception is swallowed and the dialog
             ' stays open.
             regKey = My.Computer.Registry.CurrentUser.OpenSubKey("Software\\Prirevo\\IronPROXT\\", True)
+            Using regKey
             regKey.SetValue("IPROSteelLateralDir", txtLateralFolder.Text)
             regKey.SetValue("IPROSteelStepDir", txtStepsFolder.Text)
             regKey.SetValue("IPROSteelLandingDir", txtLandingFolder.Text)
@@ -225,6 +228,7 @@ Public Class dlgSteelStairsDir
             regKey.SetValue("IPROSteelInterRailsDir", txtInteRailFolder.Text)
             regKey.SetValue("IPROSteelHandrailDir", txtHandrailFolder.Text)
             regKey.SetValue("IPROSteelKickStripDir", txtKickStripsFolder.Text)
+            End Using
 
             Me.DialogResult = Windows.Forms.DialogResult.OK
             Me.Close()
@@ -261,7 +265,11 @@ Public Class dlgSteelStairsDir
         ' GetDirectoryName drops everything after the last separator, so a trailing backslash
         ' makes the browser open on the folder itself. For example, "C:\Lib\Steps\" opens
         ' "C:\Lib\Steps\", while "C:\Lib\Steps" opens the parent, "C:\Lib\".
-        foldBrows.SelectedPath = Path.GetDirectoryName(strDir) & "\"
+        Try
+            foldBrows.SelectedPath = Path.GetDirectoryName(strDir) & "\"
+        Catch ex As Exception
+
+        End Try
         If foldBrows.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             ' The chosen path gets a trailing backslash, the same form as the defaults and the
             ' saved values, so reopening the browser starts inside this folder.
