@@ -69,6 +69,8 @@ Public Class dlgSteelStairsSettings
         Catch ex As Exception
 
         End Try
+        ' Without a normative list (OK is disabled) there is nothing to restore.
+        If ComboNormative.Items.Count = 0 Then Exit Sub
         If strNormativeName <> "" Then
             ' FindString matches the first item that starts with the stored name, ignoring case,
             ' and returns -1 when none does.
@@ -202,6 +204,7 @@ Public Class dlgSteelStairsSettings
 
         ' This needs a selected normative, whose FileMat names the material file.
         Dim normData As NormativeData = ComboNormative.SelectedItem
+        If normData Is Nothing Then Exit Sub
         Dim strMatFileName As String = strMatPath + normData.FileMat
         If (DataUtils.populateComboMisure(strMatFileName, ComboMaterial) = True) Then
             If ComboMaterial.Items.Count > 0 Then
