@@ -180,7 +180,10 @@ Public Class dlgSteelsExtend
                     Exit Sub
                 End If
             Catch ex As Exception
-
+                btnNext.Enabled = False
+                MessageBox.Show(My.Resources.SN_NOVALIDSELECTION_2, "IPROSteels", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                cIPROExtendSteel.ResetColorSteels()
+                Exit Sub
             End Try
 
             bSteels1Accepted = True
@@ -276,17 +279,16 @@ Public Class dlgSteelsExtend
                     ' data l'immutabilita' delle selezioni in ambito api, ... dopo aver prescelto gli steels 
                     ' per l'estensione, qui vado a resettare la selezione precedente di 
                     ' steels-estensione in modo totale, tranne 1.
-                    If cIPROExtendSteel.SteelsToExtendAtFace.Length > 1 Then
-                        ' A join uses a single steel, so the list is cut to its first entry.
-                        ' Colors are reset first so the dropped steels lose their highlight.
-                        cIPROExtendSteel.ResetColorSteels()
-                        ReDim Preserve cIPROExtendSteel.SteelsToExtendAtFace(0)
-                        cIPROExtendSteel.HighlightSteels()
-                    End If
-
                     sRes = XformIZElementToTShape(cIPROExtendSteel.ICPage, oZSelectElements(0))
                     If Not sRes Is Nothing Then
                         If isAnIronPROSteel(sRes.instanceshape) Then
+                            If cIPROExtendSteel.SteelsToExtendAtFace.Length > 1 Then
+                                ' A join uses a single steel, so the list is cut to its first entry.
+                                ' Colors are reset first so the dropped steels lose their highlight.
+                                cIPROExtendSteel.ResetColorSteels()
+                                ReDim Preserve cIPROExtendSteel.SteelsToExtendAtFace(0)
+                                cIPROExtendSteel.HighlightSteels()
+                            End If
                             cIPROExtendSteel.Steel2 = sRes.instanceshape
                             btnNext.Visible = False
                             btnOk.Visible = True
