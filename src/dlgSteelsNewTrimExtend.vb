@@ -138,8 +138,8 @@ Public Class dlgSteelsNewTrimExtend
         SaveSetting("IronPROXT-Steels", "Dialog", "Top", [Top])
         SaveSetting("IronPROXT-Steels", "Dialog", "Left", [Left])
         ' Any close path stores the tolerances, not only the confirm buttons.
-        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")))
-        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")))
+        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
+        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
 
         ' ripristino colori del disegno
         m_cIPRONewTrimExtendSteel.ResetColorSteels()
@@ -225,8 +225,8 @@ Public Class dlgSteelsNewTrimExtend
 
 
         ' The tolerances are saved before the operation runs. FormClosing then saves them again.
-        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")))
-        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")))
+        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
+        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
         ' The option codes are 0 for both, 1 for the selected profile and 2 for the reference.
         ' CheckCutBoth is checked by default.
         If CheckCutBoth.Checked = True Then
@@ -240,15 +240,15 @@ Public Class dlgSteelsNewTrimExtend
     End Sub
 
     Private Sub BtnConfirmExtendToFace_Click(sender As Object, e As EventArgs) Handles BtnConfirmExtendToFace.Click
-        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")))
-        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")))
+        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
+        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
         m_cIPRONewTrimExtendSteel.ExtendSteelToFace()
         Me.Close()
     End Sub
 
     Private Sub BtnConfirmTrim_Click(sender As Object, e As EventArgs) Handles BtnConfirmTrim.Click
-        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")))
-        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")))
+        SaveSetting("IronPROXT-Steels", "Dialog", "StartToll", Val(txtStartToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
+        SaveSetting("IronPROXT-Steels", "Dialog", "EndToll", Val(txtEndToll.Text.Replace(",", ".")).ToString(System.Globalization.CultureInfo.InvariantCulture))
         m_cIPRONewTrimExtendSteel.TrimSteels()
         Me.Close()
     End Sub
