@@ -85,7 +85,7 @@ Friend Module DataUtils
                                     Exit Do
                                 Else
                                     'Leggi variabile
-                                    test = test.Replace(Chr(9), "")
+                                    test.Replace(Chr(9), "")
                                     fields = test.Split(separators, StringSplitOptions.None)
                                     ' Only lines with exactly four "|" fields become entries.
                                     ' Blank lines and lines with other counts are passed over, and
