@@ -38,6 +38,16 @@ Public Class DataUtilsTests
         Assert.Equal(New Object() {"RHS 100x50", "RHS 120x60"}, combo.Items.Cast(Of Object).ToArray())
         DataUtils.populateComboThickness(m_strProfiles & "RHS.dat", "RHS 100x50", combo)
         Assert.Equal(New Object() {"3", "4", "5"}, combo.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToArray())
+        ' A tab next to a value in the thickness row is dropped, not read as a digit.
+        Dim strDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "DataUtilsTests" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(strDir)
+        Try
+            IO.File.WriteAllText(IO.Path.Combine(strDir, "RHS.dat"), "RHS 100x50|100|0|@T|50|RHS100x50" & vbCrLf & "@T|3" & vbTab & "|4" & vbCrLf)
+            DataUtils.populateComboThickness(IO.Path.Combine(strDir, "RHS.dat"), "RHS 100x50", combo)
+            Assert.Equal(New Object() {"3", "4"}, combo.Items.Cast(Of Object).ToArray())
+        Finally
+            IO.Directory.Delete(strDir, True)
+        End Try
         Dim dRI As Double, dRO As Double
         DataUtils.GetSteelRoundRadiusUsingS(m_strProfiles & "RHS.dat", 4, dRI, dRO)
         Assert.Equal(8.0, dRO)

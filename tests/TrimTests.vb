@@ -133,6 +133,26 @@ Public Class TrimTests
     End Sub
 
     <Fact>
+    Public Sub TrimQuickPathOnHESteelsKeepsOneEndCutPerEnd()
+        ' HE steels: the reference's own section is the cutter at the steel's end.
+        Dim r1 As ICNode = NewSteel(2000, 0, 0, 0, 1, 0, 0, 90, "HE 100 A", bConnectors:=False, strNormative:=Nothing)
+        Dim m As ICNode = NewSteel(500, -800, -1000, 0, 0, 1, 0, 90, "HE 100 A", bConnectors:=False, strNormative:=Nothing)
+        Doc.Select(r1, m)
+        m_cmd.TrimSteels(m_cApp, Doc, Sel(), True, False)
+        Assert.Equal({"EndCut 1@800"}, EndCuts(m))
+        ' The reference moved and the trim run again: the old cut goes, the new one takes its place.
+        Utils.SetShapePosition(r1, 200, 0, 0)
+        Doc.Select(r1, m)
+        m_cmd.TrimSteels(m_cApp, Doc, Sel(), True, False)
+        Assert.Equal({"EndCut 1@1000"}, EndCuts(m))
+        ' Trimmed between a second reference and r1: still one cut at each end.
+        Dim r2 As ICNode = NewSteel(2000, -600, 0, 0, 1, 0, 0, 90, "HE 100 A", bConnectors:=False, strNormative:=Nothing)
+        Doc.Select(r2, r1, m)
+        m_cmd.TrimSteels(m_cApp, Doc, Sel(), True, False)
+        Assert.Equal({"EndCut 0@-2.5", "EndCut 1@797.5"}, EndCuts(m))
+    End Sub
+
+    <Fact>
     Public Sub CutAndTrimQuickPathSplitsTheSteelAtTheReference()
         Dim r1 As ICNode = Rhs(2000, 0, 0, 0, 1, 0, 0, 90)
         Dim m As ICNode = AlongX(1500, -500, -1000)
