@@ -150,6 +150,19 @@ Public Class CapsTests
         dlg.txtOffset.Text = "3"
         dlg.btnOk.PerformClick()
         Assert.Equal(bBefore(3) - 3, Box(rib)(3))
+
+        ' A round tube's chamfered cap edited back to square edges loses its chamfer.
+        dlg = DropOn(SteelOf("CHS 48.3", 3.2), 900)
+        dlg.ComboType.SelectedIndex = 2
+        dlg.txtParam.Text = "3"
+        dlg.btnOk.PerformClick()
+        cap = LastPart()
+        Doc.Select(cap)
+        Doc.DblClick(cap)
+        dlg = Application.OpenForms.OfType(Of dlgSteelCap)().Last()
+        dlg.ComboType.SelectedIndex = 0
+        dlg.btnOk.PerformClick()
+        Assert.Equal(0.0, CDbl(Feature(cap, 1).Components(EyeShapeComponentTypes.triSweep).Item(1).Variable(EyeSolidComponentVariables.triChamferSideLeft).Value))
     End Sub
 
     <Fact>
@@ -190,6 +203,24 @@ Public Class CapsTests
         dlg.btnOk.PerformClick()
         Assert.Equal(iFaces - 1, CType(CType(LastPart(), IZPart).GetBody().GetFaceIds(), Array).Length)
         Assert.Equal(1, FeatureCount(LastPart()))
+
+        ' A chamfered rib on a rounded T: the Up outline is the mirror of the Down one, so their faces have the same areas.
+        Dim tr As ICNode = SteelOf("TR 50")
+        Dim areas As New List(Of Double())
+        For Each iSide In {0, 1}
+            dlg = DropOn(tr, 900, True)
+            dlg.ComboType.SelectedIndex = 2
+            dlg.txtParam.Text = "3"
+            dlg.ComboShapePos.SelectedIndex = iSide
+            dlg.btnOk.PerformClick()
+            Dim body As IZBody = CType(LastPart(), IZPart).GetBody()
+            areas.Add(CType(body.GetFaceIds(), Object()).Select(Function(id)
+                                                                    Dim dArea, dError As Double
+                                                                    CType(body, IZBodyFace).GetFace(CInt(id)).GetArea(0, dArea, dError)
+                                                                    Return Math.Round(dArea * 1000000.0, 3)
+                                                                End Function).OrderBy(Function(d) d).ToArray())
+        Next
+        Assert.Equal(areas(0), areas(1))
 
         ' In an inch document the cap still takes the section's size.
         Doc.LengthUnit = eZLengthUnit.Z_INCH
@@ -247,5 +278,14 @@ Public Class CapsTests
         dlg.btnOk.PerformClick()
         Assert.Equal(strBefore, Doc.ListText())
         Assert.Contains("Note=""galvanised""", strBefore)
+
+        ' Properties added in the host up to 31, the six before the last one left empty: the last one still shows.
+        Dim props As IZCustomPropMgr = CType(cap, IZElement).CustomPropMgr_
+        For i As Integer = props.Count To 30
+            props.AddCustomProp("P" & i, If(i >= 24 AndAlso i < 30, "", "x"))
+        Next
+        Doc.DblClick(cap)
+        dlg = Application.OpenForms.OfType(Of dlgSteelCap)().Last()
+        Assert.Equal({"P30", "x"}, {dlg.GridCustom.Rows(30).Cells(0).Value, dlg.GridCustom.Rows(30).Cells(1).Value})
     End Sub
 End Class

@@ -212,6 +212,9 @@ Public Class LibCapsTests
         dlg.ComboPlacement.SelectedIndex = 0
         dlg.btnApply.PerformClick()
         Assert.Equal(dirBefore, AxisX(rib))
+        ' OK keeps the steel's material, as the drop wrote it.
+        dlg.btnOk.PerformClick()
+        Assert.Equal("S235", Custom(rib, "Material"))
     End Sub
 
     ''' <summary>The element's X axis in global coordinates.</summary>
