@@ -339,6 +339,18 @@ Public Class RailingsTests
     End Sub
 
     <Fact>
+    Public Sub StoredHeightOfZeroFallsBackTo800()
+        ' A stored height of 0 gives both dialogs the 800 default.
+        SaveSetting("IronPROXT-Railings", "Dialog", "Height", "0")
+        Try
+            Assert.Equal("800.00", RunDialog(Drop("Railings", Plate(), 1500, 500, 20)).txtHeight.Text)
+            Assert.Equal("800.00", AssDialog(Drop("RailingAssembly", Plate(), 1500, 500, 20)).txtHeight.Text)
+        Finally
+            DeleteSetting("IronPROXT-Railings", "Dialog", "Height")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CancelBeforeApplyAndMissingModelFiles()
         Dim landing As ICNode = Plate()
         RunDialog(Drop("Railings", landing, 1500, 500, 20)).btnCancel.PerformClick()

@@ -283,4 +283,24 @@ Public Class StairsTests
         Assert.Equal(1.2, box.Height, 9)
         Assert.Equal(1200.0, st.GetStairWidth(), 6)
     End Sub
+
+    <Fact>
+    Public Sub AClimbOverTheHeightKeepsTheStepsOnTheStair()
+        Dim st As IPROSteelStairs = Nothing
+        Dim dlg As dlgSteelStairs = NewStair(st)
+        ' Without a landing a climb over half the 2800 height leaves no step; back at 170 the 15 steps return.
+        dlg.ToggleLanding.Checked = False
+        st.StepClimb = 1500
+        dlg.btnApply.PerformClick()
+        For Each iClimb In {170, 1500, 170}
+            st.StepClimb = iClimb
+            st.PlaceStepsOnStairs()
+            Assert.Equal(If(iClimb = 170, 15, 0), Tagged("IPROSteelStairsStep").Count)
+        Next
+        ' With the landing a climb over the whole height leaves two risers sharing it: the one step sits halfway up.
+        st.PlaceLanding = True
+        st.StepClimb = 3000
+        st.PlaceStepsOnStairs()
+        Assert.Equal({1400.0}, Tagged("IPROSteelStairsStep").Select(Function(n) Pos(n)(2)))
+    End Sub
 End Class
