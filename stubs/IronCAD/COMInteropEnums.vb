@@ -1,7 +1,7 @@
 ' Stand-in for IronCAD's older COM model interop (IronCADCOMInterop): the Eye... enums the add-in uses.
 ' The objects of that model are reached late-bound; the stand-in's ICStandIn classes give them.
 ' Fixed values shared with the maker-library stand-ins: triHistory = 0, triPosition = 3, triAnchor = 4,
-' triX..triMirror = 0..7. No member name repeats across the enums IPROSteelEndCap.9 imports.
+' triX..triMirror = 0..7. No member name repeats across the enums IPROSteelEndCap.CapRettCavoAndTubo imports.
 Namespace IronCADCOMInterop
 
     Public Enum EyeShapeComponentTypes

@@ -1,4 +1,4 @@
-' CreateParamH, moved out of ParamUtils.7.vb: it writes the parameters of an H profile (PROF_TYPE_H), a steel
+' CreateParamH, moved out of ParamUtils.TubOpenAndUPE.vb: it writes the parameters of an H profile (PROF_TYPE_H), a steel
 ' type of another code base that exists nowhere here, and nothing calls it. Left out of the build.
 Option Strict Off
 Option Explicit On
