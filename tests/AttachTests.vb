@@ -4,7 +4,7 @@ Imports IronCADCOMInterop
 Imports Profilati
 
 ''' <summary>
-''' Issue 10: attach within a tolerance, remove attachments, place along a wire or a 2D profile, replace the steels of a type.
+''' Attach within a tolerance, remove attachments, place along a wire or a 2D profile, replace the steels of a type.
 ''' </summary>
 Public Class AttachTests
     Inherits SceneTest

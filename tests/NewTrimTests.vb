@@ -4,7 +4,7 @@ Imports IronCADCOMInterop
 Imports Profilati
 
 ''' <summary>
-''' Issue 9: new trim, new extend, mitre of three steels and quick trim (IPRONewTrimExtend and its dialogs).
+''' New trim, new extend, mitre of three steels and quick trim (IPRONewTrimExtend and its dialogs).
 ''' </summary>
 Public Class NewTrimTests
     Inherits SceneTest
