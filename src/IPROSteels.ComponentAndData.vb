@@ -342,8 +342,6 @@ Partial Public Class IPROSteels
                     objAttrSet.Add("MaterialCode", m_strMatCode, False)
                     objAttrSet.Add("NormativeDescr", m_strNormDescr, False)
                     objAttrSet.Add("Length", m_dblL, False)
-                    Dim iStartOrientCutAngleName As String = Utils.GetStartOrientationCutAngleName()
-                    Dim iEndOrientCutAngleName As String = Utils.GetEndOrientationCutAngleName()
 
 
                     ' An end with no cut angle is forced to orientation 0. This must run before
