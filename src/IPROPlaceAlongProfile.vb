@@ -61,7 +61,7 @@ Public Class IPROPlaceAlongProfile
             ' This is the profile plane normal in the profile's parent space. All rotation angles
             ' below are measured against it.
             cIZNormDirStart.TransformBy(cIZMtrxVecProfile)
-            Dim iAngRotation As Double = 0
+            Dim dAngRotation As Double = 0
 
             For i As Integer = 0 To iCurveIds.Length - 1
                 ' The selected curve keeps the existing member. It is only recorded with its end
@@ -164,14 +164,14 @@ Public Class IPROPlaceAlongProfile
                         ' Acos gives only 0 to 180 degrees, so the sign is lost. For example, 90
                         ' and 30 give 60 here, and verifyRotation then tries the sign and 90 or
                         ' 180 degree variants of it.
-                        iAngRotation = dAngDegY - dAngDeg
-                        iAngRotation = verifyRotation(cIZVecPrevPoint1OnY, cIZVecPrevPoint2OnY, cIZNormDirStart, cIZPtOffset, cIZMtrxCurveProfile, iAngRotation)
+                        dAngRotation = dAngDegY - dAngDeg
+                        dAngRotation = verifyRotation(cIZVecPrevPoint1OnY, cIZVecPrevPoint2OnY, cIZNormDirStart, cIZPtOffset, cIZMtrxCurveProfile, dAngRotation)
                         ' 999 means verifyRotation found no candidate. The sum of the two angles
                         ' is tried next, and then no rotation at all.
-                        If iAngRotation = 999 Then  ' Non ho trovato la trasformazione Base prendo l'altra
-                            iAngRotation = verifyRotation(cIZVecPrevPoint1OnY, cIZVecPrevPoint2OnY, cIZNormDirStart, cIZPtOffset, cIZMtrxCurveProfile, dAngDegY + dAngDeg)
-                            If iAngRotation = 999 Then
-                                iAngRotation = 0
+                        If dAngRotation = 999 Then  ' Non ho trovato la trasformazione Base prendo l'altra
+                            dAngRotation = verifyRotation(cIZVecPrevPoint1OnY, cIZVecPrevPoint2OnY, cIZNormDirStart, cIZPtOffset, cIZMtrxCurveProfile, dAngDegY + dAngDeg)
+                            If dAngRotation = 999 Then
+                                dAngRotation = 0
                             End If
                         End If
                     End If
@@ -180,7 +180,7 @@ Public Class IPROPlaceAlongProfile
                     ' Degrees are converted to radians. The rotation is about the local Z axis
                     ' through the origin, so the member spins about its own length before being
                     ' moved onto the curve.
-                    IZMtrxRotationY = izMathUtility.CreateRotationMathMatrixAboutAxis(iAngRotation * Math.PI / 180, IZPointOnAxis, IZNormYDir)
+                    IZMtrxRotationY = izMathUtility.CreateRotationMathMatrixAboutAxis(dAngRotation * Math.PI / 180, IZPointOnAxis, IZNormYDir)
                     IZMtrxRotationY.MultiplyBy(cIZMtrxCurveProfile)
 
                     'Creo una copia del profilato e la scollego dall'originale
@@ -286,7 +286,7 @@ Public Class IPROPlaceAlongProfile
         IZNormYDir = New ZMathVector
         IZNormYDir.Z = 1
 
-        ' Prova ad una Rotazione di iAngRotation
+        ' Prova ad una Rotazione di dAngRotation
         'ma il lato non va sul piano giusto di disegno
 
         Debug.Print("Pto1   : " & cIZVecPrevPoint1OnY.X * 1000 & "    " & cIZVecPrevPoint1OnY.Y * 1000 & "    " & cIZVecPrevPoint1OnY.Z * 1000)

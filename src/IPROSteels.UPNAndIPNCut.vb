@@ -103,16 +103,15 @@ Partial Public Class IPROSteels
         Dim objProfileObj As Object
         objProfileObj = objProfile.Profile
 
-        Dim iTmp As Double
-        ' The name iTmp is an integer prefix, but the value is a Double. A zero tolerance falls
-        ' back to 0.002 m expressed in centimeters (0.2). The Variable component above still
-        ' stores the raw zero.
-        iTmp = m_dblCutToll
-        If iTmp = 0 Then
-            iTmp = ConvertFromUnitToUnit(m_objShapePart.page, 0.002, UnitUtils.ICUnit.icuMeters, UnitUtils.ICUnit.icuCentimeters)
+        Dim dblCutToll As Double
+        ' A zero tolerance falls back to 0.002 m expressed in centimeters (0.2). The Variable
+        ' component above still stores the raw zero.
+        dblCutToll = m_dblCutToll
+        If dblCutToll = 0 Then
+            dblCutToll = ConvertFromUnitToUnit(m_objShapePart.page, 0.002, UnitUtils.ICUnit.icuMeters, UnitUtils.ICUnit.icuCentimeters)
         End If
         Dim dbTmp As Double
-        dbTmp = ConvertToSceneUnit(m_objShapePart.page, iTmp, iUnit)
+        dbTmp = ConvertToSceneUnit(m_objShapePart.page, dblCutToll, iUnit)
 
         Dim dbR As Double
         Dim dbZn As Double

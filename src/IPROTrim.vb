@@ -1426,13 +1426,13 @@ Public Class IPROTrim
             cDir.Normalize()
 
             If iEndToTrim = 0 Then
-                Dim iToll As Double
-                iToll = Val(GetSetting("IronPROXT-Steels", "Dialog", "StartToll", CStr(0)))
-                cIntPoint.MoveAlongVector(cDir, iToll)
+                Dim dblToll As Double
+                dblToll = Val(GetSetting("IronPROXT-Steels", "Dialog", "StartToll", CStr(0)))
+                cIntPoint.MoveAlongVector(cDir, dblToll)
             Else
-                Dim iToll As Double
-                iToll = Val(GetSetting("IronPROXT-Steels", "Dialog", "EndToll", CStr(0)))
-                cIntPoint.MoveAlongVector(cDir, -iToll)
+                Dim dblToll As Double
+                dblToll = Val(GetSetting("IronPROXT-Steels", "Dialog", "EndToll", CStr(0)))
+                cIntPoint.MoveAlongVector(cDir, -dblToll)
             End If
 
 

@@ -101,20 +101,20 @@ Public Class dlgRailingAss
 
             ' Defaults to 800 when nothing has been saved yet. The stored text is written by
             ' SaveSettings.
-            Dim iHeight As Double = Val(GetSetting("IronPROXT-Railings", "Dialog", "Height", 800))
-            If iHeight = 0 Then
+            Dim dblHeight As Double = Val(GetSetting("IronPROXT-Railings", "Dialog", "Height", 800))
+            If dblHeight = 0 Then
                 If (m_cIPRORailings.LengthUnit = ICApiIronCAD.eZLengthUnit.Z_MILLERMETER) Then
-                    iHeight = 800
+                    dblHeight = 800
                 Else
-                    Dim iHeightValue As Double = 800
+                    Dim dblHeightValue As Double = 800
                     Dim zActiveDoc As ICApiIronCAD.IZSceneDoc = m_cIPRORailings.IZBaseApp.ActiveDoc
                     Dim cUnits As New IPROUnits(zActiveDoc)
-                    iHeight = cUnits.ConvertUnits(Nothing, iHeightValue, IPROUnits.ICUnit.UNIT_MILLIMETERS, IPROUnits.ICUnit.UNIT_PAGEUNITS)
+                    dblHeight = cUnits.ConvertUnits(Nothing, dblHeightValue, IPROUnits.ICUnit.UNIT_MILLIMETERS, IPROUnits.ICUnit.UNIT_PAGEUNITS)
                 End If
             End If
             ' The height is set before the text boxes are filled, so txtHeight shows the value
             ' returned by GetHeight.
-            m_cIPRORailings.SetHeight(iHeight)
+            m_cIPRORailings.SetHeight(dblHeight)
         Else
             ' In edit mode no preview is placed. Length and parameters come from the existing
             ' assembly.
