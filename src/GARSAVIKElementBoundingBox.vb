@@ -780,15 +780,11 @@ Public Class GARSAVIKElementBoundingBox
         Dim adX() As Double = {cPnt1.X, cPnt2.X}
         Dim adY() As Double = {cPnt1.Y, cPnt2.Y}
         Dim adZ() As Double = {cPnt1.Z, cPnt2.Z}
-        Dim FPoint(2) As Double
         Dim bFirst As Boolean = True
         For ix As Integer = 0 To 1
             For iy As Integer = 0 To 1
                 For iz As Integer = 0 To 1
-                    Dim cCorner As ICADApi.IZMathPoint = cIZMathUtility.CreateMathPoint(FPoint)
-                    cCorner.X = adX(ix)
-                    cCorner.Y = adY(iy)
-                    cCorner.Z = adZ(iz)
+                    Dim cCorner As ICADApi.IZMathPoint = cIZMathUtility.CreateMathPoint(New Double() {adX(ix), adY(iy), adZ(iz)})
                     cCorner.TransformBy(cMtrx)
                     If bFirst Then
                         cPnt1.X = cCorner.X

@@ -510,10 +510,7 @@ Public Class IPROAttachmentsMgr
 
         cPEnd.TransformBy(cMtxFin)
 
-        cPltEnd(0) = cPtInt.X
-        cPltEnd(1) = cPtInt.Y
-        cPltEnd(2) = cPtInt.Z
-        cPtInt = cIZMath.CreateMathPoint(cPltEnd)
+        cPtInt = cPtInt.Copy
         cPtInt.TransformBy(cMtxFin)
 
         If (iDir = 0) Then
