@@ -1,4 +1,4 @@
-Imports IronCAD = IronCADCOMInterop
+﻿Imports IronCAD = IronCADCOMInterop
 Imports System.IO
 Imports interop
 Imports interop.ICApiIronCAD
@@ -209,8 +209,11 @@ Partial Public Class IPRONewTrimExtend
             Next
 
             Dim iConnId As Integer
-            ' Index 1 is read after the removals above, so it refers to the remaining list.
-            iConnId = cIZConnMgr.GetConnectorIdByIndex(1)
+            ' The end connector follows the start connector at index 1. Once end 0's connectors
+            ' have been removed, it is the only connector left.
+            Dim iEndConnIndex As Integer = 1
+            If cIZConnMgr.GetConnectorsCount = 1 Then iEndConnIndex = 0
+            iConnId = cIZConnMgr.GetConnectorIdByIndex(iEndConnIndex)
 
             cIZConnMgr.RemoveConnector(iConnId)
         End If

@@ -303,6 +303,18 @@ Public Class NewTrimTests
     End Sub
 
     <Fact>
+    Public Sub CuttingTheStartAndThenTheEndRemovesTheConnectorsOfBothEnds()
+        Dim q As ICNode = NewSteel(1000, 0, 0, 0, 0, 1, 0, 90)
+        Dim colLeft As ICNode = NewSteel(2000, -200, 0, -1000, 0, 0, 1, 30)
+        Dim colRight As ICNode = NewSteel(2000, 1300, 0, -1000, 0, 0, 1, 30)
+        RunCommand("NewTrimSteels", True, False, q, colLeft)
+        Assert.Equal({"IPROSteels_N", "IPROSteels_N (T1)", "IPROSteels_N (T2)", "IPROSteels_N (T3)", "IPROSteels_N (T4)"}, Connectors(q))
+        RunCommand("NewTrimSteels", True, False, q, colRight)
+        Assert.Equal(2, Cuts(q).Count)
+        Assert.Empty(Connectors(q))
+    End Sub
+
+    <Fact>
     Public Sub TrimToAnHEIPNOrUPEShapesTheEndToItsSection()
         ' The columns carry their section parameters from when the steel was built.
         Dim cols As ICNode() = {NewSteel(2000, 1200, 0, -500, strCode:="HE 100 A"), NewSteel(2000, 1200, 1000, -500, strCode:="IPN 100"),
