@@ -53,10 +53,11 @@ Partial Public Class IPRONewTrimExtend
 
             Dim dist1 As Double = Utils.CalcPointDistance(ptIntersection, Point1_Steel)
             Dim dist2 As Double = Utils.CalcPointDistance(ptIntersection, Point2_Steel)
-            ' The ray starts from whichever end is farther from the intersection. The direction
-            ' was taken before this swap, so it is unchanged.
+            ' The ray starts from whichever end is farther from the intersection and points toward
+            ' it, so the direction turns round with the swap.
             If dist1 < dist2 Then
                 Point1_Steel = Point2_Steel
+                planenorm.SetPosition(-planenorm.X, -planenorm.Y, -planenorm.Z)
             End If
 
             Dim newray As interop.ICApiIronCAD.ZRayTestContext = New interop.ICApiIronCAD.ZRayTestContext
@@ -73,8 +74,8 @@ Partial Public Class IPRONewTrimExtend
             ZVec = ZUtils.CreateMathVector(mathval)
 
             Dim UtilsU As New ICAOCommon.UnitUtils
-            ' The ray origin is converted from metres to page units. The chosen hit is converted
-            ' back at the bottom of this routine.
+            ' The ray origin goes from the page units of GetFinalPoints to the system units of the
+            ' ray test. The chosen hit is converted back at the bottom of this routine.
             Dim m_dX As Double = UtilsU.ConvertUnits(Me.m_objPage, Point1_Steel.X, ICAOCommon.UnitUtils.ICUnit.Meter, ICAOCommon.UnitUtils.ICUnit.mUnitPage)
             Dim m_dY As Double = UtilsU.ConvertUnits(Me.m_objPage, Point1_Steel.Y, ICAOCommon.UnitUtils.ICUnit.Meter, ICAOCommon.UnitUtils.ICUnit.mUnitPage)
             Dim m_dZ As Double = UtilsU.ConvertUnits(Me.m_objPage, Point1_Steel.Z, ICAOCommon.UnitUtils.ICUnit.Meter, ICAOCommon.UnitUtils.ICUnit.mUnitPage)
