@@ -1039,10 +1039,11 @@ Public Class IPROTrim
 
 
 
-            ' When the start is nearer the intersection, the ray origin becomes the end point. The
-            ' ray direction stays start-to-end as computed above.
+            ' When the start is nearer the intersection, the ray origin becomes the end point and
+            ' the ray turns round to run end-to-start, toward the intersection.
             If ddstart < ddend Then
                 cSteelStartPoint = cSteelEndPoint
+                cdir1.SetPosition(-cdir1.X, -cdir1.Y, -cdir1.Z)
             End If
 
 
