@@ -2068,6 +2068,8 @@ Public Class IPRORailings
         If m_cIZHandrailElement Is Nothing Then
             Me.InsertHandrail()
         End If
+        ' Model file missing or failed to load: no handrail is placed.
+        If m_cIZHandrailElement Is Nothing Then Exit Function
 
         Dim cIPROUnits As New IPROUnits(m_cIZHandrailElement)
         cIZSceneElement = m_cIZHandrailElement

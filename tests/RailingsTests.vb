@@ -360,6 +360,13 @@ Public Class RailingsTests
         Dim run As ICNode = Doc.FindByName("Railings")
         Assert.Equal({"RailingsPreview"}, Kids(run).Select(Function(k) k.Name))
         Assert.Null(run.AttributeMgr.GetAttributeSet("IPRORailings"))
+        ' A missing handrail leaves the posts, their settings and the rest of the run.
+        SaveSetting("IronPROXT-Railings", "Dialog", "SelectedRailingFile", "Post_40x40")
+        SaveSetting("IronPROXT-Railings", "Dialog", "SelectedHandrailFile", "NoSuchHandrail")
+        RunDialog(Drop("Railings", landing, 1500, 500, 20)).btnApply.PerformClick()
+        run = Doc.TopElements.Last()
+        Assert.NotEmpty(Kids(run, "Post_40x40"))
+        Assert.Equal("Post_40x40", Attr(run, "IPRORailings", "RailingName"))
         SaveSetting("IronPROXT-Railings", "Dialog", "SelectedRailingAssFile", "NoSuchAssembly")
         Dim dlgA As dlgRailingAss = AssDialog(Drop("RailingAssembly", landing, 1500, 500, 20))
         Assert.False(dlgA.btnOk.Enabled Or dlgA.btnApply.Enabled)
