@@ -609,6 +609,9 @@ Imports IronCADCOMInterop
             End If
             m_strPreviousLibModel = m_strLibModel
             If m_cIZSteelLibElement Is Nothing Then
+                ' A rib just inserted is not turned yet, so UpdatePlacement turns it for
+                ' placement 1.
+                m_iPrevPlacement = 0
                 InsertLibElement()
             End If
             ' The order is position, then attach, then parameter expressions. The expressions

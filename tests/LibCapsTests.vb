@@ -208,6 +208,14 @@ Public Class LibCapsTests
         Assert.Equal(ConnectorFrame(steel, 1).Take(3), ConnectorFrame(rib, 0).Take(3))
         Assert.Equal(1.0, Number(rib, 8))
         Assert.Equal(50.0, PageValue(rib, "L"))
+        ' Another model takes the rib's place, turned to the same side.
+        dlg.UltraListViewLib.ActiveItem = LibItem(dlg.UltraListViewLib, "SnipedRib")
+        dlg.btnApply.PerformClick()
+        Assert.Equal(2, Doc.TopElements.Count)
+        Assert.NotSame(rib, Element())
+        rib = Element()
+        Assert.Equal("SnipedRib", Model(rib))
+        Assert.Equal(dirBefore.Select(Function(d) -d), AxisX(rib))
         ' Turning back gives the first side again.
         dlg.ComboPlacement.SelectedIndex = 0
         dlg.btnApply.PerformClick()
