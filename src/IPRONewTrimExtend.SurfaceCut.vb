@@ -1,4 +1,4 @@
-﻿Imports IronCAD = IronCADCOMInterop
+Imports IronCAD = IronCADCOMInterop
 Imports System.IO
 Imports interop
 Imports interop.ICApiIronCAD
